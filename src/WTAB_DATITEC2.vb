@@ -1,0 +1,57 @@
+''' <summary>
+''' The technical tables of the series: for each FanType (Utils.srs) its model name, external
+''' pressures (Pa, by index) and the dimensions of its sizes (by mdIdx, from 1); the executions; the
+''' glycol mixtures; the list prices by part code. Only the series of the sample project are filled.
+''' </summary>
+Module WTAB_DATITEC2
+
+    Public Structure FCSize
+        Public DIMENSION As String
+    End Structure
+
+    Public Structure FCRec
+        Public Model As String
+        Public ExtPress() As Single
+        Public SZ() As FCSize
+    End Structure
+
+    Public Structure ExecRec
+        Public Code, STDCode, SKCode, SKCode0, SK_ECMCode, SK_ECMCode0, CFR_Code, CRR_Code As String
+    End Structure
+
+    Public FC() As FCRec = SeriesTable()
+
+    ' Executions by Esecuz, from 1.
+    Public Exec() As ExecRec = {
+        New ExecRec,
+        New ExecRec With {.Code = "MV", .STDCode = "MV", .SKCode = "S", .SKCode0 = "S", .SK_ECMCode = "SE", .SK_ECMCode0 = "SE", .CFR_Code = "V", .CRR_Code = "V"},
+        New ExecRec With {.Code = "MO", .STDCode = "MO", .SKCode = "E", .SKCode0 = "E", .SK_ECMCode = "EE", .SK_ECMCode0 = "EE", .CFR_Code = "O", .CRR_Code = "O"},
+        New ExecRec With {.Code = "IV", .STDCode = "IV", .SKCode = "S", .SKCode0 = "S", .SK_ECMCode = "SE", .SK_ECMCode0 = "SE", .CFR_Code = "V", .CRR_Code = "V"},
+        New ExecRec With {.Code = "IO", .STDCode = "IO", .SKCode = "E", .SKCode0 = "E", .SK_ECMCode = "EE", .SK_ECMCode0 = "EE", .CFR_Code = "O", .CRR_Code = "O"}}
+    Public ExecNam() As String = {"", "cased, vertical", "cased, horizontal", "uncased, vertical", "uncased, horizontal"}
+
+    ' Glycol mixtures by GlycolConcIdx; 0 is water.
+    Public Glycol_Names() As String = {"Water", "Ethylene glycol 10%", "Ethylene glycol 20%", "Ethylene glycol 30%"}
+    Public GlycolConc_from_Index() As Single = {0, 10, 20, 30}
+
+    ' List prices by part code; filled for the users whose prices come from a price list.
+    Public SorteList_PRICES As New SortedList(Of String, String)
+
+    Private Function SeriesTable() As FCRec()
+        Dim t(25) As FCRec
+        t(srs.SK) = Series("SK", {0}, "740x215x505", "940x215x505", "1140x215x505", "1340x215x505")
+        t(srs.CRC) = Series("CRC", {0, 10, 20, 30, 40, 50}, "640x220x530", "840x220x530", "1040x220x530", "1240x220x530")
+        t(srs.CRS_ECM) = Series("CRS ECM", {0, 10, 20, 30, 40, 50, 60}, "750x240x600", "950x240x600", "1150x240x600")
+        Return t
+    End Function
+
+    Private Function Series(ByVal Model As String, ByVal ExtPress() As Single, ByVal ParamArray Dimensions() As String) As FCRec
+        Dim rec As New FCRec With {.Model = Model, .ExtPress = ExtPress}
+        ReDim rec.SZ(Dimensions.Length)
+        For k As Integer = 1 To Dimensions.Length
+            rec.SZ(k).DIMENSION = Dimensions(k - 1)
+        Next
+        Return rec
+    End Function
+
+End Module
