@@ -27,7 +27,6 @@ Partial Friend Class CalcGrid
     Dim XlsFirstRowTable As Short
     Dim XlsLastRow As Short
 
-    Private Property PDF2_Table As PdfFileWriter.PdfTable
     Private Table_Closed As Boolean
 
     Friend WithEvents SaveFileDialog1 As System.Windows.Forms.SaveFileDialog

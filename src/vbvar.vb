@@ -288,31 +288,13 @@ Partial Module vbvar
     Dim objSheet As Object
     Dim XlsRow As Short
     Dim XlsDescrNumOfCols As Integer
-    Dim XlsSiglaCol As Integer
-    Dim XlsPartCol As Integer
-    Dim XlsPriceCol As Integer
-    Dim XlsQuantCol As Integer
-    Dim XlsQxPrCol As Integer
-    Dim XlsScontoCol As Integer
-    Dim XlsNettoCol As Integer
     Dim XlsAddressCol As Integer
-    Dim XlsSumFrom As Integer
-    Dim XlsSumTo As Integer
     Dim XlsRow_after_logo As Integer
     Dim LOGO_FILE_PATH As String
     Dim LOGO_SCALE_FACTOR As Single
     Dim XLSX_Document As SLDocument
     Dim XLSX_LEFT_TEXT_STYLE As SLStyle
-    Dim XLSX_LEFT_TEXT_STYLE_WITH_BORDERS As SLStyle
-    Dim XLSX_LEFT_TEXT_STYLE_WITH_BORDERS2 As SLStyle
-    Dim XLSX_HEADER_STYLE As SLStyle
-    Dim XLSX_2DECIMAL_STYLE As SLStyle
-    Dim XLSX_2DECIMAL_STYLE2 As SLStyle
-    Dim XLSX_0DECIMAL_STYLE As SLStyle
     Dim Excel_Format As Excel_Formats
-    Dim End_Col As Integer
-    Dim Start_Row As Integer
-    Dim End_Row As Integer
 
     Public Sub GetFileAcsry()
         ' MELREMEX and JALRAREL both resolve the record from the loaded sheet rows through the same
