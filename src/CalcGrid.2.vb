@@ -14,10 +14,10 @@ Partial Friend Class CalcGrid
 
 #Region "Variables"
     Dim out_of_scope_of_Eurovent As Boolean
-    Dim out_of_scope_text As String
+    Dim out_of_scope_text As String = "** Out of the scope of the Eurovent certification"
 
     Private selecteds() As Byte
-    Dim fncts() As Integer
+    Dim fncts(0 To 2) As Integer
 
     Dim fldLen As Short
     Private j As Short
@@ -158,11 +158,10 @@ Partial Friend Class CalcGrid
     End Sub
 
     Private Sub SetPseudoColWidths()
-        ' Listino and Selection get width 0 so they drop out of the export, and motorW is forced
-        ' wide enough to be printed.
+        ' Listino gets width 0 so it drops out of the export, and motorW is forced wide enough to
+        ' be printed. The exports never print the tick column 0, whose width the ticks still need.
         Col_Wid(CCols.motorW) = 50
         Col_Wid(CCols.Listino) = 0
-        Col_Wid(CCols.Selection) = 0
         If IsUser("SYTANIX") And inp(ActualPos).ResaMax = -2 Then
             Col_Wid(CCols.num) = 0
         End If
@@ -221,6 +220,7 @@ Partial Friend Class CalcGrid
 
             File_Is_for_Save_TEXTS = True
             File_Is_for_Save_PDF = 0
+            OutType = 0
             Call SelectExportFile("(*.txt)|*.txt")
             ' FileClose runs only when a file was chosen.
             If Parm.PressedKey = 10 Then  'not selected
@@ -426,7 +426,7 @@ Partial Friend Class CalcGrid
             y2minFound = 0
             If PUBLIC_DEFS.y2min > 0 Then
                 For r = PUBLIC_DEFS.y2min To PUBLIC_DEFS.y2max
-                    If selecteds(r - 1) > 0 Then
+                    If selecteds(Array.IndexOf(Pos1, CInt(r)) - 1) > 0 Then
                         y2minFound = r
                         Exit For
                     End If
@@ -448,7 +448,7 @@ Partial Friend Class CalcGrid
                     ' A row is printed only if it is the title row, lies before the first block (r
                     ' < ymin), lies between the two blocks, or is selected. Unselected rows inside
                     ' either block are skipped.
-                    If r < 1 OrElse r < ymin OrElse (r > ymax And r < y2min) OrElse selecteds(r - 1) > 0 Then
+                    If r < 1 OrElse r < ymin OrElse (r > ymax And r < y2min) OrElse selecteds(Array.IndexOf(Pos1, CInt(r)) - 1) > 0 Then
                     Else
                         Continue For
                     End If

@@ -30,7 +30,7 @@ Partial Friend Class CalcGrid
 #End Region
 
     Private LABEL_OF_DIAGRAMS As System.Windows.Forms.Label
-    Dim des, asc As Short
+    Dim des As Short = -1, asc As Short = 1
 
     Dim PDFVIEW As Utils.PDF_VIEW
     Dim EXPORT_VISIB As Boolean
@@ -217,6 +217,18 @@ Partial Friend Class CalcGrid
     End Sub
 
     ''' <summary>
+    ''' Hands Tab and Shift+Tab in the grid to Me_KeyDown before the grid's own Tab navigation
+    ''' takes them: Mono's grid keeps Tab from the form's KeyDown.
+    ''' </summary>
+    Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
+        If grd.ContainsFocus AndAlso (keyData = Keys.Tab Or keyData = (Keys.Tab Or Keys.Shift)) Then
+            Me_KeyDown(Me, New KeyEventArgs(keyData))
+            Return True
+        End If
+        Return MyBase.ProcessCmdKey(msg, keyData)
+    End Function
+
+    ''' <summary>
     ''' Clears the yellow highlight of the previous row pRow. On Error Resume Next skips failures
     ''' such as a row index outside the grid. The sorted column oldColumn and columns under 2 pixels
     ''' wide keep their colour.
@@ -363,8 +375,10 @@ Partial Friend Class CalcGrid
                 End If
             End If
         Next
-        ' pRow keeps the painted row so the next call or HideSel can clear it.
+        ' pRow keeps the painted row so the next call or HideSel can clear it. Mono's grid repaints
+        ' restyled cells only when asked.
         pRow = GRow
+        grd.Invalidate()
         CLICKSTOP = 0
     End Sub
 
@@ -419,6 +433,12 @@ Partial Friend Class CalcGrid
             ' CLICKSTOP is set.
             Dim clickedRow As Short = e.RowIndex + 1
             If clickedRow > 0 Then
+                ' A click in the Selection column toggles the tick and does not move the
+                ' highlight.
+                If e.ColumnIndex = CalcGrid_Util.CCols.Selection Then
+                    OnChkBoxClick(e.RowIndex)
+                    Exit Sub
+                End If
                 If ByCouples Then
                     GRow = clickedRow
                     ' The last row cannot start a pair, so it is moved back to NumOfRows - 1.
@@ -433,12 +453,6 @@ Partial Friend Class CalcGrid
                     Else
                         GRow = clickedRow
                     End If
-                End If
-                ' A click in the Selection column toggles the tick and does not move the
-                ' highlight.
-                If e.ColumnIndex = CalcGrid_Util.CCols.Selection Then
-                    OnChkBoxClick(e.RowIndex)
-                    Exit Sub
                 End If
                 ShowSel()
             End If
@@ -715,6 +729,34 @@ Partial Friend Class CalcGrid
                     Pos1(k) = j
                 End If
             Next
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Orders the units of the first block, rows ymin..ymax, by their texts in column nCol: as
+    ''' numbers when FieldType is 1, else as text, reversed when direction is des. Pos1 then lists
+    ''' them in that order, each unit's twin of the second block at the same place of its block, or
+    ''' just below the unit when lines are grouped by model. FillData shows the new order.
+    ''' </summary>
+    Private Sub DO_SORT()
+        Dim n As Integer = PUBLIC_DEFS.ymax - PUBLIC_DEFS.ymin + 1
+        Dim units(n) As Integer
+        For k As Integer = 1 To n
+            units(k) = PUBLIC_DEFS.ymin + k - 1
+            CodS(k) = PUBLIC_DEFS.Txts(nCol, units(k))
+            CodF(k) = Utils.DecP(CodS(k))
+        Next
+        If FieldType = 1 Then DoSortF(n, CodF, units) Else DoSortS(n, CodS, units)
+        If direction = des Then Array.Reverse(units, 1, n)
+        Dim twin As Integer = PUBLIC_DEFS.y2min - PUBLIC_DEFS.ymin
+        For k As Integer = 1 To n
+            If ByCouples Then
+                Pos1(2 * (PUBLIC_DEFS.ymin + k - 1) - 1) = units(k)
+                Pos1(2 * (PUBLIC_DEFS.ymin + k - 1)) = units(k) + twin
+            Else
+                Pos1(PUBLIC_DEFS.ymin + k - 1) = units(k)
+                If PUBLIC_DEFS.y2max >= PUBLIC_DEFS.ymax Then Pos1(PUBLIC_DEFS.y2min + k - 1) = units(k) + twin
+            End If
         Next
     End Sub
 

@@ -11,8 +11,8 @@ Partial Friend Class CalcGrid
     Private Page As PdfPage
     Private ArialNormal As PdfFont
     Private ArialBold As PdfFont
-    Private A4_PageHeight As Double ' in INCH
-    Private A4_PageWidth As Double ' in INCH
+    Private A4_PageHeight As Double = 11.69 ' in INCH
+    Private A4_PageWidth As Double = 8.27 ' in INCH
     Private PDF2_PageHeight As Double ' in INCH
     Private PDF2_PageWidth As Double ' in INCH
     Private PDF2_Landscape As Boolean
@@ -159,6 +159,8 @@ Partial Friend Class CalcGrid
 
             ' This flag is always reset to False, not to a saved value.
             Adapt_Ext_Press_With_Air_Flow = False
+            ' The results of the position are calculated again, for the choice kept at the close.
+            Call ExeCalc()
 
 
             ClosingBy = 12
@@ -309,10 +311,11 @@ Partial Friend Class CalcGrid
         Dim P As Drawing.Printing.PrintDocument
         P = New Drawing.Printing.PrintDocument()
 
-        ' When printing, the orientation follows the default printer's page setting rather than
-        ' the user's choice. DoEvents lets the radio buttons update before they are read below.
+        ' When printing, the orientation follows the default printer's page setting, if a printer
+        ' is installed, rather than the user's choice. DoEvents lets the radio buttons update
+        ' before they are read below.
         If PDFVIEW = PDF_VIEW.PRINT Then
-            If P.DefaultPageSettings.Landscape Then ORIEN_LANDSCAPE.Checked = True Else ORIEN_PORTRAIT.Checked = True
+            If P.PrinterSettings.IsValid Then If P.DefaultPageSettings.Landscape Then ORIEN_LANDSCAPE.Checked = True Else ORIEN_PORTRAIT.Checked = True
             System.Windows.Forms.Application.DoEvents()
         End If
 
@@ -368,23 +371,21 @@ Partial Friend Class CalcGrid
         Document.CreateFile()
 
         If PDFVIEW = PDF_VIEW.SAVE_AND_VIEW Then
-            Dim objProcess As New System.Diagnostics.Process()
-            objProcess.StartInfo = New System.Diagnostics.ProcessStartInfo(ProjArchiv)
-            objProcess.Start()
+            OPEN_APPLICATION_TO_SHOW_FILE("pdf")
         End If
 
         If PDFVIEW = PDF_VIEW.PRINT Then
             Dim objPsi = New ProcessStartInfo()
-            objPsi.UseShellExecute = True
-            objPsi.Verb = "print"
+            objPsi.UseShellExecute = False
+            objPsi.Arguments = FileArgument(ProjArchiv)
 
             objPsi.WindowStyle = ProcessWindowStyle.Hidden
-            objPsi.FileName = ProjArchiv
+            objPsi.FileName = "lp"
             objPsi.CreateNoWindow = True
             Dim objProcess = New System.Diagnostics.Process
             objProcess.StartInfo = objPsi
             objProcess.Start()
-            ' The shell print verb hands the file to the PDF application. The wait is at most 20
+            ' The print command lp hands the file to the printer. The wait is at most 20
             ' tries of one second, after which the process is killed.
             For Tentm = 1 To 20
                 If objProcess.WaitForExit(1000) = True OrElse objProcess.HasExited Then Exit For

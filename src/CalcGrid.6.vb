@@ -61,7 +61,7 @@ Partial Friend Class CalcGrid
             Dim nomegen As String
 
             If IsUser("CARRIER") Then
-                nomegen = PUBLIC_DEFS.ProgramVersionEUROVENT
+                nomegen = "\" & PUBLIC_DEFS.ProgramVersionEUROVENT
             ElseIf IsUser("GARRINIX") Then
                 nomegen = "\" & "OBREVEL_FC_"
             ElseIf IsUser("JALRAREL") And PROG_USER2 = "DRAVIRIA" Then
@@ -264,7 +264,7 @@ Partial Friend Class CalcGrid
             ScaledBmp = New Bitmap(CInt(SourceBmp.Width / ScaleFactor), CInt(SourceBmp.Height / ScaleFactor))
             Graphics.FromImage(ScaledBmp).DrawImage(SourceBmp, 0, 0, ScaledBmp.Width + 1, ScaledBmp.Height + 1)
             Using ms As New MemoryStream()
-                ScaledBmp.Save(ms, System.Drawing.Imaging.ImageFormat.Bmp)
+                ScaledBmp.Save(ms, System.Drawing.Imaging.ImageFormat.Png)
                 ms.Close()
                 ' MemoryStream.ToArray still returns the data after Close.
                 ImageBytes = ms.ToArray()
@@ -547,7 +547,7 @@ Partial Friend Class CalcGrid
     ''' brand rules.
     ''' </summary>
     Private Sub COLUMN_WIDS()
-        If IsUser("SYTANIX") And inp(ActualPos).ResaMax = -2 Then
+        If IsUser("LENNOX") And inp(ActualPos).ResaMax = -2 Then
             CalcGrid_Util.Col_Wid(CalcGrid_Util.CCols.Selection) = 160
         Else
             CalcGrid_Util.Col_Wid(CalcGrid_Util.CCols.Selection) = 0

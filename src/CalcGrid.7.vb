@@ -65,13 +65,15 @@ Partial Friend Class CalcGrid
 			For i = 1 To grd.ColumnCount - 1
 				' center cell contents
 				Dim objCell As DataGridViewCell = New DataGridViewTextBoxCell
-				objCell.Style.BackColor = System.Drawing.Color.White
-				objCell.Style.Alignment = DataGridViewContentAlignment.MiddleCenter
+				' Set on the column: Mono's copies of the template cell share its style.
+				grd.Columns.Item(i).DefaultCellStyle.BackColor = System.Drawing.Color.White
+				grd.Columns.Item(i).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
 				grd.Columns.Item(i).CellTemplate = objCell
 			Next i
 
 			For i = 0 To grd.ColumnCount - 1
-				grd.Columns.Item(i).Width = Col_Wid(i)
+				' Clamped to MinimumWidth as .NET does; Mono throws below it.
+				grd.Columns.Item(i).Width = Math.Max(Col_Wid(i), grd.Columns.Item(i).MinimumWidth)
 				If Col_Wid(i) < 1 Then grd.Columns.Item(i).Visible = False
 				grd.Columns.Item(i).SortMode = DataGridViewColumnSortMode.Programmatic
 			Next i

@@ -31,7 +31,7 @@ Partial Friend Class CalcGrid
     Dim IsAirTh As Short
     Dim GlycolConcIdx As Short
     Dim ExtPressIdx As Short
-    Dim FunzNam() As String
+    Dim FunzNam(0 To 2) As String
     Dim OutType As Short
     Dim CLICKSTOP As Short
     Dim gRows As Short
@@ -45,7 +45,7 @@ Partial Friend Class CalcGrid
     Dim Pos1() As Integer
     Dim CodS() As String
     Dim CodF() As Single
-    Dim ColorSorted As System.Drawing.Color
+    Dim ColorSorted As System.Drawing.Color = System.Drawing.Color.Wheat
     Dim PDF2_USE_TABS As Boolean
     Dim Document As PdfFileWriter.PdfDocument
     Dim Contents As PdfFileWriter.PdfContents
@@ -99,7 +99,7 @@ Partial Friend Class CalcGrid
                 FileNam = My.Computer.FileSystem.SpecialDirectories.Temp
                 Dim FilePref_EXT As String
                 If IsUser("CARRIER") Then
-                    FilePref_EXT = ProgramVersionEUROVENT
+                    FilePref_EXT = "\" & ProgramVersionEUROVENT
                 ElseIf IsUser("VENTERRA") Then
                     FilePref_EXT = "\SYSTEMAIR_FC_"
                 ElseIf IsUser("JALRAREL") And PROG_USER2 = "HITACHI" Then
@@ -697,6 +697,7 @@ Partial Friend Class CalcGrid
         ReDim CodF(NumOfRows)
         ReDim CodS(NumOfRows)
         ReDim Pos1(NumOfRows)
+        ReDim selecteds(NumOfRows)
 
 
         'CREO UN ARRAY DI Pos1 da 1..n

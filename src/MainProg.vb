@@ -16,18 +16,64 @@ Module MainProg
     End Sub
 
     ''' <summary>
-    ''' Closes the window Frm and goes to the next position (Stp 1) or the previous one (Stp 2). The
-    ''' close counts as a confirmation, so the window keeps its choice.
+    ''' Closes the window Frm and asks the sequence for the next window (Stp 1) or the previous one
+    ''' (Stp 2). The close counts as a confirmation, so the window keeps its choice.
     ''' </summary>
     Public Sub SetReqNextStep(ByVal Stp As Integer, ByVal Frm As Form)
         Parm.PressedKey = 4
+        ReqNextStep = Stp
         Frm.Close()
-        If Stp = 1 And ActualPos < InOff.NumOfPositions Then ActualPos += 1S
-        If Stp = 2 And ActualPos > 1 Then ActualPos -= 1S
     End Sub
 
     Public Sub ExitProg()
+        Ending = True
         Application.Exit()
+    End Sub
+
+    ' The window sequence. Each step makes its window ready and returns it (Nothing when it has none
+    ' to show): the steps of each position in turn, then the steps after the last position. A later
+    ' window joins as one more item of a list: "Function() New AccessoryWindow" after the results of
+    ' each position, or "Function() OfferShow" in FinalSteps for the offer after the last one.
+    Public ReadOnly PositionSteps As New List(Of Func(Of Form)) From {AddressOf ResultsWindow}
+    Public ReadOnly FinalSteps As New List(Of Func(Of Form))
+    Private ReqNextStep As Integer
+    Private Ending As Boolean
+
+    ''' <summary>The results window of the current position, after its calculation; Nothing when the calculation found no unit.</summary>
+    Private Function ResultsWindow() As Form
+        ExeCalc()
+        If FANCOIL_SELECTION_ERROR_MESSAGE = "" Then Return New CalcGrid
+        MsgBox(FANCOIL_SELECTION_ERROR_MESSAGE)
+        Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' Shows the windows of the sequence one after the other, from the first window of position 1.
+    ''' Next (SetReqNextStep 1) and Enter go on, Back (SetReqNextStep 2) and Esc go back (from the
+    ''' first window to itself); the sequence ends after its last window or at ExitProg.
+    ''' </summary>
+    Public Sub RunSequence()
+        Dim seq As New List(Of KeyValuePair(Of Short, Func(Of Form)))
+        For p As Short = 1 To InOff.NumOfPositions
+            Dim pos As Short = p
+            seq.AddRange(PositionSteps.Select(Function(s) New KeyValuePair(Of Short, Func(Of Form))(pos, s)))
+        Next
+        seq.AddRange(FinalSteps.Select(Function(s) New KeyValuePair(Of Short, Func(Of Form))(InOff.NumOfPositions, s)))
+        Dim i As Integer = 0, way As Integer = 1
+        Ending = False
+        Do While i < seq.Count And Not Ending
+            ActualPos = seq(i).Key
+            ReqNextStep = 0
+            Parm.PressedKey = 0
+            Using frm As Form = seq(i).Value.Invoke()
+                If frm IsNot Nothing Then
+                    frm.ShowDialog()
+                    way = If(ReqNextStep = 2 Or (ReqNextStep = 0 And Parm.PressedKey = 10), -1, 1)
+                End If
+            End Using
+            i += way
+            If i < 0 Then i = 0 : way = 1
+        Loop
     End Sub
 
 End Module

@@ -90,6 +90,11 @@ Module PUBLIC_DEFS
         Return names
     End Function
 
+    ' The results window: the diagram of the water pressure drops in place of the powers (settings
+    ' file), and why the calculation found no unit ("" when it found some).
+    Public DPW_CHART As Boolean
+    Public FANCOIL_SELECTION_ERROR_MESSAGE As String = ""
+
 End Module
 
 ''' <summary>The offer header. The Stampo* print flags are -1 (print) or 0.</summary>

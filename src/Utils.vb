@@ -175,4 +175,13 @@ Module Utils
         Return IsSeries(srs.CCN_ECM)
     End Function
 
+    ' The old Visual Basic colour constants (RGB values with red in the low byte).
+    Public Const vbBlack As Integer = &H0
+    Public Const vbRed As Integer = &HFF
+
+    ''' <summary>Gives the window Frm the program's icon.</summary>
+    Public Sub SetFormIcon(ByVal Frm As Form)
+        Frm.Icon = Drawing.Icon.ExtractAssociatedIcon(Application.ExecutablePath)
+    End Sub
+
 End Module

@@ -54,4 +54,21 @@ Module WTAB_DATITEC2
         Return rec
     End Function
 
+    ''' <summary>The names of what the current position asks for: series, motor, execution and coils.</summary>
+    Public Function SelectedFanTypeName() As String
+        Return FC(inp(ActualPos).FanType).Model
+    End Function
+
+    Public Function SelectedMotorTypeName() As String
+        Return If((GetType(srs).GetEnumName(inp(ActualPos).FanType) & "").Contains("ECM"), "EC brushless motor", "Three-speed AC motor")
+    End Function
+
+    Public Function SelectedEsecuzName() As String
+        Return ExecNam(inp(ActualPos).Esecuz)
+    End Function
+
+    Public Function Selected_NumOfCoils_Name() As String
+        Return If(inp(ActualPos).NumOfCoils = 2, "4-pipe system (two coils)", "2-pipe system (one coil)")
+    End Function
+
 End Module
