@@ -307,6 +307,8 @@ Module A_JALRAREL
             JALRAREL_START_COL = "A"
         End If
 
+        JALRAREL_START_ROW = 2
+        JALRAREL_END_ROW = 7
         Dim dummy As Short
         ' Each Table_Col_* is the offset of its column from START_COL, counted from 0. With
         ' START_COL "A", a price column "K" gives 10.

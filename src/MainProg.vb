@@ -8,10 +8,12 @@ Module MainProg
         Return IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", Name)
     End Function
 
-    ''' <summary>Loads the settings, the offer texts and the project file.</summary>
+    ''' <summary>Loads the settings, the offer texts, the accessory table, the price list and the project file.</summary>
     Public Sub LoadProgramData(ByVal ProjectFile As String)
         NotDLL.LoadSettings(DataFile("settings.ini"))
         Wtabelle2.LoadTexts(DataFile("texts.txt"))
+        WTAB_DATITEC2.LoadAccessoryTable(DataFile("accessories.txt"))
+        WTAB_DATITEC2.LoadPriceList(DataFile("prices.txt"))
         ProjFile.LoadProject(ProjectFile)
     End Sub
 
@@ -25,6 +27,24 @@ Module MainProg
         If Stp = 1 And ActualPos < InOff.NumOfPositions Then ActualPos += 1S
         If Stp = 2 And ActualPos > 1 Then ActualPos -= 1S
     End Sub
+
+    ''' <summary>
+    ''' Opens the offer window on the offer of all positions and waits until it closes. True when
+    ''' the user pressed Back, to return to the last position's window.
+    ''' </summary>
+    Public Function ShowOffer() As Boolean
+        Return OfferShow.ShowDialog() = DialogResult.Retry
+    End Function
+
+    ''' <summary>
+    ''' Opens the accessory window of position ActualPos and waits until it closes: OK for Next (the
+    ''' pieces stored and the project file saved), Retry for Back and Cancel when closed (nothing stored).
+    ''' </summary>
+    Public Function ShowAccessories() As DialogResult
+        Using w As New AccessoriesWindow
+            Return w.ShowDialog()
+        End Using
+    End Function
 
     Public Sub ExitProg()
         Application.Exit()

@@ -12,10 +12,19 @@ Module PUBLIC_DEFS
 
     ' Language, currency and price factors (settings file). Sconto multiplies the gross price.
     Public Lang_Name_Code As String = "EN"
+
+    ''' <summary>The number of the language Lang_Name_Code: 0 English, 1 Italian, 2 French, 3 German, 4 Russian.</summary>
+    Public ReadOnly Property Lang As Integer
+        Get
+            Return Math.Max(0, Array.IndexOf({"EN", "IT", "FR", "GE", "RU"}, Lang_Name_Code))
+        End Get
+    End Property
     Public Valuta As String = "EUR"
     Public CURRENCY_CODE As Integer
     Public FattPrezzo As Single = 1
     Public Sconto As Single = 1
+    ' The exchange rate from the list prices to the offer currency.
+    Public Cambio As Single = 1
     ' True prints powers in W, False in kcal/h.
     Public UniMis As Boolean = True
 
@@ -28,6 +37,7 @@ Module PUBLIC_DEFS
     Public Const EUROVENT_CERTIFIED As String = "Eurovent certified performance"
     Public Const ProgramVersionEUROVENT As String = "PELNEDOR 1.0"
     Public Const Certif_Link_EUROVENT As String = "www.eurovent-certification.com"
+    Public Const out_of_scope_of_Certif As String = "Out of the scope of the Eurovent certification"
 
     ''' <summary>The certification note printed before the link.</summary>
     Public Function Certif_Message_EUROVENT() As String
@@ -35,6 +45,15 @@ Module PUBLIC_DEFS
     End Function
 
     Public WordUnavailableMsg As String = ""
+    Public ExcelUnavailableMsg As String = ""
+
+    ' Excel's user-interface language (settings file): the index into XCEL_LANGS and XCEL_LocalSum,
+    ' whose SUM name the totals' FormulaLocal must use. Type2_EXCEL_EXPORT leaves the net of the
+    ' Excel exports unrounded.
+    Public XCEL_LANG_NUM As Integer = 0
+    Public XCEL_LANGS() As String = {"English", "Dutch", "German", "French", "Spanish", "Finnish", "Italian", "Swedish", "Portuguese"}
+    Public XCEL_LocalSum() As String = {"SUM", "SOM", "SUMME", "SOMME", "SUMA", "SUMMA", "SOMMA", "SUMMA", "SOMA"}
+    Public Type2_EXCEL_EXPORT As Boolean
 
     ' The offer: header, positions 1..InOff.NumOfPositions and the saved results of each position
     ' per speed, Values_For_Proj_Saving(pos, 1..speeds).
@@ -69,12 +88,18 @@ Module PUBLIC_DEFS
     Public TextsActualPos As Short
     Public Actual_Texts_Field As Integer
 
-    ' Accessories: the record read last and the accessory table.
+    ' Accessories: the record read last and the accessory table AccLins(1..AcsryNumOfRec); the
+    ' sheet row read last for the sheet users (MELREMEX and JALRAREL) and for the new accessories.
     Public AccLin As AccLinRec
     Public AccLins() As AccLinRec
+    Public AcsryNumOfRec As Short
     Public AccLin_MELREMEX_JALRAREL() As String
+    Public AccLin_NEW() As String
     Public AcsryRecNum As Short
+    ' With AccesoriesSelection the accessories are chosen on their own, for the size
+    ' AccesoriesSelection_Size (negative: any size).
     Public AccesoriesSelection As Boolean
+    Public AccesoriesSelection_Size As Short
 
     ' Voltage names of the speed steps of the ECM series.
     Public VelocNam_CRS_ECM_19() As String = VoltNames(19)

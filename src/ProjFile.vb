@@ -34,8 +34,7 @@ Module ProjFile
         Next
         ' The accessory strings keep one character for each of their 1000 slots.
         For p As Integer = 1 To InOff.NumOfPositions
-            inp(p).AccSelected = (inp(p).AccSelected & "").PadRight(1000, Chr(0))
-            inp(p).AccSelected2 = (inp(p).AccSelected2 & "").PadRight(1000, Chr(0))
+            AccessoriesCalcs.SET_LENGTH_AccSelected(inp(p))
         Next
         ProjectFileName = FileName
         ActualPos = 1

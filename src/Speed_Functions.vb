@@ -7,6 +7,8 @@
 Module Speed_Functions
 
     Public Selected_Speed_Range As Integer
+    ' The speed step chosen for the position being printed.
+    Public ActualSpeed As Short
     Public InpPosSpeed_3Standard As Integer = 4
     Public InpPosSpeed_5Standard As Integer = 5
     Public InpPosSpeed_ALL As Integer = 6

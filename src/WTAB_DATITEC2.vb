@@ -1,7 +1,8 @@
 ''' <summary>
 ''' The technical tables of the series: for each FanType (Utils.srs) its model name, external
 ''' pressures (Pa, by index) and the dimensions of its sizes (by mdIdx, from 1); the executions; the
-''' glycol mixtures; the list prices by part code. Only the series of the sample project are filled.
+''' glycol mixtures; the list prices by part code; the options of the CVP executions; the loading of
+''' the accessory table. Only the series of the sample project are filled.
 ''' </summary>
 Module WTAB_DATITEC2
 
@@ -36,6 +37,50 @@ Module WTAB_DATITEC2
 
     ' List prices by part code; filled for the users whose prices come from a price list.
     Public SorteList_PRICES As New SortedList(Of String, String)
+
+    ' The options of a CVP (and CFF ECM) execution: Esecuz is the sum of the codes of its options.
+    Public Const CVP_indexof_TwoWayValve As Integer = 1
+    Public Const CVP_indexof_ThreeWayValve As Integer = 2
+    Public Const CVP_indexof_RemoteControl As Integer = 3
+    Public Const CVP_indexof_MBelectronicBoard As Integer = 4
+    Public Const CVP_indexof_ElectricHeater As Integer = 5
+    Public CVP_CodeOf() As Short = {0, 1, 2, 4, 8, 16}
+
+    ' The accessory numbers (ACC_NUM) of the new-accessory sheet that FAIR offers with the SK
+    ' and the SKJ ECM series.
+    Public FAIR_SK_ACCESSORY_CODES() As Integer = {3, 4, 5, 6, 7, 8, 9}
+    Public FAIR_SKJ_ACCESSORY_CODES() As Integer = {3, 5, 7, 8, 9}
+
+    ' The size of each CRSL ECM model (by mdIdx, from 1) in the size columns of the accessory sheets.
+    Public ModelSizes_CRSL_ECM() As Short = {0, 1, 2, 3, 4, 5, 6}
+
+    ''' <summary>
+    ''' Loads the accessory table AccLins(1..AcsryNumOfRec) from a tab-separated text file: its
+    ''' first line names the AccLinRec field of each column, each further line is one record.
+    ''' </summary>
+    Public Sub LoadAccessoryTable(ByVal FileName As String)
+        Dim lines() As String = IO.File.ReadAllLines(FileName, System.Text.Encoding.UTF8)
+        Dim names() As String = lines(0).Split(CChar(vbTab))
+        AcsryNumOfRec = CShort(lines.Length - 1)
+        ReDim AccLins(AcsryNumOfRec)
+        For r As Integer = 1 To AcsryNumOfRec
+            Dim rec As ValueType = New AccLinRec
+            Dim cells() As String = lines(r).Split(CChar(vbTab))
+            For c As Integer = 0 To names.Length - 1
+                ProjFile.SetField(rec, names(c), If(c < cells.Length, cells(c), ""))
+            Next
+            AccLins(r) = CType(rec, AccLinRec)
+        Next
+    End Sub
+
+    ''' <summary>Loads SorteList_PRICES from a text file of "part code, tab, price" lines.</summary>
+    Public Sub LoadPriceList(ByVal FileName As String)
+        SorteList_PRICES.Clear()
+        For Each line As String In IO.File.ReadAllLines(FileName, System.Text.Encoding.UTF8)
+            Dim cells() As String = line.Split(CChar(vbTab))
+            If cells.Length > 1 Then SorteList_PRICES(cells(0)) = cells(1)
+        Next
+    End Sub
 
     Private Function SeriesTable() As FCRec()
         Dim t(25) As FCRec

@@ -330,4 +330,109 @@ Partial Module vbvar
 
     End Sub
 
+    ''' <summary>
+    ''' The three-speed performance table in Word: the rows of text group 84 with one tab-aligned value
+    ''' per saved speed, written as for the other speed ranges (PrtOpDat6Speed).
+    ''' </summary>
+    Private Sub WORD_PrtOpDat3Speed()
+        PrtOpDatSpeeds(FIRST_POS_OF_SPEEDS_SAVED, LAST_POS_OF_SPEEDS_SAVED, SELECTED_COLUMN, H_SPEED_NAME, H_VOLT, H_TU, H_qw,
+            H_Power, H_PSE, H_dpw, H_LAT, H_Condensed_water)
+    End Sub
+
+    ''' <summary>
+    ''' The technical data of the position (DatiTec_Rows) as a Word table: the labels in a 40% column,
+    ''' one column per speed, the title across the first row; the note follows the table.
+    ''' </summary>
+    Private Sub WORD_PrintDatiTec()
+        Dim Title As String = "", Note As String = ""
+        Dim Rows As List(Of String()) = DatiTec_Rows(Title, Note)
+        Dim n As Integer = Rows(0).Length - 1
+        Dim Widths(n) As Single
+        Widths(0) = If(n > 0, 40, 100)
+        For k As Integer = 1 To n
+            Widths(k) = 60 / n
+        Next
+        WORD_PrintTable(Title, Widths, Rows)
+        If Trim(Note) <> "" Then
+            F = "\" & Trim(Note) : SendPrn()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The selected accessories of the position as a Word table, as PrintAccessor writes the PDF and
+    ''' DOCX ones: the title of text group 38 across the first row, then the number and name of each
+    ''' accessory. Accessories without a name are left out.
+    ''' </summary>
+    Private Sub WORD_PrintAccessor()
+        Dim b As Boolean, s As String
+        Dim Rows As New List(Of String())
+        FrameParm(38)
+        Dim TABLE4 As String = FramLin()
+        If TABLE4.StartsWith("!") Then TABLE4 = TABLE4.Substring(1)
+        ' The column titles are read as PrintAccessor reads them, so the group is read to its end.
+        a2 = FramLin() : a3 = FramLin() : a4 = FramLin() : a5 = FramLin() : a6 = FramLin() : a7 = FramLin()
+        For CodAcc = 1 To GET_Num_Acc()
+            If IS_NEW_ACC() Then
+                b = AccessoriesCalcs.IsAccSelected(CodAcc)
+                AcsryRecNum = CShort(CodAcc + 2)
+            ElseIf IsUser("GARRINIX") Then
+                AcsryRecNum = AccessoriesCalcs.AcsoryRecno(CodAcc)
+                b = True
+            Else
+                AcsryRecNum = CodAcc
+                b = AccessoriesCalcs.IsAccSelected(CodAcc)
+            End If
+            If b Then
+                GetFileAcsry()
+                s = accNam(2)
+                If s <> "" Then Rows.Add({Format(Rows.Count + 1, "0") & ".", s})
+            End If
+        Next CodAcc
+        WORD_PrintTable(TABLE4, {5, 95}, Rows)
+    End Sub
+
+    ''' <summary>
+    ''' Writes a table at the end of the document as WORD_PrtPrez writes the price table: bordered, its
+    ''' columns Widths percent of the text width, Title merged across the shaded first row, then one row
+    ''' per entry of Rows, filled from the left; a row with fewer cells than columns has its last cell
+    ''' merged across the rest.
+    ''' </summary>
+    Private Sub WORD_PrintTable(ByVal Title As String, ByVal Widths() As Single, ByVal Rows As List(Of String()))
+        Dim NumColum As Integer = Widths.Length
+        Selection.EndOf(wdStory, wdMove)
+        Selection.Collapse(Direction:=0)
+        Selection.TypeParagraph()
+        rng = ThisDocument.Content
+        rng.Collapse(0)
+        tbl = Selection.Tables.Add(rng, 1, NumColum)
+        tbl.Rows(1).HeadingFormat = True
+        tbl.Rows.AllowBreakAcrossPages = False
+        With tbl.Borders
+            .Enable = 1
+            .InsideLineStyle = 1
+            .OutsideLineStyle = 7
+        End With
+        Dim CPROG As Single = (ThisDocument.PageSetup.PageWidth - ThisDocument.PageSetup.LeftMargin - ThisDocument.PageSetup.RightMargin) / 100
+        For k As Integer = 1 To NumColum
+            tbl.Columns(k).Width = CPROG * Widths(k - 1)
+        Next
+        tbl.Cell(1, 1).Range.Text = Title
+        For r As Integer = 0 To Rows.Count - 1
+            tbl.Rows.Add()
+            For k As Integer = 1 To Math.Min(Rows(r).Length, NumColum)
+                tbl.Cell(r + 2, k).Range.Text = Rows(r)(k - 1)
+            Next
+        Next
+        ' The merges come last, as in WORD_PrtPrez: a row added after a merged one would take its shape.
+        For r As Integer = 0 To Rows.Count - 1
+            If Rows(r).Length < NumColum Then tbl.Cell(r + 2, Rows(r).Length).merge(tbl.Cell(r + 2, NumColum))
+        Next
+        tbl.Rows(1).Shading.BackgroundPatternColor = 12903679          ' RGB(255, 228, 196)
+        tbl.Cell(1, 1).merge(tbl.Cell(1, NumColum))
+        tbl.Cell(1, 1).Range.ParagraphFormat.Alignment = 1
+        tbl.Cell(1, 1).Range.Font.Bold = True
+        Selection.EndOf(wdStory, wdMove)
+        Selection.Collapse(Direction:=0)
+    End Sub
+
 End Module

@@ -63,7 +63,7 @@ Partial Module vbvar
 
         Dim backgroundpic As Bitmap
         If LOGO_FILE_PATH.Contains("PELNEDOR.") Then
-            Dim ImageStream As IO.Stream = Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream(LOGO_FILE_PATH)
+            Dim ImageStream As IO.Stream = System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream(LOGO_FILE_PATH)
             If ImageStream Is Nothing Then
                 MsgBox("MISSING file for LOGO")
                 Exit Sub
@@ -100,11 +100,7 @@ Partial Module vbvar
     ''' </summary>
     Private Sub XLSX_SHOW_FILE()
 
-        Dim FileToShow As String = ProjArchiv
-        Dim myProcess As Process
-        myProcess = New Process()
-        myProcess.StartInfo = New ProcessStartInfo(FileToShow)
-        myProcess.Start()
+        UTILS_NO_DLL.OPEN_APPLICATION_TO_SHOW_FILE("xlsx")
 
     End Sub
 
@@ -690,5 +686,13 @@ PRN_ACC:
     End Sub
 
 #End Region
+
+    ''' <summary>
+    ''' Gives the cells FromCol to ToCol of the current row the header style (bold, centred, wrapped,
+    ''' bordered, light cyan).
+    ''' </summary>
+    Private Sub XLSX_MakeHeaderStyle(ByVal FromCol As Integer, ByVal ToCol As Integer)
+        XLSX_Document.SetCellStyle(XlsRow, FromCol, XlsRow, ToCol, XLSX_HEADER_STYLE)
+    End Sub
 
 End Module

@@ -449,8 +449,8 @@ STAMPO_PUNTI: If OutType = OUT_TYPE.PDF2 Then PDF2_Commit_TextBox()
             If InOff.StampoCondiz = 0 Then GoTo NO_ACCESSORIES
         Else
             trov = 0
-            n = NumAcc
-            ' For these families the selection scan runs to 1000 codes instead of NumAcc.
+            n = GET_Num_Acc()
+            ' For these families the selection scan runs to 1000 codes instead of GET_Num_Acc().
             If IS_SKJECM() Or IS_CFR() Or IS_CFF_ECM() Then n = 1000
 
             For CodAcc = 1 To n
@@ -638,6 +638,16 @@ NO_ACCESSORIES:
         ValToPrint = SetDecimals(ValToPrint)
 
     End Sub
+
+    ''' <summary>A list price in the offer currency: the price times the exchange rate Cambio.</summary>
+    Private Function Set_CHANGE(ByVal Price As Single) As Single
+        Return Price * Cambio
+    End Function
+
+    ''' <summary>A price rounded to the decimals of the offer currency: none for lire (a Valuta with "LIT"), else two.</summary>
+    Private Function SetDecimals(ByVal Price As Single) As Single
+        Return CSng(Math.Round(Price, If(InStr(UCase(Valuta), "LIT") > 0, 0, 2), MidpointRounding.AwayFromZero))
+    End Function
 
 
 

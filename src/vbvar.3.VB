@@ -679,4 +679,94 @@ Partial Module vbvar
 
 	End Sub
 
+    ''' <summary>
+    ''' The technical data of the position as rows of cells for the PDF and DOCX tables, read from
+    ''' text group 34 in the order the rich-text branch of PrintDatiTec reads it: the speed row, the
+    ''' control voltage (CRS ECM), air flow, motor power, motor current (MELREMEX), the sound levels,
+    ''' the dimensions and the connections (OEM). A row of a label and one text, where there are
+    ''' several speed columns, is a text across all of them. Title gets the table's title and Note
+    ''' the note under it.
+    ''' </summary>
+    Private Function DatiTec_Rows(ByRef Title As String, ByRef Note As String) As List(Of String())
+        Dim rows As New List(Of String())
+        Dim speeds As New List(Of Integer)
+        FrameParm(34)
+        Title = FramLin().Replace("!", "").Replace("\", "")
+        Dim DESCR_FLAT As String = FramLin()
+        DESCR_FLAT = Left(DESCR_FLAT, Len(DESCR_FLAT) - 1)
+        Dim speedLine As String = FramLin()
+        Dim LINEA_SPEEDS As String = FramLin()
+        Dim row As New List(Of String) From {Trim(DESCR_FLAT)}
+        Dim speedTable As Boolean = False
+        If (Selected_Speed_Range = InpPosSpeed_1_TO_10V Or Selected_Speed_Range = InpPosSpeed_ALL Or Selected_Speed_Range = InpPosSpeed_5Standard) And Not SCELTA() Then
+            For sp As Integer = FIRST_POS_OF_SPEEDS_SAVED To LAST_POS_OF_SPEEDS_SAVED
+                speeds.Add(sp)
+                row.Add(H_SPEED_NAME(sp))
+            Next
+            speedTable = True
+        ElseIf (Selected_Speed_Range = InpPosSpeed_3Standard And Not SCELTA()) Or inp(ActualPos).ResaMax = -3 Then
+            ' As PRINT_TABLE_ROW reads the speed line: its last words are the speed names.
+            Compress(speedLine)
+            Dim words() As String = Split(Trim(speedLine), " ")
+            Dim firstName As Integer = Math.Max(1, words.Length - NUM_OF_SPEEDS_FILLED)
+            row(0) = String.Join(" ", words.Take(firstName))
+            For sp As Integer = FIRST_POS_OF_SPEEDS_SAVED To LAST_POS_OF_SPEEDS_SAVED
+                speeds.Add(sp)
+                row.Add(words(Math.Min(UBound(words), firstName + sp - FIRST_POS_OF_SPEEDS_SAVED)))
+            Next
+        Else
+            speeds.Add(FIRST_POS_OF_SPEEDS_SAVED)
+            row.Add(Speed_Range_Names_in_input_2(True))
+        End If
+        rows.Add(row.ToArray())
+        Dim valueRow = Function(label As String, value As Func(Of Integer, Single), fmt As String) As String()
+                           Dim r As New List(Of String) From {Trim(label)}
+                           For Each sp As Integer In speeds
+                               r.Add(Format(value(sp), fmt))
+                           Next
+                           Return r.ToArray()
+                       End Function
+        If IS_CRS_ECM() And speedTable Then rows.Add(valueRow(LINEA_SPEEDS, Function(sp) CSng(DecP(H_SPEED_NAME(sp))), "0.0"))
+        rows.Add(valueRow(FramLin(), Function(sp)
+                                         SpeedIdx = CShort(sp)
+                                         GiveAirFlow()
+                                         Return ValToPrint
+                                     End Function, "0"))
+        Dim motor = Function(sp As Integer) If(NumOfSpeeds_Full = 1, MotorW_1speed, H_MotorW(sp))
+        rows.Add(valueRow(FramLin(), motor, "0"))
+        f1 = FramLin()
+        If IsUser("MELREMEX") And (IS_CRSO() Or IS_CRS_ECM() Or IS_CRSL() Or IS_CRSL_ECM() Or IS_MTL() Or IS_MTL_ECM()) Then
+            rows.Add(valueRow(f1, Function(sp) motor(sp) / 230 / If(IS_CRSO() Or IS_MTL() Or IS_CRSL(), 0.96F, 0.54F), "0.00"))
+        End If
+        DEFINE_DBA_OUT()
+        Dim dbaLines(,) As Integer = {{2, 1}, {2, 3}, {2, 2}, {1, 1}, {1, 3}, {1, 2}}
+        For k As Integer = 0 To 5
+            Dim wp As Integer = dbaLines(k, 0), io As Integer = dbaLines(k, 1)
+            If (io = 1 And DBA_LINE_RQRD) Or (io <> 1 And DBA_InOut_LINES_RQRD) Then
+                rows.Add(valueRow(DBA_TEXT(wp, io), Function(sp) DBA_VALS(wp, io, sp), "0.0"))
+            End If
+        Next
+        Dim ImballoTipo As String = "", ImballoCode As String = ""
+        Give_Dimensions(ImballoCode, f1, ImballoTipo)
+        If f1 <> "" Then rows.Add({Trim(ImballoCode & " " & ImballoTipo), f1})
+        If IsUser("OEM") Then
+            Dim d1 As String = "", c1 As String = "", d2 As String = "", c2 As String = ""
+            Give_Connections(d1, c1, d2, c2)
+            rows.Add({d1, c1})
+            If NumOfCoils = 2 Then rows.Add({d2, c2})
+        End If
+        Note = FramLin()
+        If Len(Trim(Note)) <= 10 Then Note = ""
+        Return rows
+    End Function
+
+    ''' <summary>The air flow (m3/h) at the speed SpeedIdx into ValToPrint; with one speed, that speed's.</summary>
+    Private Sub GiveAirFlow()
+        If NumOfSpeeds_Full = 1 Then
+            ValToPrint = AirFlowM3h_1speed
+        Else
+            ValToPrint = H_AirFlowM3h(SpeedIdx)
+        End If
+    End Sub
+
 End Module

@@ -592,12 +592,12 @@ Partial Module vbvar
             ' ProjArchiv is rebuilt from the start on each pass, so the numeric suffixes don't
             ' pile up. With CK = 3 the name is Temp\ + PROG_USER + "_FC__3.docx", with a double
             ' underscore.
-            For CK As Int16 = 0 To 9 : ProjArchiv = My.Computer.FileSystem.SpecialDirectories.Temp + ("\") + PROG_USER + "_FC_"
+            For CK As Int16 = 0 To 9 : ProjArchiv = My.Computer.FileSystem.SpecialDirectories.Temp + IO.Path.DirectorySeparatorChar + PROG_USER + "_FC_"
                 If IsUser("GARRINIX") Then
-                    ProjArchiv = My.Computer.FileSystem.SpecialDirectories.Temp + ("\") + "OBREVEL_FC_"
+                    ProjArchiv = My.Computer.FileSystem.SpecialDirectories.Temp + IO.Path.DirectorySeparatorChar + "OBREVEL_FC_"
                 Else
                     If IsUser("JALRAREL") And PROG_USER2 = "DRAVIRIA" Then
-                        ProjArchiv = My.Computer.FileSystem.SpecialDirectories.Temp + ("\") + PROG_USER2 + "_FC_"
+                        ProjArchiv = My.Computer.FileSystem.SpecialDirectories.Temp + IO.Path.DirectorySeparatorChar + PROG_USER2 + "_FC_"
                     End If
                 End If
                 ProjArchiv = ProjArchiv + "_" + CStr(CK) + ".docx"

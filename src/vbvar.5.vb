@@ -69,7 +69,7 @@ Partial Module vbvar
         DOCX_TypeText(write_phrase)
         '.................................
 
-        DOCX_Current_Table.Rows(0).MergeCells(0, tabs_mm.Length)
+        DOCX_Current_Table.Rows(0).MergeCells(0, tabs_mm.Length - 1)
         DOCX_Current_Table.Rows(0).Cells(0).FillColor = System.Drawing.Color.Bisque
 
         ' Merging leaves the old cells' paragraphs in the row. All but the first are removed,
@@ -513,6 +513,98 @@ Stampa_Accessori:
         DOCX_Current_Paragraph.InsertPageBreakAfterSelf()
         DOCX_Current_Paragraph = documentDocX.InsertParagraph("")
     End Sub
+
+    ''' <summary>
+    ''' Writes text to the document. In a section of tabbed text it is one row of the current table,
+    ''' split into its cells at the tabs and aligned as DOCX_TABS_ALIGN says (-1 left, 1 right, 0
+    ''' centred); the row is added when the table has no row DOCX_TABLE_ROW yet. Otherwise the text
+    ''' goes on in the current paragraph.
+    ''' </summary>
+    Private Sub DOCX_TypeText(ByVal txt As String)
+        If DOCX_SECTION_TYPE = DOCX_SECTION.Simple_Text_With_Tabs AndAlso DOCX_Current_Table IsNot Nothing Then
+            If DOCX_TABLE_ROW >= DOCX_Current_Table.Rows.Count Then DOCX_Current_Table.InsertRow()
+            Dim cellTexts() As String = Split(txt, vbTab)
+            Dim cells As List(Of Novacode.Cell) = DOCX_Current_Table.Rows(DOCX_TABLE_ROW).Cells
+            For c As Integer = 0 To Math.Min(UBound(cellTexts), cells.Count - 1)
+                Dim p As Novacode.Paragraph = cells(c).Paragraphs.First
+                p.InsertText(Trim(cellTexts(c)), False, DOCX_Current_Formatting)
+                If c <= UBound(DOCX_TABS_ALIGN) Then
+                    p.Alignment = If(DOCX_TABS_ALIGN(c) = -1, Novacode.Alignment.left, If(DOCX_TABS_ALIGN(c) = 1, Novacode.Alignment.right, Novacode.Alignment.center))
+                End If
+            Next
+            DOCX_TABLE_ROW += 1
+        Else
+            DOCX_Current_Paragraph.InsertText(txt, False, DOCX_Current_Formatting)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Ends the current table: the text that follows goes into a new paragraph after it, as plain
+    ''' text.
+    ''' </summary>
+    Private Sub DOCX_REFINE_TABLE()
+        DOCX_Current_Paragraph = DOCX_Current_Table.InsertParagraphAfterSelf(" ")
+        DOCX_SECTION_TYPE = DOCX_SECTION.Simple_Text
+        DOCX_Current_Table = Nothing
+    End Sub
+
+    ''' <summary>
+    ''' The technical data of the position (DatiTec_Rows) as a table, as PrtOpDat3Speed writes its
+    ''' DOCX table: the title merged across the row, one column per speed, the dimensions and
+    ''' connections merged across the speed columns, and the note after the table.
+    ''' </summary>
+    Private Sub DOCX_PrintDatiTec()
+        Dim title As String = "", note As String = ""
+        Dim rows As List(Of String()) = DatiTec_Rows(title, note)
+        Dim n As Integer = rows(0).Length - 1
+        Dim Tabs_Orientation(n) As Integer
+        Tabs_Orientation(0) = -1
+        DOCX_TABS_ALIGN = Tabs_Orientation
+        DOCX_SECTION_TYPE = DOCX_SECTION.Simple_Text_With_Tabs
+        DOCX_Current_Table = DOCX_Current_Paragraph.InsertTableAfterSelf(1, n + 1)
+        DOCX_Current_Table.Design = Novacode.TableDesign.TableGrid
+        DOCX_Current_Table.Alignment = Novacode.Alignment.center
+        DOCX_TABLE_ROW = 0
+        DOCX_TypeText(title)
+        For Each r As String() In rows
+            DOCX_TypeText(String.Join(vbTab, r))
+            If r.Length = 2 And n > 1 Then DOCX_MergeRow(DOCX_TABLE_ROW - 1, 1, n)
+        Next
+        DOCX_MergeRow(0, 0, n)
+        DOCX_Current_Table.Rows(0).Cells(0).FillColor = System.Drawing.Color.Bisque
+        DOCX_Current_Table.Rows(0).Cells(0).Paragraphs.First.Alignment = Novacode.Alignment.center
+        DOCX_Current_Table.AutoFit = Novacode.AutoFit.Contents
+        DOCX_REFINE_TABLE()
+        If note <> "" Then DOCX_TypeText(Trim(note))
+    End Sub
+
+    ''' <summary>
+    ''' Merges the cells First to Last of row Row of the current table, keeping only the first
+    ''' cell's paragraph, as the price table's title row is merged.
+    ''' </summary>
+    Private Sub DOCX_MergeRow(ByVal Row As Integer, ByVal First As Integer, ByVal Last As Integer)
+        DOCX_Current_Table.Rows(Row).MergeCells(First, Last)
+        For k As Integer = DOCX_Current_Table.Rows(Row).Cells(First).Paragraphs.Count - 1 To 1 Step -1
+            DOCX_Current_Table.Rows(Row).Cells(First).Paragraphs(k).Remove(False)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Finishes the DOCX offer as WORD_END_DOC finishes the Word one, with the drawing of the last
+    ''' unit (not for MELREMEX) and the headers and footers; then saves it to ProjArchiv, named by
+    ''' DOCX_START, and shows it.
+    ''' </summary>
+    Private Sub DOCX_END_DOC()
+        If Not IsUser("MELREMEX") Then
+            DOCX_Add_Picture()
+        End If
+        DOCX_HeaderFooter()
+        documentDocX.Save()
+        UTILS_NO_DLL.OPEN_APPLICATION_TO_SHOW_FILE("docx")
+    End Sub
+
+    ''' <summary>The embedded drawing of the unit of the position being printed.</summary>
+    Private DRAWING_FNM As String
 
     Private Sub DOCX_SetFontName()
     End Sub

@@ -7,6 +7,223 @@ Partial Module vbvar
 
    Private WithEvents PDF2_Table As PdfFileWriter.PdfTable
 
+    ''' <summary>The height of the next line on the PDF page, in inches from the bottom edge.</summary>
+    Private Property PDF_Y As Single
+        Get
+            Return x_PDF_Y
+        End Get
+        Set(value As Single)
+            x_PDF_Y = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Ends the page: its foot note, then a new page with the page header, under which the text
+    ''' goes on.
+    ''' </summary>
+    Private Sub PDF2_PAGE_BREAK()
+        PDF2_PRINT_FOOT_NOTE()
+        Page = New PdfPage(Document)
+        PDF_Page_Num += 1S
+        Contents = New PdfContents(Page)
+        PDF2_PAGE_HEADER()
+    End Sub
+
+    ''' <summary>
+    ''' Draws the text box built so far under the text already on the page, down to 1 inch above
+    ''' the bottom edge; the lines left go on in the right-hand column (two-column text) or at the
+    ''' top of a new page. The box is then cleared, so the next text starts a new one.
+    ''' </summary>
+    Private Sub PDF2_Commit_TextBox()
+        If IsNothing(box2) Then Exit Sub
+        Dim columnWidth As Double = (PDF2_PageWidth - 1.2 - PDF2_CentralGap) * 0.5
+        Dim lineNo As Integer = 0
+        Dim column As Integer = 0
+        Dim top As Double = PDF_Y
+        Dim lowest As Double = PDF_Y
+        Do While lineNo < box2.LineCount
+            Dim y As Double = top
+            lineNo = Contents.DrawText(LeftPrintPos + column * (columnWidth + PDF2_CentralGap), y, 1, lineNo, box2)
+            lowest = Math.Min(lowest, y)
+            If lineNo >= box2.LineCount Then Exit Do
+            If PDF2_2COLUMNS_TEXT And column = 0 Then
+                column = 1
+            Else
+                PDF2_PAGE_BREAK()
+                column = 0
+                top = PDF_Y
+                lowest = PDF_Y
+            End If
+        Loop
+        PDF_Y = CSng(lowest)
+        box2 = Nothing
+    End Sub
+
+    ''' <summary>
+    ''' The price table of the position, as DOCX_PrtPrez writes it: the title across the columns,
+    ''' the column headings from three template lines, the unit row, one row per selected accessory
+    ''' and the totals, in the columns the gross and net flags keep (all six, gross only 1-4, net
+    ''' only 1, 3 and 6).
+    ''' </summary>
+    Private Sub PDF2_PrtPrez()
+        Dim keep As New List(Of Integer)
+        For c As Integer = 1 To 6
+            If (InOff.StampoPrezNet And InOff.StampoPrezGross) <> 0 Then
+                keep.Add(c)
+            ElseIf InOff.StampoPrezGross <> 0 Then
+                If c <= 4 Then keep.Add(c)
+            ElseIf InOff.StampoPrezNet <> 0 Then
+                If c <> 2 And c <> 4 And c <> 5 Then keep.Add(c)
+            Else
+                keep.Add(c)
+            End If
+        Next
+        Dim allWidths() As Single = {50, 10, 6, 12, 10, 12}
+        PDF2_SET_TABLE_COLUMNS(keep.Select(Function(c) allWidths(c - 1)).ToArray(), keep.Select(Function(c) If(c = 1, -1, 1)).ToArray())
+        ' Sends the cells of columns 1 to 6 that are kept as one table row.
+        Dim drawRow = Sub(cells() As String)
+                          For k As Integer = 0 To keep.Count - 1
+                              PDF2_Table.Cell(k).Value = cells(keep(k) - 1)
+                          Next
+                          PDF2_Table_Draw_Row()
+                      End Sub
+        Const S2 As String = "0.00"
+
+        Wtabelle2.FrameParm(33)
+        F = Wtabelle2.FramLin() + " " + Valuta
+        Dim Line1 As String = Wtabelle2.FramLin() + " " + Valuta
+        If InOff.StampoPrezNet <> 0 Then F = Line1
+        F = F.Replace("\", "").Replace("!", "")
+
+        PDF2_SECTION_TYPE = PDF2_SECTION.Table_Box_AddText
+        TableAreaRight = PDF2_PageWidth - 0.6
+        PDF2_Create_TABLE()
+        PDF2_Table.Header(0).Value = F
+        PDF2_start_col = 0
+        PDF2_end_col = keep.Count - 1
+        PDF2_MERGE_text = F
+
+        ' The headings: a field ending in "-" runs on into the next line's field.
+        Dim headings(5) As String
+        For Rig As Integer = 1 To 3
+            F = Wtabelle2.FramLin()
+            If Rig = 3 Then F = REPLACE_CARRENCY_SYMBOLS(F)
+            Dim Split_F() As String = Split(F, "@")
+            For c As Integer = 2 To 6
+                Dim txt As String = Trim(Split_F(c - 1))
+                If txt.EndsWith("-") Then
+                    headings(c - 1) &= txt.Substring(0, txt.Length - 1)
+                ElseIf txt <> "" Then
+                    headings(c - 1) &= txt & If(Rig < 3, vbCr, "")
+                End If
+            Next
+        Next
+        PDF2_FONT = ArialBold
+        drawRow(headings.Select(Function(h) Trim(h & "").TrimEnd(CChar(vbCr))).ToArray())
+        PDF2_FONT = ArialNormal
+
+        Dim S, Pcs, Tot, TotNet As Single
+        If AccesoriesSelection Then
+            PREZ_TOT_LIST = 0
+            PREZ_TOT_NET = 0
+        Else
+            F = MODEL_NAME_TO_PREZ()
+            GiveModelPrice()
+            If IsUser("JALRAREL MELREMEX") = False Then F = F & " (" & CodiceMagaz & ")"
+            S = ValToPrint
+            Pcs = NumUnit
+            Tot = S * Pcs
+            TotNet = SetDecimals(Tot * Sconto)
+            PREZ_TOT_LIST = Tot
+            PREZ_TOT_NET = TotNet
+            drawRow({F, Format(S, S2), Format(Pcs, "0"), Format(Tot, S2), Format(100 - (Sconto * 100), S2), Format(TotNet, S2)})
+        End If
+
+        Dim imax As Short = GET_Num_Acc()
+        For CodAcc = 1 To imax
+            Dim Accepted As Boolean = IsAccSelected(CodAcc)
+            If IS_NEW_ACC() Then
+                AcsryRecNum = CodAcc + 2
+            ElseIf IsUser("GARRINIX") Then
+                AcsryRecNum = AcsoryRecno(CodAcc)
+                Accepted = True
+            Else
+                AcsryRecNum = CodAcc
+            End If
+            If Accepted Then
+                ValToPrint = AcsrPrice(CodAcc)
+                If IS_MTL() = False AndAlso (IS_CCN() Or IS_CCN_ECM()) = False Then ValToPrint = ValToPrint * FattPrezzo
+                ValToPrint = Set_CHANGE(ValToPrint)
+                ValToPrint = SetDecimals(ValToPrint)
+                GetFileAcsry()
+                F = accNam(2)
+                S = ValToPrint
+                Pcs = Give_Acc_Pieces(CodAcc)
+                Tot = S * Pcs
+                TotNet = SetDecimals(Tot * Sconto)
+                PREZ_TOT_LIST += Tot
+                PREZ_TOT_NET += TotNet
+                drawRow({F, Format(S, S2), Format(Pcs, "0"), Format(Tot, S2), Format(100 - (Sconto * 100), S2), Format(TotNet, S2)})
+            End If
+        Next
+
+        F = Wtabelle2.FramLin()
+        PDF2_FONT = ArialBold
+        drawRow({F, "", "", Format(PREZ_TOT_LIST, S2), "", Format(PREZ_TOT_NET, S2)})
+        PDF2_FONT = ArialNormal
+
+        Table_Closed = True
+        PDF2_Table.Close()
+        PDF2_Table = Nothing
+    End Sub
+
+    ''' <summary>
+    ''' The technical data of the position (DatiTec_Rows) as a table: the title across the columns,
+    ''' one column per speed, the selected one in bold when all speeds are shown, the dimensions and
+    ''' connections across the speed columns and the note under the table.
+    ''' </summary>
+    Private Sub PDF2_PrintDatiTec()
+        Dim title As String = "", note As String = ""
+        Dim rows As List(Of String()) = DatiTec_Rows(title, note)
+        Dim n As Integer = rows(0).Length - 1
+        Dim widths(n) As Single
+        Dim aligns(n) As Integer
+        widths(0) = 40
+        aligns(0) = -1
+        For k As Integer = 1 To n
+            widths(k) = 10
+        Next
+        PDF2_SET_TABLE_COLUMNS(widths, aligns)
+        TableAreaRight = PDF2_PageWidth - If(n <= 3, 2, 0.6)
+        PDF2_SECTION_TYPE = PDF2_SECTION.Table_Box_AddText
+        PDF2_TABLE_CENTER_PAGE_WIDTH = True
+        PDF2_Create_TABLE()
+        If Selected_Speed_Range = InpPosSpeed_ALL And Not SCELTA() Then COLUMN_SELECTED = SELECTED_COLUMN - FIRST_POS_OF_SPEEDS_SAVED + 1
+        PDF2_TABLE_BOTTOM_NOTE = Trim(note)
+        PDF2_Table.Header(0).Value = title
+        PDF2_start_col = 0
+        PDF2_end_col = n
+        PDF2_MERGE_text = title
+        Dim textRows As Integer = 0
+        For Each r As String() In rows
+            ' A label with one text: the text goes across the speed columns, merged when the
+            ' page ends.
+            If r.Length = 2 And n > 1 Then
+                textRows += 1
+                If textRows = 1 Then DIMENSIONS_row = PDF2_Table.RowNumber + 1 : PDF2_DIMENSION_text = r(1)
+                If textRows = 2 Then CONNECTION_row = PDF2_Table.RowNumber + 1 : PDF2_CONNECTION_text = r(1)
+                If textRows = 3 Then CONNECTION2_row = PDF2_Table.RowNumber + 1 : PDF2_CONNECTION2_text = r(1)
+            End If
+            For c As Integer = 0 To Math.Min(n, UBound(r))
+                PDF2_Table.Cell(c).Value = r(c)
+            Next
+            PDF2_Table_Draw_Row()
+        Next
+        Table_Closed = True
+        PDF2_Table.Close()
+        PDF2_Table = Nothing
+    End Sub
+
     Private Sub PDF2_Create_TABLE()
     Dim cl As Short, Cols As Integer
     Cols = PDF_X_TABS.GetUpperBound(0)
@@ -141,7 +358,7 @@ Partial Module vbvar
 
   Private Sub PDF2_TypeText(ByVal txt As String)
     Try
-      If PDF2_SECTION_TYPE = PDF2_SECTION.Simple_Text_No_Tabs Then
+      If PDF2_SECTION_TYPE = PDF2_SECTION.Simple_Text Then
         Contents.DrawText(PDF2_FONT, PDF2_FONT_SIZE, PDF_X, PDF_Y, TextJustify.Left, PDF2_DrawStyle, Black, txt)
         ' The added space keeps consecutive calls one space apart.
         PDF_X = PDF_X + PDF2_FONT.TextWidth(PDF2_FONT_SIZE, txt + " ")
@@ -264,9 +481,10 @@ Partial Module vbvar
 
   Private Sub PDF2_PAGE_HEADER()
     Dim ContTextDataPos As Short
-    ' TextsActualPos is put back on exit, so whatever FrameParm and FramLin do to it, the caller's
-    ' position in the text data is unchanged.
+    ' TextsActualPos and the end of its text group are put back on exit, so whatever FrameParm and
+    ' FramLin do to them, the caller's position in the text data is unchanged.
     ContTextDataPos = PUBLIC_DEFS.TextsActualPos
+    Dim ContTextGroupEnd As Integer = Wtabelle2.StartOfNextTextGrup
     FrameParm(39)
     F = FramLin()
     F = F & " " & PUBLIC_DEFS.InOff.NumOff + "  "
@@ -289,6 +507,7 @@ Partial Module vbvar
     ' The drop of 0.05 plus 1.5 line spacings must match PDF_Y_UNDER_HEADER in PDF2_EXPORT_OFFER.
     PDF_Y = PDF_Y - PDF2_FONT.LineSpacing(PDF2_FONT_SIZE) * 1.5
     PUBLIC_DEFS.TextsActualPos = ContTextDataPos
+    Wtabelle2.StartOfNextTextGrup = ContTextGroupEnd
   End Sub
 
   Private Function PDF2_LOGO_PATH() As String
@@ -395,35 +614,9 @@ Partial Module vbvar
       Document.CreateFile()
 
       If PDFVIEW = PDF_VIEW.SAVE_AND_VIEW Then
-        Dim proc As New System.Diagnostics.Process()
-        proc.StartInfo = New System.Diagnostics.ProcessStartInfo(PUBLIC_DEFS.ProjArchiv)
-        proc.Start()
+        UTILS_NO_DLL.OPEN_APPLICATION_TO_SHOW_FILE("pdf")
       ElseIf PDFVIEW = PDF_VIEW.PRINT Then
-        Dim Info As new System.Diagnostics.ProcessStartInfo()
-        Info.UseShellExecute = true
-        Info.Verb  = "print"
-        Info.WindowStyle = System.Diagnostics.ProcessWindowStyle.Hidden
-        Info.FileName = PUBLIC_DEFS.ProjArchiv
-        Info.CreateNoWindow = true
-        
-        Dim ObjProc As New System.Diagnostics.Process()
-        ObjProc.StartInfo = Info
-        ObjProc.Start()
-        Dim i As Short
-
-        ' Waits at most 20 seconds, one second per check. A print process still running after that
-        ' is killed.
-        For i = 1 To 20 '20 seconds wait
-          If ObjProc.WaitForExit(1000) = True Then 'Exit if print complete
-            Exit For
-          ElseIf ObjProc.HasExited = True Then
-            Exit For
-          End If
-        Next i
-
-        If ObjProc.HasExited = False Then
-          ObjProc.Kill()
-        End If
+        UTILS_NO_DLL.PRINT_FILE(PUBLIC_DEFS.ProjArchiv)
       End If
     Catch ex As Exception
       DoMsgBox(ex.ToString, 30000)
@@ -636,8 +829,8 @@ Partial Module vbvar
   Private Sub PDF2_ACapo()
     If PDF2_SECTION_TYPE = PDF2_SECTION.Box_AddText Then
       If IsNothing(box2) Then PDF2_CREATE_TEXTBOX()
-      ' In box mode a line break is appended to the text box instead of moving PDF_Y.
-      box2.AddText(PDF2_FONT, PDF2_FONT_SIZE, PDF2_DrawStyle, " " + vbLf)
+      ' In box mode a line break, never underlined, is appended to the text box instead of moving PDF_Y.
+      box2.AddText(PDF2_FONT, PDF2_FONT_SIZE, PdfFileWriter.DrawStyle.Normal, " " + vbLf)
     Else
       PDF_Y = PDF_Y - PDF2_FONT.LineSpacing(PDF2_FONT_SIZE)
       PDF_X = LeftPrintPos

@@ -14,7 +14,7 @@ Partial Module vbvar
     ''' <summary>
     ''' It setups Fan Pelnedor data for one position
     ''' </summary>
-    Private Sub SetDataOfOnePos()
+    Friend Sub SetDataOfOnePos()
         'INPUT steps to prepare the measure of the unit to use in the spec
         SelectedUnit = inp(ActualPos).SelectedUnit
         NumOfCoils = inp(ActualPos).NumOfCoils
@@ -210,7 +210,7 @@ Partial Module vbvar
             PDF_Y -= 0.05
             Contents.DrawLine(0.6, PDF_Y, PDF2_PageWidth - 0.6, PDF_Y, 0.005)
         End If
-        Application.DoEvents()
+        System.Windows.Forms.Application.DoEvents()
     End Sub
 
     Private Sub TypeText(txt As String)
@@ -223,7 +223,7 @@ Partial Module vbvar
         Else
             Selection.TypeText(txt)
         End If
-        Application.DoEvents()
+        System.Windows.Forms.Application.DoEvents()
     End Sub
 
     Private Sub ACapo()
@@ -241,7 +241,7 @@ Partial Module vbvar
             Else
                 Selection.TypeParagraph
             End If
-            Application.DoEvents() 'ANY WHILE PRINTING on RTF SCREEN ABILITATE BUTTON 'ANNULLA'
+            System.Windows.Forms.Application.DoEvents() 'ANY WHILE PRINTING on RTF SCREEN ABILITATE BUTTON 'ANNULLA'
         Catch ex As Exception
             MsgBox(ex.ToString)
         End Try
@@ -557,5 +557,21 @@ Partial Module vbvar
 
 
 #End Region
+
+    ''' <summary>
+    ''' Sets the tab stops of the Word paragraph being typed, from pairs of a position, in percent of the
+    ''' text width, and an alignment "l", "c" or "r": (20, "l", 95, "r") puts a left stop at 20% and a
+    ''' right one at 95%.
+    ''' </summary>
+    Private Sub SetTabStops_WORD(ParamArray TABS() As Object)
+        Dim Width As Single = ThisDocument.PageSetup.PageWidth - ThisDocument.PageSetup.LeftMargin - ThisDocument.PageSetup.RightMargin
+        Selection.ParagraphFormat.TabStops.ClearAll()
+        For k As Integer = 0 To UBound(TABS) - 1 Step 2
+            Dim Align As Integer = 0                        ' wdAlignTabLeft
+            If LCase(TABS(k + 1)) = "c" Then Align = 1      ' wdAlignTabCenter
+            If LCase(TABS(k + 1)) = "r" Then Align = 2      ' wdAlignTabRight
+            Selection.ParagraphFormat.TabStops.Add(Position:=CSng(Width * TABS(k) / 100), Alignment:=Align)
+        Next
+    End Sub
 
 End Module

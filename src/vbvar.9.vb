@@ -500,4 +500,34 @@ Partial Module vbvar
         End If
 
     End Sub
+    ''' <summary>
+    ''' Creates Word when App holds none yet. WordUnavailableMsg says why the offer cannot go to Word,
+    ''' and is empty when it can: Word must start and be 2002 (10) or later, the first with the table
+    ''' styles WORD_PrtPrez adds.
+    ''' </summary>
+    Private Sub Word_VerifyVersion(ByRef App As Object)
+        WordUnavailableMsg = ""
+        Try
+            If App Is Nothing Then App = CreateObject("Word.Application")
+            If Val(App.Version) < 10 Then WordUnavailableMsg = "MS Word " & App.Version & " is too old for the offer: Word 2002 or later is needed."
+        Catch ex As Exception
+            App = Nothing
+            WordUnavailableMsg = "MS Word is not available, so the offer cannot be written to Word." & vbCr & ex.Message
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Opens a new document on Word's default template, hidden while the offer is written into it, and
+    ''' points ThisDocument and Selection at it. The table style of WORD_PrtPrez belongs to a document,
+    ''' so it is made anew in each one. Pairs with MessageFilter.Revoke in WORD_END_DOC.
+    ''' </summary>
+    Private Sub WORD_START_DOC()
+        MessageFilter.Register()
+        Application.Visible = False
+        Application.ScreenUpdating = False
+        ThisDocument = Application.Documents.Add
+        Selection = Application.Selection
+        MyTableStyleName = ""
+    End Sub
+
 End Module

@@ -139,6 +139,22 @@ Partial Module vbvar
     Dim SaveActualPos As Short
     Dim IsCommonDescr As Short
 
+    ' The layout of the text being sent: a set Paragraf starts a new paragraph, Indent is the left
+    ' indent (200 a step), LinLen the line length in characters, TopMarg1 the empty lines above the
+    ' header, NLM the lines of a page (66 less BottomMarg) and PG the page number.
+    Dim Paragraf As Integer
+    Dim Indent As Integer
+    Dim LinLen As Integer
+    Dim TopMarg1 As Integer = 1
+    Dim BottomMarg As Short = 6
+    Dim NLM As Short
+    Dim PG As Short
+    ' The coil rows of the selected speed, and the air inlet data given (-1) as relative humidity
+    ' or as wet bulb temperature.
+    Dim NR As Single
+    Dim IsAirRh As Short
+    Dim IsAirTh As Short
+
     Private Const IndentStart As Short = 0
     Private Const IndentDelta As Short = 200
 
@@ -409,7 +425,7 @@ Partial Module vbvar
         ElseIf Utils.IsUser("JALRAREL") Then
             descr = accNam_JALRAREL(CodeAlso)
         ElseIf IS_NEW_ACC() Then
-            descr = accNam_NEW(CodAcc)
+            descr = accNam_NEW(CodeAlso)
         Else
             descr = Trim(PUBLIC_DEFS.AccLin.DESCR)
             Dim code As String
@@ -448,6 +464,20 @@ Partial Module vbvar
             End If
         End If
         Return descr
+    End Function
+
+    ''' <summary>
+    ''' The number of accessory slots of the current position, the bound of the CodAcc loops: the
+    ''' grid items for GARRINIX, the largest accessory number of the loaded sheet for MELREMEX and
+    ''' JALRAREL, the rows of the loaded sheet for the new accessories, else the catalogue records.
+    ''' </summary>
+    Private Function GET_Num_Acc() As Short
+        If Utils.IsUser("GARRINIX") Then Return AccessoriesCalcs.AccGridNumOfItems
+        If Utils.IsUser("MELREMEX JALRAREL") Then
+            Return CShort(Accessory_Strings_From_Sheet.Select(Function(row) CInt(row(A_MELREMEX.Table_Col_ACC_NUM))).DefaultIfEmpty(0).Max())
+        End If
+        If IS_NEW_ACC() Then Return CShort(Accessory_Strings_From_Sheet.Length)
+        Return AcsryNumOfRec
     End Function
 
     ''' <summary>
@@ -624,7 +654,7 @@ Partial Module vbvar
         ' Lets the form repaint before the long build starts.
         System.Windows.Forms.Application.DoEvents()
 
-        If OutType = OUT_TYPE.RICHTEXT Then
+        If OutType = OUT_TYPE.rtf_BOX Then
             TextBox = OfferShow.Rich_Text
 
         ElseIf OutType = OUT_TYPE.PDF2 Then
@@ -683,7 +713,7 @@ Partial Module vbvar
 
         SendPrn()
 
-        If OutType = OUT_TYPE.RICHTEXT Then
+        If OutType = OUT_TYPE.rtf_BOX Then
         ElseIf OutType = OUT_TYPE.PDF2 Then
             PDF2_END_DOC()
         ElseIf OutType = OUT_TYPE.DOCX Then

@@ -92,7 +92,8 @@ Namespace Novacode
         Public Property MarginRight As Single = 72
         Public Property DifferentFirstPage As Boolean
         Public Property DifferentOddAndEvenPages As Boolean
-        Public ReadOnly Property Headers As Headers
+        ''' <summary>The headers; their first and odd header are Nothing until AddHeaders.</summary>
+        Public ReadOnly Property Headers As New Headers()
         Public ReadOnly Property Footers As Footers
 
         ''' <summary>A4 width in points, for the current orientation.</summary>
@@ -160,7 +161,7 @@ Namespace Novacode
                 End If
 
                 Dim sect As New W.SectionProperties()
-                If Headers IsNot Nothing Then
+                If Headers.odd IsNot Nothing Then
                     AddHeaderPart(main, sect, Headers.odd, W.HeaderFooterValues.Default)
                     If DifferentFirstPage Then AddHeaderPart(main, sect, Headers.first, W.HeaderFooterValues.First)
                 End If
@@ -287,6 +288,9 @@ Namespace Novacode
     End Class
 
     Public Class Headers
+        Friend Sub New()
+        End Sub
+
         Friend Sub New(doc As DocX)
             first = New Header(doc)
             odd = New Header(doc)

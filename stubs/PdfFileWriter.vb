@@ -400,6 +400,13 @@ Namespace PdfFileWriter
             Layout()
         End Sub
 
+        ' The number of lines the text is broken into.
+        Public ReadOnly Property LineCount As Integer
+            Get
+                Return Layout().Count
+            End Get
+        End Property
+
         Public ReadOnly Property BoxHeight As Double
             Get
                 Dim h = 0.0, ls = Layout()

@@ -1,0 +1,120 @@
+Imports Xunit
+Imports PELNEDOR
+Imports DocumentFormat.OpenXml.Packaging
+Imports DocumentFormat.OpenXml.Spreadsheet
+
+Public Class WordExcelTests
+
+    ''' <summary>
+    ''' Starts on the sample project (A1 an SK with 2 accessories, B2 a CRC, C3 a CRS ECM) in a folder
+    ''' holding the user's logo that the Word header reads (the program's own folder name holds
+    ''' "PELNEDOR.", which the header takes for a resource name), with the viewer (xdg-open) and the
+    ''' printer (lp) replaced by scripts that write their arguments to the returned file.
+    ''' </summary>
+    Private Shared Function LoadSampleAndRecordCalls() As String
+        MainProg.LoadProgramData(MainProg.DataFile("sample.prj"))
+        Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "wordexcel-tests-bin-" & Process.GetCurrentProcess().Id)
+        IO.Directory.CreateDirectory(dir)
+        IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "logo.bmp"), IO.Path.Combine(dir, "logo.bmp"), True)
+        ChDir(dir)
+        Dim record As String = IO.Path.Combine(dir, "calls")
+        IO.File.Delete(record)
+        For Each cmd As String In {"xdg-open", "lp"}
+            IO.File.WriteAllText(IO.Path.Combine(dir, cmd), "#!/bin/sh" & vbLf & "echo """ & cmd & " $@"" >> '" & record & "'" & vbLf)
+            Process.Start("chmod", "+x """ & IO.Path.Combine(dir, cmd) & """").WaitForExit()
+        Next
+        Dim path As String = Environment.GetEnvironmentVariable("PATH")
+        If Not path.StartsWith(dir & ":") Then Environment.SetEnvironmentVariable("PATH", dir & ":" & path)
+        Return record
+    End Function
+
+    ''' <summary>The one recorded call (waiting up to 5 s for it), as command and file.</summary>
+    Private Shared Function TheCall(ByVal Record As String) As String()
+        Dim until As Date = Now.AddSeconds(5)
+        Do Until IO.File.Exists(Record) OrElse Now > until
+            Threading.Thread.Sleep(50)
+        Loop
+        Dim lines() As String = IO.File.ReadAllLines(Record)
+        Assert.Single(lines)
+        Return lines(0).Split({" "c}, 2)
+    End Function
+
+    ''' <summary>Every position with its model and accessory rows, prices and the totals of the price tables.</summary>
+    Private Shared Sub AssertWholeOffer(ByVal Text As String)
+        For Each s As String In {"Position A1 - Open-plan offices", "Position B2 - Meeting rooms", "Position C3 - Reception",
+                "1. | Wall-mounted electronic thermostat (9060110 / TC-SK)",
+                "SK 20-S grid 600x600 (SK20S) | 690.00 | 4 | 2760.00 | 30.00 | 1932.00",
+                "Condensate drain pump (9060130 / PSC-SK) | 64.50 | 4 | 258.00 | 30.00 | 180.60",
+                "Total |  |  | 3358.00 |  | 2350.60",
+                "CRC 30-MV cased, vertical (CRC30MV) | 820.00 | 2 | 1640.00 | 30.00 | 1148.00",
+                "CRS ECM 20 cased, vertical (CRSE20) | 1150.00 | 1 | 1150.00 | 30.00 | 805.00",
+                "Total cooling capacity W" & vbTab & "2500" & vbTab & "3100" & vbTab & "3600",
+                "Offer No. 2026/117", "Demo Climate Sales Ltd"}
+            Assert.Contains(s, Text)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub OfferToWordVisibleShowsTheDocument()
+        Dim record As String = LoadSampleAndRecordCalls()
+        vbvar.FaiTestoStampa(vbvar.OUT_TYPE.MS_WORD_VISIB)
+        Dim c() As String = TheCall(record)
+        Assert.Equal("xdg-open", c(0))
+        AssertWholeOffer(IO.File.ReadAllText(c(1)))
+    End Sub
+
+    <Fact>
+    Public Sub OfferToWordInvisiblePrintsTheDocumentAndShowsNothing()
+        Dim record As String = LoadSampleAndRecordCalls()
+        vbvar.FaiTestoStampa(vbvar.OUT_TYPE.MS_WORD_INVISIB)
+        Dim c() As String = TheCall(record)
+        Assert.Equal("lp", c(0))
+        AssertWholeOffer(IO.File.ReadAllText(c(1)))
+    End Sub
+
+    <Fact>
+    Public Sub OfferToExcelWritesEveryPriceRowAndTheTotals()
+        Dim record As String = LoadSampleAndRecordCalls()
+        vbvar.XLS_EXPORT()
+        Dim c() As String = TheCall(record)
+        Assert.Equal("xdg-open", c(0))
+        Dim rows() As String = IO.File.ReadAllLines(c(1))
+        Assert.Contains(",Rif.: A1 - Open-plan offices,,,,,,,,,,,,,,", rows)
+        Assert.Contains(",SK 20-S grid 600x600,,,,,,,,SK 20,SK20S,690,4,=L12*M12,30,""=ROUND((N12*(100-O12)/100),1)""", rows)
+        Assert.Contains(",Condensate drain pump,,,,,,,,PSC-SK,9060130,64.5,4,=L14*M14,30,""=ROUND((N14*(100-O14)/100),1)""", rows)
+        Assert.Contains(",""CRC 30-MV cased, vertical"",,,,,,,,CRC 30,CRC30MV,820,2,=L16*M16,30,""=ROUND((N16*(100-O16)/100),1)""", rows)
+        Assert.Contains(",""CRS ECM 20 cased, vertical"",,,,,,,,CRS ECM 20,CRSE20,1150,1,=L18*M18,30,""=ROUND((N18*(100-O18)/100),1)""", rows)
+        Assert.Contains(",Total amount,,,,,,,,,,,,=SUM(N11:N18),,=SUM(P11:P18)", rows)
+        Assert.Contains(",,,Demo Climate Sales Ltd,,,,,,,,,,,,", rows)
+    End Sub
+
+    <Fact>
+    Public Sub OfferToXlsxSavesTheChosenFileAndShowsIt()
+        Dim record As String = LoadSampleAndRecordCalls()
+        PUBLIC_DEFS.ProjArchiv = IO.Path.Combine(IO.Path.GetTempPath(), "wordexcel-offer.xlsx")
+        IO.File.Delete(PUBLIC_DEFS.ProjArchiv)
+        vbvar.XLSX_EXPORT()
+        Assert.Equal({"xdg-open", PUBLIC_DEFS.ProjArchiv}, TheCall(record))
+        Dim rows As New List(Of String)
+        Using doc = SpreadsheetDocument.Open(PUBLIC_DEFS.ProjArchiv, False)
+            Dim strings = doc.WorkbookPart.SharedStringTablePart?.SharedStringTable.Elements(Of SharedStringItem)().Select(Function(s) s.InnerText).ToList()
+            Dim sheet = doc.WorkbookPart.WorksheetParts.First().Worksheet
+            For Each r As Row In sheet.Descendants(Of Row)()
+                rows.Add(String.Join("|", r.Elements(Of Cell)().Select(Function(x)
+                                                                        If x.CellFormula IsNot Nothing Then Return "=" & x.CellFormula.Text
+                                                                        If x.DataType IsNot Nothing AndAlso x.DataType.Value = CellValues.SharedString Then Return strings(CInt(x.CellValue.Text))
+                                                                        If x.DataType IsNot Nothing AndAlso x.DataType.Value = CellValues.InlineString Then Return x.InnerText
+                                                                        Return If(x.CellValue?.Text, "")
+                                                                    End Function).Where(Function(v) v <> "")))
+            Next
+        End Using
+        Assert.Contains("Rif.: A1 - Open-plan offices", rows)
+        Assert.Contains("SK 20-S grid 600x600|SK 20|" & ChrW(160) & "SK20S|690|4|=E12*F12|30|=ROUND((G12*(100-H12)/100),1)", rows)
+        Assert.Contains("Condensate drain pump|PSC-SK|" & ChrW(160) & "9060130|64.5|4|=E14*F14|30|=ROUND((G14*(100-H14)/100),1)", rows)
+        Assert.Contains("CRC 30-MV cased, vertical|CRC 30|" & ChrW(160) & "CRC30MV|820|2|=E16*F16|30|=ROUND((G16*(100-H16)/100),1)", rows)
+        Assert.Contains("CRS ECM 20 cased, vertical|CRS ECM 20|" & ChrW(160) & "CRSE20|1150|1|=E18*F18|30|=ROUND((G18*(100-H18)/100),1)", rows)
+        Assert.Contains("TOTALE|=SUM(G11:G18)|=SUM(I11:I18)", rows)
+        Assert.Contains("Demo Climate Sales Ltd", rows)
+    End Sub
+
+End Class
