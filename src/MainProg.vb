@@ -8,10 +8,12 @@ Module MainProg
         Return IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", Name)
     End Function
 
-    ''' <summary>Loads the settings, the offer texts and the project file.</summary>
+    ''' <summary>Loads the settings, the offer texts, the accessory table, the price list and the project file.</summary>
     Public Sub LoadProgramData(ByVal ProjectFile As String)
         NotDLL.LoadSettings(DataFile("settings.ini"))
         Wtabelle2.LoadTexts(DataFile("texts.txt"))
+        WTAB_DATITEC2.LoadAccessoryTable(DataFile("accessories.txt"))
+        WTAB_DATITEC2.LoadPriceList(DataFile("prices.txt"))
         ProjFile.LoadProject(ProjectFile)
     End Sub
 
@@ -31,11 +33,10 @@ Module MainProg
     End Sub
 
     ' The window sequence. Each step makes its window ready and returns it (Nothing when it has none
-    ' to show): the steps of each position in turn, then the steps after the last position. A later
-    ' window joins as one more item of a list: "Function() New AccessoryWindow" after the results of
-    ' each position, or "Function() OfferShow" in FinalSteps for the offer after the last one.
-    Public ReadOnly PositionSteps As New List(Of Func(Of Form)) From {AddressOf ResultsWindow}
-    Public ReadOnly FinalSteps As New List(Of Func(Of Form))
+    ' to show): the steps of each position in turn (its results, then its accessories), then the
+    ' steps after the last position (the offer).
+    Public ReadOnly PositionSteps As New List(Of Func(Of Form)) From {AddressOf ResultsWindow, Function() New AccessoriesWindow}
+    Public ReadOnly FinalSteps As New List(Of Func(Of Form)) From {Function() OfferShow}
     Private ReqNextStep As Integer
     Private Ending As Boolean
 
@@ -49,8 +50,8 @@ Module MainProg
 
     ''' <summary>
     ''' Shows the windows of the sequence one after the other, from the first window of position 1.
-    ''' Next (SetReqNextStep 1) and Enter go on, Back (SetReqNextStep 2) and Esc go back (from the
-    ''' first window to itself); the sequence ends after its last window or at ExitProg.
+    ''' Next (SetReqNextStep 1) and Enter go on, Back (SetReqNextStep 2, or a window closed with
+    ''' DialogResult.Retry) and Esc go back (from the first window to itself); the sequence ends after its last window or at ExitProg.
     ''' </summary>
     Public Sub RunSequence()
         Dim seq As New List(Of KeyValuePair(Of Short, Func(Of Form)))
@@ -67,8 +68,8 @@ Module MainProg
             Parm.PressedKey = 0
             Using frm As Form = seq(i).Value.Invoke()
                 If frm IsNot Nothing Then
-                    frm.ShowDialog()
-                    way = If(ReqNextStep = 2 Or (ReqNextStep = 0 And Parm.PressedKey = 10), -1, 1)
+                    Dim result As DialogResult = frm.ShowDialog()
+                    way = If(ReqNextStep = 2 Or (ReqNextStep = 0 And (Parm.PressedKey = 10 Or result = DialogResult.Retry)), -1, 1)
                 End If
             End Using
             i += way

@@ -5,7 +5,7 @@ Imports PELNEDOR
 
 ''' <summary>
 ''' The start's window sequence as the program runs it (MainProg.RunSequence: ExeCalc, then the
-''' results window of each position), driven by a timer that acts in the open window as a user would.
+''' results window and the accessory window of each position, then the offer), driven by a timer that acts in the open window as a user would.
 ''' </summary>
 Public Class CalcGridSequenceTests
 
@@ -34,22 +34,41 @@ Public Class CalcGridSequenceTests
         Raise(f, "OnKeyDown", New KeyEventArgs(k))
     End Sub
 
+    ' The accessory and offer windows the sequence showed: "A" and the position, Next or Back; "O".
+    Private Shared ReadOnly Others As New List(Of String)
+
     ''' <summary>
     ''' Runs the sequence; at each tick the next step acts in the open results window (or in the
-    ''' message box) and returns True once done; after 30 s the sequence is ended. Returns the position
-    ''' of the window of each step.
+    ''' message box) and returns True once done; an accessory window goes on the way the sequence
+    ''' goes (Back when its position is before the last results window's), the offer window is closed,
+    ''' which ends the sequence; after 30 s the sequence is ended. Returns the position of the window
+    ''' of each step.
     ''' </summary>
     Private Shared Function RunWith(ByVal ParamArray Steps() As Func(Of CalcGrid, Boolean)) As List(Of Short)
         Dim seen As New List(Of Short)
         Dim n As Integer = 0, ticks As Integer = 0
+        Others.Clear()
+        ' A fresh offer window, not the one an earlier test left closed with Back.
+        PELNEDOR.My.MyProject.Forms.OfferShow = Nothing
         Using tmr As New Timer With {.Interval = 150}
             AddHandler tmr.Tick,
                 Sub()
+                    Dim acc As AccessoriesWindow = Application.OpenForms.OfType(Of AccessoriesWindow)().FirstOrDefault(Function(w) w.Visible)
+                    Dim offer As OfferShow = Application.OpenForms.OfType(Of OfferShow)().FirstOrDefault(Function(w) w.Visible)
                     Dim f As CalcGrid = OpenGrid()
                     ticks += 1
-                    If n >= Steps.Length Or ticks > 200 Then
+                    If ticks > 200 Then
                         tmr.Stop()
-                        If f IsNot Nothing Or n < Steps.Length Then MainProg.ExitProg()
+                        MainProg.ExitProg()
+                    ElseIf acc IsNot Nothing Then
+                        Dim back As Boolean = PUBLIC_DEFS.ActualPos < seen.LastOrDefault()
+                        Others.Add("A" & PUBLIC_DEFS.ActualPos & If(back, " Back", " Next"))
+                        If back Then acc.Cmd_Back.PerformClick() Else acc.Cmd_Next.PerformClick()
+                    ElseIf offer IsNot Nothing Then
+                        Others.Add("O")
+                        offer.Close()
+                    ElseIf n >= Steps.Length Then
+                        If f IsNot Nothing Then tmr.Stop() : MainProg.ExitProg()
                     ElseIf Steps(n)(f) Then
                         seen.Add(PUBLIC_DEFS.ActualPos)
                         n += 1
@@ -89,6 +108,8 @@ Public Class CalcGridSequenceTests
         ' twins; position 2 a single size; position 3 the ECM series, its speeds named by voltage.
         Assert.Equal({"1: 25 SK 10 Speed 1 1155", "2: 3 CRC 30 Speed 1 2500", "3: 9 CRS ECM 10 Speed 1 (3.5 Volt) 2325"}, shown)
         Assert.Equal(3, PUBLIC_DEFS.ActualPos)
+        ' Each position's accessories follow its results; the offer comes after the last position.
+        Assert.Equal({"A1 Next", "A2 Next", "A3 Next", "O"}, Others)
     End Sub
 
     <Fact>
@@ -134,6 +155,8 @@ Public Class CalcGridSequenceTests
             End Function
         ' Back from position 1 opens position 1 again.
         Assert.Equal(New Short() {1, 2, 3, 2, 1, 1, 2, 3}, RunWith(NextButton, NextButton, back, esc, back, NextButton, NextButton, NextButton).ToArray())
+        ' Back walks back through the accessory window of the previous position.
+        Assert.Equal({"A1 Next", "A2 Next", "A2 Back", "A1 Back", "A1 Next", "A2 Next", "A3 Next", "O"}, Others)
     End Sub
 
     <Fact>

@@ -1,5 +1,4 @@
 Imports System.Reflection
-Imports System.Runtime.CompilerServices
 Imports System.Windows.Forms
 Imports Xunit
 Imports PELNEDOR
@@ -20,10 +19,7 @@ Public Class CalcGridWindowTests
         PUBLIC_DEFS.PROG_USER = User
         PUBLIC_DEFS.ActualPos = Pos
         If Change IsNot Nothing Then Change(Pos)
-        ' The stand-ins of xdg-open and lp log into TMPDIR.
-        Dim stubs As String = IO.Path.Combine(RepoDir(), "stubs")
-        If Not Environment.GetEnvironmentVariable("PATH").StartsWith(stubs) Then Environment.SetEnvironmentVariable("PATH", stubs & ":" & Environment.GetEnvironmentVariable("PATH"))
-        Environment.SetEnvironmentVariable("TMPDIR", Folder)
+        StandIns.RecordInto(Folder)
         ExeCalc()
         Dim g As New CalcGrid()
         g.Show()
@@ -38,10 +34,6 @@ Public Class CalcGridWindowTests
             f.Close()
         Next
     End Sub
-
-    Private Shared Function RepoDir(<CallerFilePath> Optional ByVal Here As String = "") As String
-        Return IO.Path.GetDirectoryName(IO.Path.GetDirectoryName(Here))
-    End Function
 
     Private Shared Sub Handler(ByVal g As CalcGrid, ByVal Name As String, ByVal e As EventArgs)
         GetType(CalcGrid).GetMethod(Name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(g, {g, e})
@@ -95,14 +87,8 @@ Public Class CalcGridWindowTests
         tm.Start()
     End Sub
 
-    ''' <summary>The lines the stand-in of xdg-open or lp logged, once Count of them are there (it runs on its own).</summary>
     Private Function Logged(ByVal Name As String, ByVal Count As Integer) As String()
-        Dim file As String = IO.Path.Combine(Folder, Name & ".log")
-        For k As Integer = 1 To 50
-            If IO.File.Exists(file) AndAlso IO.File.ReadAllLines(file).Length >= Count Then Exit For
-            Threading.Thread.Sleep(100)
-        Next
-        Return IO.File.ReadAllLines(file)
+        Return StandIns.Logged(Folder, Name, Count)
     End Function
 
     Private Function SaveAs(ByVal g As CalcGrid, ByVal Name As String, ByVal Btn As Button) As String
@@ -194,13 +180,7 @@ Public Class CalcGridWindowTests
     <Fact>
     Public Sub PrintHandsThePdfToLp()
         Dim g As CalcGrid = OpenWindow(1)
-        Dim oldDir As String = CurDir()
-        ChDir(Folder)
-        Try
-            g.CMD_print.PerformClick()
-        Finally
-            ChDir(oldDir)
-        End Try
+        g.CMD_print.PerformClick()
         Assert.True(IO.File.Exists(IO.Path.Combine(Folder, "PROVA.PDF")))
         Assert.Contains("PROVA.PDF", Logged("lp", 1)(0))
         Esc(g)
