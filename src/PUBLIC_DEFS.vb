@@ -173,9 +173,9 @@ Public Structure ProjSavingValues
     Public RaffDBAp, RaffDBAp_in, RaffDBAp_out, RaffDBAW, RaffDBAW_in, RaffDBAW_out As Single
 End Structure
 
-''' <summary>The calculated unit number n of the results window: its size, air flow and its results at each speed.</summary>
+''' <summary>The calculated unit number n of the results window: its size, air flow and its results at each speed, its own speed being Speeds(Speed).</summary>
 Public Structure CalcValues
-    Public md As Short
+    Public md, Speed As Short
     Public AirFlowReal As Single
     Public Speeds() As ProjSavingValues
 End Structure

@@ -3,7 +3,8 @@ Module SaveSele
 
     ''' <summary>
     ''' Writes the results of the chosen unit, inp(ActualPos).SelectedUnit, at each of its speeds
-    ''' into Values_For_Proj_Saving(ActualPos, speed) and saves the project file. ErrCode is 1 when
+    ''' into Values_For_Proj_Saving(ActualPos, speed), its size and speed into the position, and
+    ''' saves the project file. ErrCode is 1 when
     ''' no calculated unit has that number, 2 when the file cannot be written, else 0.
     ''' </summary>
     Public Sub SaveSelection(ByRef ErrCode As Integer)
@@ -18,6 +19,11 @@ Module SaveSele
         For s As Integer = 1 To ProjFile.MAX_SPEEDS
             Values_For_Proj_Saving(ActualPos, s) = If(s <= UBound(speeds), speeds(s), New ProjSavingValues)
         Next
+        inp(ActualPos).mdIdx = Values_From_Calc(unit).md
+        inp(ActualPos).FirstSpeed_FILLED = 1
+        inp(ActualPos).LastSpeed_FILLED = CShort(UBound(speeds))
+        inp(ActualPos).SelectSpeedValue = Values_From_Calc(unit).Speed
+        inp(ActualPos).SELECTED_SPEED_COLUMN = Values_From_Calc(unit).Speed
         Try
             ProjFile.SaveProject(ProjFile.ProjectFileName)
         Catch ex As Exception

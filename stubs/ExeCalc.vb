@@ -89,7 +89,8 @@ Module CALC_ENGINE
         For u As Integer = 1 To n
             PutUnit(u, u, units(u - 1), f1, p)
             If f2 > 0 Then PutUnit(u, y2min + u - 1, units(u - 1), f2, p)
-            Values_From_Calc(u) = New CalcValues With {.md = units(u - 1).Row.Size, .AirFlowReal = units(u - 1).Row.Air, .Speeds = SavedSpeeds(units(u - 1), p)}
+            Values_From_Calc(u) = New CalcValues With {.md = units(u - 1).Row.Size, .AirFlowReal = units(u - 1).Row.Air, .Speeds = SavedSpeeds(units(u - 1), p),
+                .Speed = CShort(units(u - 1).SizeRows.IndexOf(units(u - 1).Row) + 1)}
             CoilTypeTab1(u) = p.CoilType
         Next
         ThisSizeCoilTypes(1) = p.CoilType

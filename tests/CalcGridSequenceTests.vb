@@ -132,6 +132,8 @@ Public Class CalcGridSequenceTests
         ' Row 6, two down and one up, then Tab: unit 8, SK 30 at speed 2, kept with its three speeds.
         ProjFile.LoadProject(project)
         Assert.Equal(8, PUBLIC_DEFS.inp(1).SelectedUnit)
+        Assert.Equal(3, PUBLIC_DEFS.inp(1).mdIdx)
+        Assert.Equal(2, PUBLIC_DEFS.inp(1).SelectSpeedValue)
         Assert.Equal("SK 30", PUBLIC_DEFS.Values_For_Proj_Saving(1, 1).ActualModelName)
         Assert.Equal("Speed 3", PUBLIC_DEFS.Values_For_Proj_Saving(1, 3).SPEED_NAME)
         Assert.Equal(3240.0F, PUBLIC_DEFS.Values_For_Proj_Saving(1, 3).RaffPower)
