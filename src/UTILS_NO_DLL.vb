@@ -6,13 +6,6 @@ Module UTILS_NO_DLL
         Process.Start(New ProcessStartInfo("xdg-open", FileArgument(ProjArchiv)) With {.UseShellExecute = False})
     End Sub
 
-    ''' <summary>Sends the written file FileName to the default printer (lp) and waits for the job to be queued.</summary>
-    Public Sub PRINT_FILE(ByVal FileName As String)
-        Using lp As Process = Process.Start(New ProcessStartInfo("lp", FileArgument(FileName)) With {.UseShellExecute = False})
-            lp.WaitForExit(20000)
-        End Using
-    End Sub
-
     ''' <summary>True when the file exists and another program holds it open.</summary>
     Public Function FileInUse(ByVal FileName As String) As Boolean
         If Not IO.File.Exists(FileName) Then Return False

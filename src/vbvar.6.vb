@@ -616,7 +616,32 @@ Partial Module vbvar
       If PDFVIEW = PDF_VIEW.SAVE_AND_VIEW Then
         UTILS_NO_DLL.OPEN_APPLICATION_TO_SHOW_FILE("pdf")
       ElseIf PDFVIEW = PDF_VIEW.PRINT Then
-        UTILS_NO_DLL.PRINT_FILE(PUBLIC_DEFS.ProjArchiv)
+        Dim Info As new System.Diagnostics.ProcessStartInfo()
+        Info.UseShellExecute = False
+        Info.Verb  = "print"
+        Info.WindowStyle = System.Diagnostics.ProcessWindowStyle.Hidden
+        Info.FileName = "lp"
+        Info.Arguments = UTILS_NO_DLL.FileArgument(PUBLIC_DEFS.ProjArchiv)
+        Info.CreateNoWindow = true
+        
+        Dim ObjProc As New System.Diagnostics.Process()
+        ObjProc.StartInfo = Info
+        ObjProc.Start()
+        Dim i As Short
+
+        ' Waits at most 20 seconds, one second per check. A print process still running after that
+        ' is killed.
+        For i = 1 To 20 '20 seconds wait
+          If ObjProc.WaitForExit(1000) = True Then 'Exit if print complete
+            Exit For
+          ElseIf ObjProc.HasExited = True Then
+            Exit For
+          End If
+        Next i
+
+        If ObjProc.HasExited = False Then
+          ObjProc.Kill()
+        End If
       End If
     Catch ex As Exception
       DoMsgBox(ex.ToString, 30000)
