@@ -26,7 +26,7 @@ Module CALC_ENGINE
     Private Structure PerfRow
         Public FanType, Size, Speed As Short
         Public Code As String
-        Public Air, CoolW, CoolSensW, CoolWater, CoolKPa, CoolAirOut, HeatW, HeatWater, HeatKPa, HeatAirOut, LW, Lp, MotorW, Price As Single
+        Public Air, CoolW, CoolSensW, CoolWater, CoolKPa, CoolAirOut, HeatW, HeatWater, HeatKPa, HeatAirOut, LW, Lp, MotorW, Price, Condensate, CoolRows, HeatRows As Single
     End Structure
 
     ''' <summary>A calculated unit: its table row and the rows of its size at every speed of the range.</summary>
@@ -171,6 +171,7 @@ Module CALC_ENGINE
         Txts(CCols.SensibW, y) = Num(If(heat, t.HeatW, t.CoolSensW), "0")
         If need > 0 Then Txts(CCols.Marg, y) = Num((Power(t, Fun, p) / need - 1) * 100, "0")
         Txts(CCols.AirLeavingT, y) = Num(If(heat, t.HeatAirOut, t.CoolAirOut), "0.0")
+        If Not heat Then Txts(CCols.mgm3, y) = Num(t.Condensate, "0.0")
         Txts(CCols.AcquaTu, y) = Num(WaterOut(If(heat, p.Risc.TE, p.Raff.TE), Fun), "0.0")
         Txts(CCols.Acquadm3s, y) = Num(If(heat, t.HeatWater, t.CoolWater), "0")
         Txts(CCols.AcquakPa, y) = Num(If(heat, t.HeatKPa, t.CoolKPa), "0.0")
@@ -191,11 +192,12 @@ Module CALC_ENGINE
                 .SPEED_NAME = unit.SpeedNames(s - 1), .AirFlowM3h = t.Air, .md = t.Size, .MotorW = t.MotorW, .VOLT = 230, .PREZ = t.Price}
             If p.QualiFun = 1 Or both Then
                 v.Riscqw = t.HeatWater : v.RiscTU = WaterOut(p.Risc.TE, 1) : v.Riscdpw = t.HeatKPa : v.RiscPower = t.HeatW : v.RiscPSE = t.HeatW
-                v.RiscLAT = t.HeatAirOut : v.RiscSpeed = t.Speed : v.RiscDBAp = t.Lp : v.RiscDBAW = t.LW
+                v.RiscLAT = t.HeatAirOut : v.RiscSpeed = t.Speed : v.RiscDBAp = t.Lp : v.RiscDBAW = t.LW : v.RiscRows = t.HeatRows
             End If
             If p.QualiFun = 2 Or both Then
                 v.Raffqw = t.CoolWater : v.RaffTU = WaterOut(p.Raff.TE, 2) : v.Raffdpw = t.CoolKPa : v.RaffPower = t.CoolW : v.RaffPSE = t.CoolSensW
                 v.RaffLAT = t.CoolAirOut : v.RaffSpeed = t.Speed : v.RaffDBAp = t.Lp : v.RaffDBAW = t.LW
+                v.RaffRows = t.CoolRows : v.Condensed_water = t.Condensate
             End If
             speeds(s) = v
         Next
@@ -220,13 +222,14 @@ Module CALC_ENGINE
         For Each line As String In IO.File.ReadAllLines(FileName)
             If line.Trim() = "" OrElse line.StartsWith("#") Then Continue For
             Dim f() As String = line.Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
-            Dim v(17) As Single
-            For k As Integer = 4 To 17
+            Dim v(20) As Single
+            For k As Integer = 4 To 20
                 v(k) = Single.Parse(f(k), CultureInfo.InvariantCulture)
             Next
             rows.Add(New PerfRow With {.FanType = CShort([Enum].Parse(GetType(srs), f(0))), .Size = CShort(f(1)), .Speed = CShort(f(2)), .Code = f(3),
                 .Air = v(4), .CoolW = v(5), .CoolSensW = v(6), .CoolWater = v(7), .CoolKPa = v(8), .CoolAirOut = v(9),
-                .HeatW = v(10), .HeatWater = v(11), .HeatKPa = v(12), .HeatAirOut = v(13), .LW = v(14), .Lp = v(15), .MotorW = v(16), .Price = v(17)})
+                .HeatW = v(10), .HeatWater = v(11), .HeatKPa = v(12), .HeatAirOut = v(13), .LW = v(14), .Lp = v(15), .MotorW = v(16), .Price = v(17),
+                .Condensate = v(18), .CoolRows = v(19), .HeatRows = v(20)})
         Next
         Return rows
     End Function

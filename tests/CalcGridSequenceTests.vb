@@ -138,6 +138,7 @@ Public Class CalcGridSequenceTests
         Assert.Equal("Speed 3", PUBLIC_DEFS.Values_For_Proj_Saving(1, 3).SPEED_NAME)
         Assert.Equal(3240.0F, PUBLIC_DEFS.Values_For_Proj_Saving(1, 3).RaffPower)
         Assert.Equal(4455.0F, PUBLIC_DEFS.Values_For_Proj_Saving(1, 2).RiscPower)
+        Assert.Equal(3.0F, PUBLIC_DEFS.Values_For_Proj_Saving(1, 3).RaffRows)
     End Sub
 
     <Fact>

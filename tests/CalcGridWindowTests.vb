@@ -261,12 +261,12 @@ Public Class CalcGridWindowTests
     <Fact>
     Public Sub EscClosesWithoutKeepingTheChoice()
         Dim g As CalcGrid = OpenWindow(1)
-        Handler(g, "grd_CellClick", New DataGridViewCellEventArgs(CCols.Modello, 4))
+        Handler(g, "grd_CellClick", New DataGridViewCellEventArgs(CCols.Modello, 2))
         Esc(g)
         Assert.True(g.IsDisposed)
         Assert.Equal(10, PUBLIC_DEFS.Parm.PressedKey)
         MainProg.LoadProgramData(ProjectCopy)
-        Assert.Equal(2, PUBLIC_DEFS.inp(1).SelectedUnit)
+        Assert.Equal(5, PUBLIC_DEFS.inp(1).SelectedUnit)
     End Sub
 
 End Class
