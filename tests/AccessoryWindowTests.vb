@@ -10,9 +10,7 @@ Public Class AccessoryWindowTests
     ''' lists and lets Act press the buttons. Returns the window's result.
     ''' </summary>
     Private Shared Function OpenWindow(ByVal User As String, ByVal Act As Action(Of AccessoriesWindow), ByRef Items As String(), ByRef LeftOut As String(), ByRef Copy As String) As DialogResult
-        Copy = IO.Path.GetTempFileName()
-        IO.File.Copy(MainProg.DataFile("sample.prj"), Copy, True)
-        MainProg.LoadProgramData(Copy)
+        Copy = CoreTests.LoadCopyOfSample()
         PUBLIC_DEFS.PROG_USER = User
         Dim itemRows As String() = Nothing, leftOutRows As String() = Nothing
         Dim tmr As New Timer With {.Interval = 200}

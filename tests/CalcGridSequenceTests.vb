@@ -9,13 +9,6 @@ Imports PELNEDOR
 ''' </summary>
 Public Class CalcGridSequenceTests
 
-    Private Shared Function LoadCopyOfSample() As String
-        Dim copy As String = IO.Path.GetTempFileName()
-        IO.File.Copy(MainProg.DataFile("sample.prj"), copy, True)
-        MainProg.LoadProgramData(copy)
-        Return copy
-    End Function
-
     Private Shared Function OpenGrid() As CalcGrid
         Return Application.OpenForms.OfType(Of CalcGrid)().LastOrDefault(Function(f) f.Visible)
     End Function
@@ -93,7 +86,7 @@ Public Class CalcGridSequenceTests
 
     <Fact>
     Public Sub TheStartShowsTheResultsOfEachPositionAndTheLastNextEnds()
-        LoadCopyOfSample()
+        CoreTests.LoadCopyOfSample()
         Dim shown As New List(Of String)
         Dim look As Func(Of CalcGrid, Boolean) =
             Function(f)
@@ -114,7 +107,7 @@ Public Class CalcGridSequenceTests
 
     <Fact>
     Public Sub TheUnitChosenByClickArrowsAndTabIsKeptByEnter()
-        Dim project As String = LoadCopyOfSample()
+        Dim project As String = CoreTests.LoadCopyOfSample()
         Dim choose As Func(Of CalcGrid, Boolean) =
             Function(f)
                 If f Is Nothing Then Return False
@@ -143,7 +136,7 @@ Public Class CalcGridSequenceTests
 
     <Fact>
     Public Sub BackAndEscOpenThePreviousPosition()
-        LoadCopyOfSample()
+        CoreTests.LoadCopyOfSample()
         Dim back As Func(Of CalcGrid, Boolean) =
             Function(f)
                 If f Is Nothing Then Return False
@@ -164,7 +157,7 @@ Public Class CalcGridSequenceTests
 
     <Fact>
     Public Sub ExitAsksAndEndsOnlyOnYes()
-        Dim project As String = LoadCopyOfSample()
+        Dim project As String = CoreTests.LoadCopyOfSample()
         Dim answers As New List(Of String)
         Dim exitClick As Func(Of CalcGrid, Boolean) =
             Function(f)

@@ -12,10 +12,7 @@ Public Class CalcGridWindowTests
 
     ''' <summary>Loads a copy of the sample project, as User, and calculates position Pos after Change has set its input.</summary>
     Private Function OpenWindow(ByVal Pos As Short, Optional ByVal User As String = "DEMO", Optional ByVal Change As Action(Of Integer) = Nothing) As CalcGrid
-        IO.Directory.CreateDirectory(Folder)
-        ProjectCopy = IO.Path.Combine(Folder, "p.prj")
-        IO.File.Copy(MainProg.DataFile("sample.prj"), ProjectCopy, True)
-        MainProg.LoadProgramData(ProjectCopy)
+        ProjectCopy = CoreTests.LoadCopyOfSample()
         PUBLIC_DEFS.PROG_USER = User
         PUBLIC_DEFS.ActualPos = Pos
         If Change IsNot Nothing Then Change(Pos)

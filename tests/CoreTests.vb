@@ -5,7 +5,8 @@ Imports PELNEDOR
 
 Public Class CoreTests
 
-    Private Shared Function LoadCopyOfSample() As String
+    ''' <summary>Starts on a copy of the sample project in the temp folder; returns the copy's path.</summary>
+    Friend Shared Function LoadCopyOfSample() As String
         Dim copy As String = IO.Path.GetTempFileName()
         IO.File.Copy(MainProg.DataFile("sample.prj"), copy, True)
         MainProg.LoadProgramData(copy)
