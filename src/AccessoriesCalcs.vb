@@ -91,6 +91,8 @@ Module AccessoriesCalcs
                 Why_Not_Included(AcsryRecNum) = ""
 
                 GetFileAcsry()
+                ' The sheet users load the sheet row of this record; the tests below read its catalogue record.
+                AccLin = AccLins(AcsryRecNum)
 
                 SelType = -1
 
@@ -1088,7 +1090,8 @@ SKIP_RECCCC:
 
     ''' <summary>
     ''' Fills the grid from the accessory sheet instead of the catalogue records. Sheet row j,
-    ''' counted from 0, maps to slot j + 1, and each accepted row is given one piece at once.
+    ''' counted from 0, maps to slot j + 1; each accepted row is given one piece at once, and each
+    ''' dropped row none.
     ''' </summary>
     Public Sub OPENXML_FillData_NEW()
 
@@ -1325,9 +1328,11 @@ NEXT_ONE:
 
                     AccGridNumOfItems = AccGridNumOfItems + 1
                     AcsoryRecno(AccGridNumOfItems) = j + 1
-                    AcsorySIGLA(AccGridNumOfItems) = SigACC_Sab
+                    AcsorySIGLA(AccGridNumOfItems) = Trim(TABLE_DATA(j)(_Col_ALFA_SIGLA_SAB))
                     Set_Accessory_Pieces(j + 1, 1)
 
+                Else
+                    Set_Accessory_Pieces(j + 1, 0)
                 End If
 
             Next

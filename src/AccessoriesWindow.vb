@@ -64,9 +64,19 @@ Public Class AccessoriesWindow
         Next
     End Sub
 
+    ''' <summary>
+    ''' The name of record Rec; the users MELREMEX and JALRAREL name it from the row of their sheet
+    ''' with that ACC_NUM, or where the sheet has none (or there is no sheet) from the catalogue.
+    ''' </summary>
     Private Function AccName(ByVal Rec As Short) As String
         AcsryRecNum = Rec
+        Dim loaded As String() = AccLin_MELREMEX_JALRAREL
+        AccLin_MELREMEX_JALRAREL = Nothing
         vbvar.GetFileAcsry()
+        If IsUser("MELREMEX JALRAREL") And AccLin_MELREMEX_JALRAREL Is Nothing Then
+            AccLin_MELREMEX_JALRAREL = loaded
+            Return Trim(AccLins(Rec).DESCR)
+        End If
         Return vbvar.accNam(1)
     End Function
 

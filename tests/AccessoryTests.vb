@@ -11,7 +11,7 @@ Public Class AccessoryTests
         PUBLIC_DEFS.FANCOIL_SELECTION_ERROR_CODE = 0
     End Sub
 
-    Private Shared Function OfferText() As String
+    Friend Shared Function OfferText() As String
         Dim box As System.Windows.Forms.RichTextBox = PELNEDOR.My.MyProject.Forms.OfferShow.Rich_Text
         box.Clear()
         vbvar.FaiTestoStampa(vbvar.OUT_TYPE.rtf_BOX)

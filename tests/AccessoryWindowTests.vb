@@ -12,6 +12,11 @@ Public Class AccessoryWindowTests
     Private Shared Function OpenWindow(ByVal User As String, ByVal Act As Action(Of AccessoriesWindow), ByRef Items As String(), ByRef LeftOut As String(), ByRef Copy As String) As DialogResult
         Copy = CoreTests.LoadCopyOfSample()
         PUBLIC_DEFS.PROG_USER = User
+        Return ShowWindow(Act, Items, LeftOut)
+    End Function
+
+    ''' <summary>Opens the accessory window of position ActualPos as OpenWindow does.</summary>
+    Private Shared Function ShowWindow(ByVal Act As Action(Of AccessoriesWindow), ByRef Items As String(), ByRef LeftOut As String()) As DialogResult
         Dim itemRows As String() = Nothing, leftOutRows As String() = Nothing
         Dim tmr As New Timer With {.Interval = 200}
         AddHandler tmr.Tick, Sub()
@@ -24,7 +29,7 @@ Public Class AccessoryWindowTests
                              End Sub
         tmr.Start()
         Using win As New AccessoriesWindow
-            OpenWindow = win.ShowDialog()
+            ShowWindow = win.ShowDialog()
         End Using
         Items = itemRows
         LeftOut = leftOutRows
@@ -55,12 +60,12 @@ Public Class AccessoryWindowTests
     Public Sub NewAccessorySheetListsEveryRowForFairOnTheSkPosition()
         Dim items As String() = Nothing, leftOut As String() = Nothing, copy As String = Nothing
         OpenWindow("FAIR", Sub(w) w.Cmd_Back.PerformClick(), items, leftOut, copy)
-        ' Each row is named through its ACC_NUM (slot + 2) and given one piece; the sheet fill
-        ' gives no reasons.
+        ' Each row shows its code, is named through its ACC_NUM (slot + 2) and given one piece;
+        ' the sheet fill gives no reasons.
         Assert.Equal(7, items.Length)
-        Assert.Equal("|Wall-mounted touch thermostat (TCN-SK)|1", items(0))
-        Assert.Equal("|Condensate drain pump, low noise (PSCN-SK)|1", items(2))
-        Assert.Equal("|G3 filter (FG3N-SK)|1", items(6))
+        Assert.Equal("TCN-SK|Wall-mounted touch thermostat (TCN-SK)|1", items(0))
+        Assert.Equal("PSCN-SK|Condensate drain pump, low noise (PSCN-SK)|1", items(2))
+        Assert.Equal("FG3N-SK|G3 filter (FG3N-SK)|1", items(6))
         Assert.Empty(leftOut)
     End Sub
 
@@ -93,6 +98,62 @@ Public Class AccessoryWindowTests
         Assert.Equal("HTC4|Hot water coil pack, sizes 3-4 (9060140)|not for size 2", leftOut(0))
         Assert.Equal("FAK-SK|Fresh air kit (9060150)|not for GARREREL", leftOut(1))
         Assert.Contains("FG3-SK|G3 filter (9060170)|only for MELREMEX", leftOut)
+    End Sub
+
+    ' MELREMEX and JALRAREL: the fill tests the catalogue records, each item is named from the row
+    ' of the user's sheet with the record's ACC_NUM, and its pieces go to the record's slot.
+    <Theory>
+    <InlineData("MELREMEX", "HTB2|Hot water coil pack, sizes 1-2 (MX-HW02)|0;TC-SK|Wall-mounted electronic thermostat (MX-TH01)|4;PSC-SK|Condensate drain pump (MX-CP03)|4;FG3-SK|G3 filter (MX-FG06)|0", 12, "G3 filter (MX-FG06)" & vbTab & " 20.80" & vbTab & " 3" & vbTab & " 62.40")>
+    <InlineData("JALRAREL", "HTB2|Hot water coil pack, sizes 1-2 (YK-HW2)|4;TC-SK|Wall-mounted electronic thermostat (YK-TH1)|4;PSC-SK|Condensate drain pump (YK-CP3)|4", 3, "Condensate drain pump (YK-CP3)" & vbTab & " 61.90" & vbTab & " 3" & vbTab & " 185.70")>
+    Public Sub SheetUsersListTheirSheetRowsAndTheOfferPrintsTheChangedPieces(ByVal User As String, ByVal Expected As String, ByVal LastSlot As Short, ByVal PriceRow As String)
+        Dim items As String() = Nothing, leftOut As String() = Nothing, copy As String = Nothing
+        OpenWindow(User, Sub(w)
+                             w.Grd_Acc.Rows(w.Grd_Acc.RowCount - 1).Cells(2).Value = 3S
+                             w.Cmd_Next.PerformClick()
+                         End Sub, items, leftOut, copy)
+        Assert.Equal(Expected.Split(";"c), items)
+        Assert.Contains("FAK-SK|Fresh air kit|not for " & If(User = "MELREMEX", "MELREMEX2", User), leftOut)
+        MainProg.LoadProgramData(copy)
+        PUBLIC_DEFS.PROG_USER = User
+        Assert.Equal(3, AccessoriesCalcs.Give_Acc_Pieces(LastSlot))
+        Assert.Contains(PriceRow, AccessoryTests.OfferText())
+    End Sub
+
+    <Fact>
+    Public Sub JalrarelOpensTheWindowOfEachPositionThoughItsSheetLacksTheSeries()
+        Dim items As String() = Nothing, leftOut As String() = Nothing, copy As String = Nothing
+        OpenWindow("JALRAREL", Sub(w) w.Cmd_Next.PerformClick(), items, leftOut, copy)
+        PUBLIC_DEFS.ActualPos = 2
+        ShowWindow(Sub(w) w.Cmd_Next.PerformClick(), items, leftOut)
+        Assert.Equal("TC-CRC|Wall-mounted electronic thermostat (YF-TH1)|0", items(0))
+        ' No JALRAREL sheet has the CRS ECM series: the catalogue names its items.
+        PUBLIC_DEFS.ActualPos = 3
+        Assert.Equal(DialogResult.OK, ShowWindow(Sub(w) w.Cmd_Next.PerformClick(), items, leftOut))
+        Assert.Equal({"SB-CRS|0-10 V control board|0", "BR-CRS|Drip tray for vertical units|0"}, items)
+        Dim text As String = AccessoryTests.OfferText()
+        Assert.Contains("Condensate drain pump (YK-CP3)" & vbTab & " 61.90" & vbTab & " 4", text)
+        Assert.Contains("Position C3 - Reception", text)
+    End Sub
+
+    ' The new-accessory fill clears the pieces of a row it drops (DEMO on an SKJ ECM; FAIR's fill
+    ' takes every row of the SK sheet).
+    <Fact>
+    Public Sub NewAccessoryRowDroppedAfterAChangeOfUnitLosesItsPieces()
+        Dim items As String() = Nothing, leftOut As String() = Nothing, copy As String = Nothing
+        copy = CoreTests.LoadCopyOfSample()
+        PUBLIC_DEFS.PROG_USER = "DEMO"
+        PUBLIC_DEFS.inp(1).FanType = Utils.srs.SKJECM
+        ShowWindow(Sub(w)
+                       w.Grd_Acc.Rows(1).Cells(2).Value = 3S
+                       w.Cmd_Next.PerformClick()
+                   End Sub, items, leftOut)
+        Assert.Equal("HTB2N|Hot water coil pack, sizes 1-2 (HTB2N)|1", items(1))
+        Assert.Equal(3, AccessoriesCalcs.Give_Acc_Pieces(2S))
+        PUBLIC_DEFS.inp(1).mdIdx = 4
+        ShowWindow(Sub(w) w.Cmd_Next.PerformClick(), items, leftOut)
+        Assert.DoesNotContain(items, Function(i) i.StartsWith("HTB2N"))
+        MainProg.LoadProgramData(copy)
+        Assert.Equal(0, AccessoriesCalcs.Give_Acc_Pieces(2S))
     End Sub
 
 End Class
