@@ -356,7 +356,7 @@ Partial Friend Class CalcGrid
                 If twinDistEnd < twinDist Then
                     twinDist = twinDistEnd
                 End If
-                If twinDist < selDist Then
+                If twinRow >= 0 And twinDist < selDist Then
                     selRow = twinRow
                     selDist = twinDist
                     selDistEnd = twinDistEnd

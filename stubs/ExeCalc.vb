@@ -189,7 +189,7 @@ Module CALC_ENGINE
             Dim t As PerfRow = unit.SizeRows(s - 1)
             Dim v As New ProjSavingValues With {.ActualModelName = ModelName(p.FanType, t.Size), .CodiceMagaz = t.Code,
                 .MODEL_DESCR_BY_EXECUTION = ModelName(p.FanType, t.Size) & " " & ExecNam(p.Esecuz), .DIMENSION = FC(p.FanType).SZ(t.Size).DIMENSION,
-                .SPEED_NAME = unit.SpeedNames(s - 1), .AirFlowM3h = t.Air, .md = t.Size, .MotorW = t.MotorW, .VOLT = 230, .PREZ = t.Price}
+                .SPEED_NAME = unit.SpeedNames(s - 1), .AirFlowM3h = t.Air, .md = t.Size, .MotorW = t.MotorW, .VOLT = 230, .PREZ = t.Price, .RaffRows = t.CoolRows}
             If p.QualiFun = 1 Or both Then
                 v.Riscqw = t.HeatWater : v.RiscTU = WaterOut(p.Risc.TE, 1) : v.Riscdpw = t.HeatKPa : v.RiscPower = t.HeatW : v.RiscPSE = t.HeatW
                 v.RiscLAT = t.HeatAirOut : v.RiscSpeed = t.Speed : v.RiscDBAp = t.Lp : v.RiscDBAW = t.LW : v.RiscRows = t.HeatRows
@@ -197,7 +197,7 @@ Module CALC_ENGINE
             If p.QualiFun = 2 Or both Then
                 v.Raffqw = t.CoolWater : v.RaffTU = WaterOut(p.Raff.TE, 2) : v.Raffdpw = t.CoolKPa : v.RaffPower = t.CoolW : v.RaffPSE = t.CoolSensW
                 v.RaffLAT = t.CoolAirOut : v.RaffSpeed = t.Speed : v.RaffDBAp = t.Lp : v.RaffDBAW = t.LW
-                v.RaffRows = t.CoolRows : v.Condensed_water = t.Condensate
+                v.Condensed_water = t.Condensate
             End If
             speeds(s) = v
         Next

@@ -234,6 +234,19 @@ Public Class CalcGridWindowTests
     End Sub
 
     <Fact>
+    Public Sub AOneBlockListOpensScrolledToTheChosenUnit()
+        Dim g As CalcGrid = OpenWindow(3, Change:=Sub(p)
+                                                      Speed_Functions.Def_Params_Of_Speed_Input()
+                                                      PUBLIC_DEFS.inp(p).speed = Speed_Functions.InpPosSpeed_1_TO_10V
+                                                      PUBLIC_DEFS.inp(p).SelectedUnit = 25
+                                                  End Sub)
+        Assert.Equal(0, PUBLIC_DEFS.y2max)
+        Dim first As Integer = g.grd.FirstDisplayedScrollingRowIndex
+        Assert.InRange(24, first, first + g.grd.DisplayedRowCount(False) - 1)
+        Esc(g)
+    End Sub
+
+    <Fact>
     Public Sub ThreeSpeedViewShowsTheChosenSizeAndKeepsTheChoice()
         Dim g As CalcGrid = OpenWindow(2, "TRANE", Sub(p) PUBLIC_DEFS.inp(p).ResaMax = 0)
         Assert.True(g.Cmd_Trane_View_3Speeds.Visible)

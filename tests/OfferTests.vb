@@ -144,6 +144,22 @@ Public Class OfferTests
     End Sub
 
     <Fact>
+    Public Sub AHeatingOnlyUnitKeptInTheResultsPrintsItsCoilRows()
+        CoreTests.LoadCopyOfSample()
+        StandIns.RecordInto()
+        PUBLIC_DEFS.ActualPos = 3
+        ExeCalc()
+        Dim g As New CalcGrid()
+        g.Show()
+        g.Cmd_NEXT.PerformClick()
+        vbvar.FaiTestoStampa(vbvar.OUT_TYPE.DOCX)
+        Using doc = WordprocessingDocument.Open(PUBLIC_DEFS.ProjArchiv, False)
+            Dim text As String = doc.MainDocumentPart.Document.Body.InnerText
+            Assert.Contains("Fan coil unit CRS ECM 20 - 2-pipe system (1 coil) Coil with 3 rows", text)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub SectionNameHelpersCleanTheNameBeforeTheTag()
         Dim u = GetType(vbvar).GetField("u", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
         Dim f = GetType(vbvar).GetField("F", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
