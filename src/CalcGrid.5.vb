@@ -100,7 +100,7 @@ Partial Friend Class CalcGrid
         Dim ImgStream As Stream
         ImgStream = Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream(a)
         Dim Img As Drawing.Bitmap = New Bitmap(ImgStream)
-        a = My.Computer.FileSystem.SpecialDirectories.CurrentUserApplicationData & "\DRAWING.JPG"
+        a = IO.Path.Combine(My.Computer.FileSystem.SpecialDirectories.CurrentUserApplicationData, "DRAWING.JPG")
         Img.Save(a, System.Drawing.Imaging.ImageFormat.Jpeg)
     End Sub
 

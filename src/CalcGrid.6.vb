@@ -329,7 +329,7 @@ Partial Friend Class CalcGrid
             Exit Sub
         End If
         Dim LogoBmp As New Bitmap(ResStream)
-        File_Path = My.Computer.FileSystem.SpecialDirectories.CurrentUserApplicationData & "\LOGO.jpg"
+        File_Path = IO.Path.Combine(My.Computer.FileSystem.SpecialDirectories.CurrentUserApplicationData, "LOGO.jpg")
         LogoBmp.Save(File_Path, System.Drawing.Imaging.ImageFormat.Jpeg)
     End Sub
 

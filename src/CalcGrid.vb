@@ -555,7 +555,7 @@ Partial Friend Class CalcGrid
         ' The logo is written to the user's application data folder, overwritten on each export,
         ' and read back from there. The path has no "PELNEDOR.", so Novacode_Picture loads it from
         ' disk.
-        Dim image_path As String = My.Computer.FileSystem.SpecialDirectories.CurrentUserApplicationData & "\CARRIER_EUROVENT_Verde2.jpg"
+        Dim image_path As String = IO.Path.Combine(My.Computer.FileSystem.SpecialDirectories.CurrentUserApplicationData, "CARRIER_EUROVENT_Verde2.jpg")
         bitm.Save(image_path, System.Drawing.Imaging.ImageFormat.Jpeg)
         ' Factor 4 shows the logo at a quarter of its pixel size.
         Dim Image_Width As Single = 4
@@ -574,7 +574,7 @@ Partial Friend Class CalcGrid
 
         Para_2.InsertText("CARRIER participates in the ECP program for Fan Coil Units (Ducted and non Ducted). The certified performances, conditions and the certification of the software must be verified at: ", False, Format)
 
-        Dim h As New System.Uri("http:\\www.eurovent-Certification.com")
+        Dim h As New System.Uri("http://www.eurovent-Certification.com")
 
         Dim HyperLink As Hyperlink = documentDocX.AddHyperlink("http:\\www.eurovent-Certification.com", h)
 

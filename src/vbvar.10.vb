@@ -94,7 +94,7 @@ Partial Module vbvar
                     ' DRAWING.JPG. From here on Chemin points to that file.
                     stream = Assembly.GetExecutingAssembly().GetManifestResourceStream(Chemin)
                     I = New Bitmap(stream)
-                    Chemin = My.Computer.FileSystem.SpecialDirectories.CurrentUserApplicationData & "\DRAWING.JPG"
+                    Chemin = IO.Path.Combine(My.Computer.FileSystem.SpecialDirectories.CurrentUserApplicationData, "DRAWING.JPG")
                     I.Save(Chemin, System.Drawing.Imaging.ImageFormat.Jpeg)
                 End If
 

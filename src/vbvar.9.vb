@@ -454,7 +454,7 @@ Partial Module vbvar
         If PicFile.Contains("PELNEDOR.") Then
             Dim myStream As Stream = Assembly.GetExecutingAssembly().GetManifestResourceStream(PicFile)
             Dim bmp As New Bitmap(myStream)
-            PicFile = My.Computer.FileSystem.SpecialDirectories.CurrentUserApplicationData & "\DRAWING.jpg"
+            PicFile = IO.Path.Combine(My.Computer.FileSystem.SpecialDirectories.CurrentUserApplicationData, "DRAWING.jpg")
             bmp.Save(PicFile, Imaging.ImageFormat.Jpeg)
 
         ElseIf Not File.Exists(PicFile) Then

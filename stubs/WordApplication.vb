@@ -349,7 +349,9 @@ Namespace OfficeStandIns
         Friend Sub New(blocks As List(Of Object))
             Me.blocks = blocks
         End Sub
+        ''' <summary>Fails, as Word does, on a file that is not there.</summary>
         Public Sub AddPicture(FileName As String, LinkToFile As Object, SaveWithDocument As Object, Left As Single, Top As Single, Width As Single, Height As Single)
+            If Not File.Exists(FileName) Then Throw New FileNotFoundException("The picture file is not there.", FileName)
             blocks.Add(String.Format("[picture {0}, {1:0} x {2:0} pt]", Path.GetFileName(FileName), Width, Height))
         End Sub
     End Class

@@ -183,9 +183,11 @@ Public Class CalcGridWindowTests
         Esc(g)
     End Sub
 
+    ''' <summary>As CARRIER: its logo and the Eurovent picture go in (an error box is answered, so a fault fails the test).</summary>
     <Fact>
     Public Sub BothWordButtonsWriteTheDocxAndOpenIt()
-        Dim g As CalcGrid = OpenWindow(1)
+        Dim g As CalcGrid = OpenWindow(1, "CARRIER")
+        Dim box As Timer = Answer("OK")
         For Each b As Button In {g.Cmd_WORD_EXPORT_VISIB, g.Cmd_WORD_EXPORT_INVISIB}
             IO.File.Delete(PUBLIC_DEFS.ProjArchiv)
             b.PerformClick()
@@ -193,21 +195,27 @@ Public Class CalcGridWindowTests
                 Dim text As String = doc.MainDocumentPart.Document.InnerText
                 Assert.Contains("Operating conditions - heating", text)
                 Assert.Contains("SK 40", text)
+                Assert.Equal(2, doc.MainDocumentPart.ImageParts.Count())
             End Using
         Next
+        box.Stop()
         Assert.Equal(2, Logged("xdg-open", 2).Count(Function(l) l.EndsWith(".docx")))
         Esc(g)
     End Sub
 
+    ''' <summary>As SYROTOR: its logo goes in (the box of a missing logo is answered, so a fault fails the test).</summary>
     <Fact>
     Public Sub XlsxExportWritesTheTable()
-        Dim g As CalcGrid = OpenWindow(1)
+        Dim g As CalcGrid = OpenWindow(1, "SYROTOR")
+        Dim box As Timer = Answer("OK")
         g.CmdExcel.PerformClick()
+        box.Stop()
         Assert.EndsWith(".XLSX", PUBLIC_DEFS.ProjArchiv)
         Using doc = DocumentFormat.OpenXml.Packaging.SpreadsheetDocument.Open(PUBLIC_DEFS.ProjArchiv, False)
             Dim sheet As String = doc.WorkbookPart.WorksheetParts.First().Worksheet.InnerText
             Assert.Contains("SK 40", sheet)
             Assert.Contains("Operating conditions - cooling", sheet)
+            Assert.Single(doc.WorkbookPart.WorksheetParts.First().DrawingsPart.ImageParts)
         End Using
         Esc(g)
     End Sub

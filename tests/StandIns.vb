@@ -9,7 +9,10 @@ Friend Module StandIns
 
     Private ReadOnly TempBase As String = IO.Path.GetTempPath()
 
-    ''' <summary>Makes Folder (a new one when none is named) the TMPDIR and the current folder, with stubs/ first on PATH.</summary>
+    ''' <summary>
+    ''' Makes Folder (a new one when none is named) the TMPDIR and the current folder, with stubs/ first on PATH, and
+    ''' drops the pictures an earlier run saved in the user's data folder, where the outputs read them back.
+    ''' </summary>
     Public Function RecordInto(Optional ByVal Folder As String = Nothing, <CallerFilePath> Optional ByVal Here As String = "") As String
         If Folder Is Nothing Then Folder = IO.Path.Combine(TempBase, "pelnedor_" & Guid.NewGuid().ToString("N"))
         IO.Directory.CreateDirectory(Folder)
@@ -18,6 +21,9 @@ Friend Module StandIns
         Environment.SetEnvironmentVariable("PATH", stubs & ":" & String.Join(":", others))
         Environment.SetEnvironmentVariable("TMPDIR", Folder)
         Environment.CurrentDirectory = Folder
+        For Each f As String In {"LOGO.jpg", "DRAWING.JPG", "DRAWING.jpg", "CARRIER_EUROVENT_Verde2.jpg"}
+            IO.File.Delete(IO.Path.Combine(FileIO.SpecialDirectories.CurrentUserApplicationData, f))
+        Next
         Return Folder
     End Function
 

@@ -44,13 +44,35 @@ Public Class WordExcelTests
         Next
     End Sub
 
+    ''' <summary>The pictures of the document as the Word stand-in lists them: the first-page header's, the header's, then the body's.</summary>
+    Private Shared Function Pictures(ByVal Document As String) As String()
+        Return IO.File.ReadAllLines(Document).Where(Function(l) l.StartsWith("[picture ")).ToArray()
+    End Function
+
+    ''' <summary>With the drawing on: the user's logo from the current folder in both headers, and the drawing.</summary>
     <Fact>
     Public Sub OfferToWordVisibleShowsTheDocument()
         Dim record As String = LoadSampleAndRecordCalls()
+        PUBLIC_DEFS.InOff.StampoDISE = 1
         vbvar.FaiTestoStampa(vbvar.OUT_TYPE.MS_WORD_VISIB)
         Dim c() As String = TheCall(record)
         Assert.Equal("xdg-open", c(0))
         AssertWholeOffer(IO.File.ReadAllText(c(1)))
+        Assert.Equal({"[picture logo.bmp, 29 x 49 pt]", "[picture logo.bmp, 29 x 49 pt]", "[picture DRAWING.jpg, 482 x 729 pt]"}, Pictures(c(1)))
+    End Sub
+
+    ''' <summary>A user's embedded logo in both headers, and the drawing (JALRAREL's own).</summary>
+    <Theory>
+    <InlineData("FAIR", "110 x 19")>
+    <InlineData("TRANE", "150 x 50")>
+    <InlineData("JALRAREL", "124 x 42")>
+    Public Sub OfferToWordPutsTheUsersLogoInBothHeadersAndTheDrawing(ByVal User As String, ByVal LogoSize As String)
+        Dim record As String = LoadSampleAndRecordCalls()
+        PUBLIC_DEFS.PROG_USER = User
+        PUBLIC_DEFS.InOff.StampoDISE = 1
+        vbvar.FaiTestoStampa(vbvar.OUT_TYPE.MS_WORD_VISIB)
+        Dim logo As String = "[picture DRAWING.JPG, " & LogoSize & " pt]"
+        Assert.Equal({logo, logo, "[picture DRAWING.jpg, 482 x 729 pt]"}, Pictures(TheCall(record)(1)))
     End Sub
 
     <Fact>
