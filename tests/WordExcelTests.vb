@@ -61,18 +61,19 @@ Public Class WordExcelTests
         Assert.Equal({"[picture logo.bmp, 29 x 49 pt]", "[picture logo.bmp, 29 x 49 pt]", "[picture DRAWING.jpg, 482 x 729 pt]"}, Pictures(c(1)))
     End Sub
 
-    ''' <summary>A user's embedded logo in both headers, and the drawing (JALRAREL's own).</summary>
+    ''' <summary>A user's logo in both headers, and the drawings (JALRAREL's and MELREMEX's own; MELREMEX's of each position).</summary>
     <Theory>
-    <InlineData("FAIR", "110 x 19")>
-    <InlineData("TRANE", "150 x 50")>
-    <InlineData("JALRAREL", "124 x 42")>
-    Public Sub OfferToWordPutsTheUsersLogoInBothHeadersAndTheDrawing(ByVal User As String, ByVal LogoSize As String)
+    <InlineData("FAIR", "DRAWING.JPG, 110 x 19", 1)>
+    <InlineData("TRANE", "DRAWING.JPG, 150 x 50", 1)>
+    <InlineData("JALRAREL", "DRAWING.JPG, 124 x 42", 1)>
+    <InlineData("MELREMEX", "logo.bmp, 29 x 49", 3)>
+    Public Sub OfferToWordPutsTheUsersLogoInBothHeadersAndTheDrawing(ByVal User As String, ByVal Logo As String, ByVal Drawings As Integer)
         Dim record As String = LoadSampleAndRecordCalls()
         PUBLIC_DEFS.PROG_USER = User
         PUBLIC_DEFS.InOff.StampoDISE = 1
         vbvar.FaiTestoStampa(vbvar.OUT_TYPE.MS_WORD_VISIB)
-        Dim logo As String = "[picture DRAWING.JPG, " & LogoSize & " pt]"
-        Assert.Equal({logo, logo, "[picture DRAWING.jpg, 482 x 729 pt]"}, Pictures(TheCall(record)(1)))
+        Dim header As String = "[picture " & Logo & " pt]"
+        Assert.Equal({header, header}.Concat(Enumerable.Repeat("[picture DRAWING.jpg, 482 x 729 pt]", Drawings)), Pictures(TheCall(record)(1)))
     End Sub
 
     <Fact>
