@@ -1164,6 +1164,9 @@ SKIP_RECCCC:
 
             For j As Short = iRow To LastRow
 
+                ' Every row shows its code, FAIR's too, whose row tests are skipped.
+                SigACC_Sab = Trim(TABLE_DATA(j)(_Col_ALFA_SIGLA_SAB))
+
                 If Not ((IS_SK() Or IS_SKECM() Or IS_SKJECM()) And IsUser("FAIR")) Then
 
 
@@ -1182,7 +1185,6 @@ SKIP_RECCCC:
                     End If
 
                     SigACC = Trim(TABLE_DATA(j)(_Col_MAG_CODE_SAB))
-                    SigACC_Sab = Trim(TABLE_DATA(j)(_Col_ALFA_SIGLA_SAB))
                     DESCR = Trim(TABLE_DATA(j)(_Col_DESCR))
                     PriceSab = Val(TABLE_DATA(j)(_Col_Price))
                     FlkAccNum = Val(TABLE_DATA(j)(_Col_ACC_NUM))
@@ -1328,7 +1330,7 @@ NEXT_ONE:
 
                     AccGridNumOfItems = AccGridNumOfItems + 1
                     AcsoryRecno(AccGridNumOfItems) = j + 1
-                    AcsorySIGLA(AccGridNumOfItems) = Trim(TABLE_DATA(j)(_Col_ALFA_SIGLA_SAB))
+                    AcsorySIGLA(AccGridNumOfItems) = SigACC_Sab
                     Set_Accessory_Pieces(j + 1, 1)
 
                 Else
