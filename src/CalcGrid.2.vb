@@ -47,9 +47,10 @@ Partial Friend Class CalcGrid
 
         Dim CreatingRows As List(Of DataGridViewRow) = Nothing
         Dim AddNewRows As Boolean = False
-        ' New rows are collected and added with a single AddRange; when the grid already has
-        ' enough rows, the existing ones are overwritten in place.
+        ' New rows are collected and added with a single AddRange, in place of the fewer rows an
+        ' earlier fill left; when the grid already has enough rows, they are overwritten in place.
         If PUBLIC_DEFS.NumOfRows > grd.Rows.Count Then
+            grd.Rows.Clear()
             CreatingRows = New List(Of DataGridViewRow)
             AddNewRows = True
         End If
@@ -207,6 +208,11 @@ Partial Friend Class CalcGrid
             ' For OutType 6 only the file name is needed, so OpenArchDat is not called.
             If (OutType = 6) Then Exit Sub
             OpenArchDat()
+            ' A file that cannot be opened is reported and counts as not chosen.
+            If Err.Number <> 0 Then
+                Parm.PressedKey = 10
+                MsgBox(Err.Description)
+            End If
         End With
     End Sub
 

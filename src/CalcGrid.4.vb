@@ -141,6 +141,7 @@ Partial Friend Class CalcGrid
                 Dim NEW_Calc_Grid_THREE_SPEEDS = New CalcGrid()
                 NEW_Calc_Grid_THREE_SPEEDS.SHOW_DETAILS_3SPEEDS = True
                 NEW_Calc_Grid_THREE_SPEEDS.ShowDialog()
+                NEW_Calc_Grid_THREE_SPEEDS.Dispose()
             End If
         Catch ex As Exception
             MsgBox(ex.ToString)
@@ -493,6 +494,7 @@ Partial Friend Class CalcGrid
         im_X = PDF2_PageWidth - im_w - 0.5
         im_Y = PDF2_PageHeight - im_H - 0.5
         Contents.DrawImage(oPage, im_X, im_Y, im_w, im_H)
+        uiImage.Dispose()
     End Sub
 
     Private Sub PDF2_START_TABLE()

@@ -35,7 +35,7 @@ Partial Friend Class CalcGrid
             EUROVENT_X = PDF2_PageWidth - 0.5 - Box_Wid 'Calculate the position of the note 
             Foot_Note.AddText(ArialBold, TxtHeig, DrawStyle.Normal, "CONTOSO participates in the ECP program for Fan Coil Units (Ducted and non Ducted). The certified performances, conditions and the certification of the software must be verified at: ")
 
-            Dim HTTP As String = "http:\\www.eurovent-Certification.com"
+            Dim HTTP As String = "http://www.eurovent-Certification.com"
             Dim ArialBold_Italic As PdfFont = PdfFont.CreatePdfFont(Document, "Arial", FontStyle.Italic, True)
             Foot_Note.AddText(ArialBold_Italic, TxtHeig, DrawStyle.Normal, Drawing.Color.Blue, HTTP, HTTP)
             a = vbCrLf & EUROVENT_CERTIFIED & "  --  Software " & ProgramVersionEUROVENT
@@ -68,6 +68,7 @@ Partial Friend Class CalcGrid
                 ' the note at PDF_Y + 0.5.
                 Dim Img_y As Single = PDF_Y + 0.5 - Img_Height - 0.05
                 Contents.DrawImage(oPdfImg, Img_x, Img_y, Img_Width, Img_Height)
+                oImage.Dispose() : S.Dispose()
             End If
         Else
             If ATLAS_PROGRAM_VERSION Then
@@ -102,6 +103,7 @@ Partial Friend Class CalcGrid
         Dim Img As Drawing.Bitmap = New Bitmap(ImgStream)
         a = IO.Path.Combine(My.Computer.FileSystem.SpecialDirectories.CurrentUserApplicationData, "DRAWING.JPG")
         Img.Save(a, System.Drawing.Imaging.ImageFormat.Jpeg)
+        Img.Dispose() : ImgStream.Dispose()
     End Sub
 
     'Adds a picture to a Word document, at the location of the insertion point
@@ -158,8 +160,6 @@ Partial Friend Class CalcGrid
         'This section is the same for everyone 
         Dim mySection As Object
         mySection = ThisDocument.Sections(1).Footers(1)
-        ' 2 aligns the page number to the right.
-        mySection.PageNumbers.Add(2)
         With mySection.Range
             .Font.Bold = -1
             .Font.Size = 12
@@ -173,6 +173,8 @@ Partial Friend Class CalcGrid
             End If
             .ParagraphFormat.Alignment = 1
         End With
+        ' 2 aligns the page number to the right. It is added after the text, which would replace it.
+        mySection.PageNumbers.Add(2)
     End Sub
 
     Private Sub WORD_PrintOneLin(ByVal Print_Accessory As Short)
@@ -232,6 +234,7 @@ Partial Friend Class CalcGrid
         ' The logo is saved to the current directory under its resource name, which is where the
         ' Dir check looks for it.
         ApBuffer.Save(NameIm, System.Drawing.Imaging.ImageFormat.Jpeg)
+        ApBuffer.Dispose()
 
         ' The size is in points: 78 wide by about 42.7 high.
         WidIm = 12 * 6.5
@@ -257,8 +260,9 @@ Partial Friend Class CalcGrid
                 If Dir(NameIm) = "" Then
                     MsgBox("image file missing")
                 Else
-                    ' The anchor for an inline picture is the range in which it is inserted.
-                    SecHead.Shapes.AddPicture(NameIm, False, True, 0, 0, WidIm, HigIm)
+                    ' The anchor for an inline picture is the range in which it is inserted. Word
+                    ' takes a bare name from its own folder, so it gets the full path.
+                    SecHead.Shapes.AddPicture(IO.Path.GetFullPath(NameIm), False, True, 0, 0, WidIm, HigIm)
                 End If
             End If
         End With

@@ -262,13 +262,16 @@ Partial Friend Class CalcGrid
             ScaleFactor = CSng(ScaleFactor / 1.4)
             SourceBmp = New Bitmap(LogoPath)
             ScaledBmp = New Bitmap(CInt(SourceBmp.Width / ScaleFactor), CInt(SourceBmp.Height / ScaleFactor))
-            Graphics.FromImage(ScaledBmp).DrawImage(SourceBmp, 0, 0, ScaledBmp.Width + 1, ScaledBmp.Height + 1)
+            Using gr As Graphics = Graphics.FromImage(ScaledBmp)
+                gr.DrawImage(SourceBmp, 0, 0, ScaledBmp.Width + 1, ScaledBmp.Height + 1)
+            End Using
             Using ms As New MemoryStream()
                 ScaledBmp.Save(ms, System.Drawing.Imaging.ImageFormat.Png)
                 ms.Close()
                 ' MemoryStream.ToArray still returns the data after Close.
                 ImageBytes = ms.ToArray()
             End Using
+            SourceBmp.Dispose() : ScaledBmp.Dispose()
             LogoPicture = New SLPicture(ImageBytes, ImagePartType.Png)
             LogoPicture.SetPosition(1, 1)
             XLSX_Document.InsertPicture(LogoPicture)
@@ -331,6 +334,7 @@ Partial Friend Class CalcGrid
         Dim LogoBmp As New Bitmap(ResStream)
         File_Path = IO.Path.Combine(My.Computer.FileSystem.SpecialDirectories.CurrentUserApplicationData, "LOGO.jpg")
         LogoBmp.Save(File_Path, System.Drawing.Imaging.ImageFormat.Jpeg)
+        LogoBmp.Dispose() : ResStream.Dispose()
     End Sub
 
 

@@ -329,6 +329,7 @@ Partial Friend Class CalcGrid
 
 
             bmp.Save(memStream, System.Drawing.Imaging.ImageFormat.Png)
+            bmp.Dispose()
 
             ' AddImage must read from the start of the stream; after Save the position is at the
             ' end.
@@ -557,6 +558,7 @@ Partial Friend Class CalcGrid
         ' disk.
         Dim image_path As String = IO.Path.Combine(My.Computer.FileSystem.SpecialDirectories.CurrentUserApplicationData, "CARRIER_EUROVENT_Verde2.jpg")
         bitm.Save(image_path, System.Drawing.Imaging.ImageFormat.Jpeg)
+        bitm.Dispose() : stream.Dispose()
         ' Factor 4 shows the logo at a quarter of its pixel size.
         Dim Image_Width As Single = 4
 
@@ -576,7 +578,7 @@ Partial Friend Class CalcGrid
 
         Dim h As New System.Uri("http://www.eurovent-Certification.com")
 
-        Dim HyperLink As Hyperlink = documentDocX.AddHyperlink("http:\\www.eurovent-Certification.com", h)
+        Dim HyperLink As Hyperlink = documentDocX.AddHyperlink("http://www.eurovent-Certification.com", h)
 
         Dim P_Hyper As Novacode.Paragraph
         P_Hyper = Para_2.InsertParagraphAfterSelf("")

@@ -50,7 +50,8 @@ Public Class CalcGridWindowTests
 
     ''' <summary>
     ''' While a modal window runs, clicks the buttons named in Answers, in turn, in the window that
-    ''' shows them (the save dialog, a message box).
+    ''' shows them (the save dialog, a message box); after the tick, as a click that opens another
+    ''' modal window would hold up the ticks.
     ''' </summary>
     Private Shared Function Answer(ByVal ParamArray Answers() As String) As Timer
         Dim t As New Timer With {.Interval = 200}
@@ -60,7 +61,7 @@ Public Class CalcGridWindowTests
                 For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
                     If n >= Answers.Length Then t.Stop() : Return
                     Dim b = AllControls(f).OfType(Of Button)().FirstOrDefault(Function(c) c.Visible AndAlso c.Text.Replace("&", "") = Answers(n))
-                    If b IsNot Nothing Then n += 1 : b.PerformClick() : Return
+                    If b IsNot Nothing Then n += 1 : f.BeginInvoke(New Action(AddressOf b.PerformClick)) : Return
                 Next
             End Sub
         t.Start()
@@ -151,6 +152,23 @@ Public Class CalcGridWindowTests
         Assert.Contains("    1 SK 10 Speed 1  168  1155", text)
         Assert.Contains("Demo Climate Sales Ltd", text)
         Assert.Contains("Eurovent certified performance", text)
+        Esc(g)
+    End Sub
+
+    ''' <summary>A file held open elsewhere: the export says so, keeps nothing chosen and writes nothing.</summary>
+    <Fact>
+    Public Sub TxtExportToAFileThatCannotBeOpenedSaysSo()
+        Dim g As CalcGrid = OpenWindow(1)
+        Dim file As String = IO.Path.Combine(Folder, "held.txt")
+        IO.File.WriteAllText(file, "kept")
+        Using held As New IO.FileStream(file, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.None)
+            g.SaveFileDialog1.FileName = file
+            Dim t As Timer = Answer("Save", "OK", "OK")
+            g.CmdExport.PerformClick()
+            t.Stop()
+        End Using
+        Assert.Equal(4, PUBLIC_DEFS.Parm.PressedKey)
+        Assert.DoesNotContain("SK 40", IO.File.ReadAllText(file))
         Esc(g)
     End Sub
 
