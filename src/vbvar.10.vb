@@ -96,6 +96,7 @@ Partial Module vbvar
                     I = New Bitmap(stream)
                     Chemin = IO.Path.Combine(My.Computer.FileSystem.SpecialDirectories.CurrentUserApplicationData, "DRAWING.JPG")
                     I.Save(Chemin, System.Drawing.Imaging.ImageFormat.Jpeg)
+                    I.Dispose() : stream.Dispose()
                 End If
 
                 If Chemin <> "" Then
@@ -124,7 +125,6 @@ Partial Module vbvar
     Private Sub WORD_PRINT_FOOT_NOTE()
         Dim bk, sh As Object
         bk = ThisDocument.Sections(1).Footers(1) 'PRINT the footnote  01/01/16
-        bk.PageNumbers.Add(2)
         sh = bk.Range
         sh.Font.Bold = -1 : sh.Font.Size = 10
 
@@ -133,6 +133,8 @@ Partial Module vbvar
 
         sh.ParagraphFormat.Alignment = 1
         sh = Nothing
+        ' The page number goes in after the text, which would replace it.
+        bk.PageNumbers.Add(2)
 
         ' Footers(2) is the first-page footer. Without this block the first page would lack the
         ' certification line.

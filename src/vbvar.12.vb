@@ -364,6 +364,8 @@ Partial Module vbvar
 
             If IsUser("JALRAREL") Then
                 Lx = 1482 : Ly = 498
+            ElseIf IsUser("FAIR") Then
+                Using Logo As New Bitmap(LogoFile) : Lx = Logo.Width : Ly = Logo.Height : End Using
             ElseIf IsUser("QUAVEVEL") Then
                 Lx = 408 : Ly = 150
             ElseIf IsUser("MELREMEX") Then

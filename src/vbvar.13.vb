@@ -83,11 +83,12 @@ Partial Module vbvar
         Dim Imagefrombytestoinsert As Byte()
 
         Using strimm As New IO.MemoryStream()
-            Nuova_Immagine.Save(strimm, System.Drawing.Imaging.ImageFormat.Bmp)
+            Nuova_Immagine.Save(strimm, System.Drawing.Imaging.ImageFormat.Png)
             ' A closed MemoryStream still returns its contents from ToArray.
             strimm.Close()
             Imagefrombytestoinsert = strimm.ToArray
         End Using
+        g.Dispose() : Nuova_Immagine.Dispose() : backgroundpic.Dispose()
 
         Dim pic As New SpreadsheetLight.Drawing.SLPicture(Imagefrombytestoinsert, ImagePartType.Png)
         pic.SetPosition(1, 1)

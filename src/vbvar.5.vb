@@ -397,6 +397,7 @@ Stampa_Accessori:
             ' The image is re-encoded as PNG, and the stream is rewound because Save leaves its
             ' position at the end.
             img.Save(stream, System.Drawing.Imaging.ImageFormat.Png)
+            img.Dispose()
             stream.Seek(0, System.IO.SeekOrigin.Begin)
 
             Dim Image_disk = documentDocX.AddImage(stream)
@@ -634,7 +635,7 @@ Stampa_Accessori:
                 Dim r_height = documentDocX.PageHeight - 7
                 ' Both sizes are given, so factor 1 does not resize the image.
                 myImage = Novacode_Picture(DrawingXL, 1, r_width, r_height)
-                DOCX_Current_Paragraph.AppendPicture(myImage)
+                If myImage IsNot Nothing Then DOCX_Current_Paragraph.AppendPicture(myImage)
                 DOCX_Current_Paragraph.Alignment = Novacode.Alignment.center
 
                 ' No break after the last position, which avoids a trailing empty page.

@@ -468,6 +468,7 @@ Partial Module vbvar
     Contents.DrawImage(IMAGE, L, T, W, H)
     Contents.DrawRectangle(L, T, W, H, PdfFileWriter.PaintOp.Stroke)
     Contents.RestoreGraphicsState()
+    Photo.Dispose()
   End Sub
 
   Private Sub PDF2_END_DOC()
@@ -609,6 +610,7 @@ Partial Module vbvar
 
         Contents.DrawImage(IMAGE, L, T, W, H)
         Contents.RestoreGraphicsState()
+        Photo.Dispose() : StreamToImage.Dispose()
       End If
       ' The file must be complete before it is opened or printed.
       Document.CreateFile()

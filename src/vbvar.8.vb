@@ -536,8 +536,8 @@ Partial Module vbvar
                     SendPrn()
                 Else
                     F = F & vbTab & Trim(sstringa)
-                    If Len(RTrim(F)) > x + i - 1 Then
-                        F = F + Mid(F, x + i)
+                    If Len(RTrim(u)) > x + i - 1 Then
+                        F = F + Mid(u, x + i)
                     End If
                     If LefPack Then F = LTrim(F)
                     SendPrn()

@@ -52,6 +52,8 @@ Partial Module vbvar
             End If
         Else
             F = ""
+            i = u.IndexOf(" ")
+            If i > 0 Then u = u.Substring(0, i)
         End If
         u = Trim(u.Replace("#", " "))
         F = F.Replace(":", " ")
@@ -418,17 +420,19 @@ Partial Module vbvar
 
             ' One-second pauses let Word finish before Close and Quit, while DoEvents keeps the
             ' form responsive.
-            Dim t3 As Double = DateAndTime.Timer + 1
-            Do While DateAndTime.Timer < t3
+            Dim t3 As Date = Now.AddSeconds(1)
+            Do While Now < t3
                 System.Windows.Forms.Application.DoEvents()
+                Threading.Thread.Sleep(10)
             Loop
             Dim SaveChanges As Integer
             ' 0 closes without saving and without a prompt.
             SaveChanges = 0
             ThisDocument.Close(SaveChanges)
-            t3 = DateAndTime.Timer + 1
-            Do While DateAndTime.Timer < t3
+            t3 = Now.AddSeconds(1)
+            Do While Now < t3
                 System.Windows.Forms.Application.DoEvents()
+                Threading.Thread.Sleep(10)
             Loop
 
             Dim SaveChanges_ As Integer
@@ -456,6 +460,7 @@ Partial Module vbvar
             Dim bmp As New Bitmap(myStream)
             PicFile = IO.Path.Combine(My.Computer.FileSystem.SpecialDirectories.CurrentUserApplicationData, "DRAWING.jpg")
             bmp.Save(PicFile, Imaging.ImageFormat.Jpeg)
+            bmp.Dispose() : myStream.Dispose()
 
         ElseIf Not File.Exists(PicFile) Then
             Exit Sub

@@ -150,7 +150,7 @@ Namespace OfficeStandIns
             Return Tuple.Create(Integer.Parse(address.Substring(k), CultureInfo.InvariantCulture), col)
         End Function
 
-        ''' <summary>The sheet as CSV in the temp folder (formulas as their text); returns its path.</summary>
+        ''' <summary>The sheet as CSV in the temp folder (formulas as their text), a line of each picture after it; returns its path.</summary>
         Friend Function Write(book As String) As String
             Dim maxRow As Integer = 0, maxCol As Integer = 0
             For Each key In CellData.Keys
@@ -176,6 +176,9 @@ Namespace OfficeStandIns
                 Next
                 sb.AppendLine(String.Join(",", fields))
             Next
+            For Each p In Pictures
+                sb.AppendLine(p)
+            Next
             Dim file As String = Path.Combine(Path.GetTempPath(), book & "_" & Name & ".csv")
             IO.File.WriteAllText(file, sb.ToString())
             Return file
@@ -188,7 +191,7 @@ Namespace OfficeStandIns
             Me.pictures = pictures
         End Sub
         Public Sub AddPicture(Filename As String, LinkToFile As Object, SaveWithDocument As Object, Left As Single, Top As Single, Width As Single, Height As Single)
-            pictures.Add(Filename)
+            pictures.Add(String.Format(CultureInfo.InvariantCulture, "[picture {0}, {1:0} x {2:0} pt]", Path.GetFileName(Filename), Width, Height))
         End Sub
     End Class
 

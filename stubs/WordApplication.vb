@@ -381,6 +381,7 @@ Namespace OfficeStandIns
         Friend Sub New(kind As String)
             Me.kind = kind
             Shapes = New WordShapes(pictures)
+            PageNumbers = New WordPageNumbers(story)
         End Sub
         Public ReadOnly Property Range As WordRange
             Get
@@ -388,7 +389,7 @@ Namespace OfficeStandIns
             End Get
         End Property
         Public ReadOnly Property Shapes As WordShapes
-        Public ReadOnly Property PageNumbers As New WordPageNumbers
+        Public ReadOnly Property PageNumbers As WordPageNumbers
         Friend Sub WriteTo(sb As StringBuilder)
             If story.Text.Length = 0 AndAlso pictures.Count = 0 Then Exit Sub
             sb.AppendLine("[" & kind & "] " & story.Text.ToString().Replace(vbCr, Environment.NewLine))
@@ -398,11 +399,18 @@ Namespace OfficeStandIns
         End Sub
     End Class
 
+    ''' <summary>
+    ''' Word puts the page number in a frame of the header or footer text, which a later Text of the
+    ''' whole range replaces; here it is {PAGE} in that text.
+    ''' </summary>
     Public Class WordPageNumbers
-        Friend ReadOnly Added As New List(Of Integer)
-        ''' <summary>Adds page numbers at the given alignment (2 = right).</summary>
+        Private ReadOnly story As WordStory
+        Friend Sub New(story As WordStory)
+            Me.story = story
+        End Sub
+        ''' <summary>Adds the page number at the given alignment (2 = right).</summary>
         Public Sub Add(Optional PageNumberAlignment As Integer = 2)
-            Added.Add(PageNumberAlignment)
+            story.Text.Append("{PAGE}")
         End Sub
     End Class
 

@@ -59,6 +59,9 @@ Public Class WordExcelTests
         Assert.Equal("xdg-open", c(0))
         AssertWholeOffer(IO.File.ReadAllText(c(1)))
         Assert.Equal({"[picture logo.bmp, 29 x 49 pt]", "[picture logo.bmp, 29 x 49 pt]", "[picture DRAWING.jpg, 482 x 729 pt]"}, Pictures(c(1)))
+        ' The footer, the last story written, keeps its page number.
+        Dim text As String = IO.File.ReadAllText(c(1))
+        Assert.Contains("{PAGE}", text.Substring(text.IndexOf("[footer] ")))
     End Sub
 
     ''' <summary>A user's logo in both headers, and the drawings (JALRAREL's and MELREMEX's own; MELREMEX's of each position).</summary>
@@ -99,6 +102,15 @@ Public Class WordExcelTests
         Assert.Contains(",""CRS ECM 20 cased, vertical"",,,,,,,,CRS ECM 20,CRSE20,1150,1,=L18*M18,30,""=ROUND((N18*(100-O18)/100),1)""", rows)
         Assert.Contains(",Total amount,,,,,,,,,,,,=SUM(N11:N18),,=SUM(P11:P18)", rows)
         Assert.Contains(",,,Demo Climate Sales Ltd,,,,,,,,,,,,", rows)
+    End Sub
+
+    ''' <summary>FAIR's logo at its own size (the placeholder's 300 x 100) over its factor.</summary>
+    <Fact>
+    Public Sub OfferToExcelSizesFairsLogo()
+        Dim record As String = LoadSampleAndRecordCalls()
+        PUBLIC_DEFS.PROG_USER = "FAIR"
+        vbvar.XLS_EXPORT()
+        Assert.Contains("[picture LOGO.JPG, 33 x 11 pt]", IO.File.ReadAllLines(TheCall(record)(1)))
     End Sub
 
     <Fact>
