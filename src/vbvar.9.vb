@@ -420,8 +420,8 @@ Partial Module vbvar
 
             ' One-second pauses let Word finish before Close and Quit, while DoEvents keeps the
             ' form responsive.
-            Dim t3 As Date = Now.AddSeconds(1)
-            Do While Now < t3
+            Dim t3 As Date = Date.UtcNow.AddSeconds(1)
+            Do While Date.UtcNow < t3
                 System.Windows.Forms.Application.DoEvents()
                 Threading.Thread.Sleep(10)
             Loop
@@ -429,8 +429,8 @@ Partial Module vbvar
             ' 0 closes without saving and without a prompt.
             SaveChanges = 0
             ThisDocument.Close(SaveChanges)
-            t3 = Now.AddSeconds(1)
-            Do While Now < t3
+            t3 = Date.UtcNow.AddSeconds(1)
+            Do While Date.UtcNow < t3
                 System.Windows.Forms.Application.DoEvents()
                 Threading.Thread.Sleep(10)
             Loop
