@@ -79,31 +79,31 @@ Module A_JALRAREL
             ' The electronic board is checked second, so with both options set A is 2.
             If (ESECUZ And CVP_CodeOf(CVP_indexof_RemoteControl)) <> 0 Then A = 1
             If (ESECUZ And CVP_CodeOf(CVP_indexof_MBelectronicBoard)) <> 0 Then A = 2
-            Dim dummyB As Integer = IIf((ESECUZ And CVP_CodeOf(CVP_indexof_ElectricHeater)) = 0, 0, 1)
-            Dim dummyJ As Integer = 0
+            Dim IDX_HEATER As Integer = IIf((ESECUZ And CVP_CodeOf(CVP_indexof_ElectricHeater)) = 0, 0, 1)
+            Dim IDX_VALVE As Integer = 0
             ' The three-way valve is checked last, so it wins over the two-way valve when both
             ' bits are set.
-            If (ESECUZ And CVP_CodeOf(CVP_indexof_TwoWayValve)) <> 0 Then dummyJ = 1
-            If (ESECUZ And CVP_CodeOf(CVP_indexof_ThreeWayValve)) <> 0 Then dummyJ = 2
+            If (ESECUZ And CVP_CodeOf(CVP_indexof_TwoWayValve)) <> 0 Then IDX_VALVE = 1
+            If (ESECUZ And CVP_CodeOf(CVP_indexof_ThreeWayValve)) <> 0 Then IDX_VALVE = 2
 
-            JALRAREL_MODELDESCR = JALRAREL_CVP_MODELDESCR(0, CC, mdIdx - 1, dummyJ, A, dummyB)
-            JALRAREL_MODEL = JALRAREL_CVP_MODELS(CC, mdIdx - 1, dummyJ, A, dummyB)
+            JALRAREL_MODELDESCR = JALRAREL_CVP_MODELDESCR(0, CC, mdIdx - 1, IDX_VALVE, A, IDX_HEATER)
+            JALRAREL_MODEL = JALRAREL_CVP_MODELS(CC, mdIdx - 1, IDX_VALVE, A, IDX_HEATER)
         End If
 
 
         If Is_CFF_ECM() Then
 
             Dim IDX_COIL As Integer = 0
-            Dim dummyF As Integer = 0
-            Dim dummyB As Integer = 0
-            Dim dummyJ As Integer = 0
+            Dim IDX_CONTROL As Integer = 0
+            Dim IDX_HEATER As Integer = 0
+            Dim IDX_VALVE As Integer = 0
 
-            DECODE_CFF_JALRAREL_ESECUZ(IDX_COIL, dummyF, dummyB, dummyJ)
+            DECODE_CFF_JALRAREL_ESECUZ(IDX_COIL, IDX_CONTROL, IDX_HEATER, IDX_VALVE)
 
             ' MODEL must be assigned first because the description is built with the model code in
             ' front.
-            JALRAREL_MODEL = JALRAREL_CFF_MODELS(IDX_COIL, mdIdx - 1, dummyF, dummyB, dummyJ)
-            JALRAREL_MODELDESCR = JALRAREL_MODEL & " " & JALRAREL_CFF_MODELDESCR(0, IDX_COIL, mdIdx - 1, dummyF, dummyB, dummyJ)
+            JALRAREL_MODEL = JALRAREL_CFF_MODELS(IDX_COIL, mdIdx - 1, IDX_CONTROL, IDX_HEATER, IDX_VALVE)
+            JALRAREL_MODELDESCR = JALRAREL_MODEL & " " & JALRAREL_CFF_MODELDESCR(0, IDX_COIL, mdIdx - 1, IDX_CONTROL, IDX_HEATER, IDX_VALVE)
         End If
 
         If Is_CCN() Then
@@ -131,11 +131,11 @@ Module A_JALRAREL
         End If
         If Is_SK() Or Is_SKECM() Then
             Dim IDX_SK_ESECUZ As Integer = inp(ActualPos).Esecuz - 1
-            Dim dummyCC As Integer = IIf(Is_SK(), 0, 1)
+            Dim CC As Integer = IIf(Is_SK(), 0, 1)
             ' SK tables are indexed with mdIdx as it is, without the "- 1" used for the other
             ' series.
-            JALRAREL_MODELDESCR = JALRAREL_SK_MODELDESCR(mdIdx, CoilType - 1, IDX_SK_ESECUZ, dummyCC)
-            JALRAREL_MODEL = JALRAREL_SK_MODELS(mdIdx, CoilType - 1, IDX_SK_ESECUZ, dummyCC)
+            JALRAREL_MODELDESCR = JALRAREL_SK_MODELDESCR(mdIdx, CoilType - 1, IDX_SK_ESECUZ, CC)
+            JALRAREL_MODEL = JALRAREL_SK_MODELS(mdIdx, CoilType - 1, IDX_SK_ESECUZ, CC)
         End If
 
         If Is_SKJECM() Then
@@ -309,21 +309,21 @@ Module A_JALRAREL
 
         JALRAREL_START_ROW = 2
         JALRAREL_END_ROW = 7
-        Dim dummy As Short
+        Dim first As Short
         ' Each Table_Col_* is the offset of its column from START_COL, counted from 0. With
         ' START_COL "A", a price column "K" gives 10.
-        dummy = Col_Idx_Base1(JALRAREL_START_COL)
-        Table_Col_MAG_CODE_ELLELIA = Col_Idx_Base1(JALRAREL_Col_MAG_CODE_ELLELIA) - dummy
-        Table_Col_ALFA_SIGLA_JALRAREL = Col_Idx_Base1(JALRAREL_Col_ALFA_SIGLA_JALRAREL) - dummy
-        Table_Col_DESCR = Col_Idx_Base1(JALRAREL_Col_DESCR) - dummy
-        Table_Col_Price = Col_Idx_Base1(JALRAREL_Col_Price) - dummy
-        Table_Col_VERSION = Col_Idx_Base1(JALRAREL_Col_VERSION) - dummy
+        first = Col_Idx_Base1(JALRAREL_START_COL)
+        Table_Col_MAG_CODE_ELLELIA = Col_Idx_Base1(JALRAREL_Col_MAG_CODE_ELLELIA) - first
+        Table_Col_ALFA_SIGLA_JALRAREL = Col_Idx_Base1(JALRAREL_Col_ALFA_SIGLA_JALRAREL) - first
+        Table_Col_DESCR = Col_Idx_Base1(JALRAREL_Col_DESCR) - first
+        Table_Col_Price = Col_Idx_Base1(JALRAREL_Col_Price) - first
+        Table_Col_VERSION = Col_Idx_Base1(JALRAREL_Col_VERSION) - first
 
-        Table_Col_SIZE1 = Col_Idx_Base1(JALRAREL_Col_SIZE1) - dummy
-        Table_Col_SIZE2 = Col_Idx_Base1(JALRAREL_Col_SIZE2) - dummy
-        Table_Col_PIPE = Col_Idx_Base1(JALRAREL_Col_PIPE) - dummy
-        Table_Col_ALARM = Col_Idx_Base1(JALRAREL_Col_ALARM) - dummy
-        Table_Col_ACC_NUM = Col_Idx_Base1(JALRAREL_Col_ACC_NUM) - dummy
+        Table_Col_SIZE1 = Col_Idx_Base1(JALRAREL_Col_SIZE1) - first
+        Table_Col_SIZE2 = Col_Idx_Base1(JALRAREL_Col_SIZE2) - first
+        Table_Col_PIPE = Col_Idx_Base1(JALRAREL_Col_PIPE) - first
+        Table_Col_ALARM = Col_Idx_Base1(JALRAREL_Col_ALARM) - first
+        Table_Col_ACC_NUM = Col_Idx_Base1(JALRAREL_Col_ACC_NUM) - first
     End Sub
 
 
