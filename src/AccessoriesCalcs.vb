@@ -6,7 +6,7 @@ Module AccessoriesCalcs
     Public AcsoryRecno(300) As Short
     Public AcsorySIGLA(300) As String
     Private MSGs_2T_4T(300) As String
-    Private MSGs_Valvs(300) As String
+    Private MSGs_CoilSizes(300) As String
     Private ORDINAM(300) As Long
     Public AcsoryOriginalOrder As Boolean
     Public AccGridNumOfItems As Short
@@ -39,8 +39,8 @@ Module AccessoriesCalcs
     ''' the first failed test.
     ''' </summary>
     Public Sub AccessoriesFillData()
-        Dim Serie_string As String
-        Dim Serie_string_CodMag As String
+        Dim Sizes2T_List As String
+        Dim Sizes4T_List As String
         Dim Four_T_Version_ As String
         Dim Two_T_Version_ As String
         Dim Warning_For_Case_where_coil_type_and_main_coil_sizes_differ As String
@@ -49,7 +49,7 @@ Module AccessoriesCalcs
         Dim Ordinam_Long As Long
         Dim Tmp As Short
         Dim VERS As String
-        Dim StrTmp, Versione, VersionAbb, ValveVers As String
+        Dim StrTmp, Versione, VersionAbb, VersFirstChar As String
         Dim SelType As Short
         Dim VerMB As Boolean
         Dim VerElecRes As Boolean
@@ -62,8 +62,8 @@ Module AccessoriesCalcs
             Why_Not = ""
 
             'reset since fmSteps has not been called yet
-            Serie_string = ""
-            Serie_string_CodMag = ""
+            Sizes2T_List = ""
+            Sizes4T_List = ""
             Four_T_Version_ = ""
             Two_T_Version_ = ""
 
@@ -99,7 +99,6 @@ Module AccessoriesCalcs
                 Why_Not = ""
 
                 Versione = ""
-                SelType = -1
 
 
                 ' Dealer and series tests jump straight to NEXT_STEP_ACCS, so only the first such
@@ -162,7 +161,6 @@ Module AccessoriesCalcs
                 End If
 
 
-                Dim tmpString As String
                 ' Only the first matching branch of this chain applies. Every user who is none of
                 ' the named ones must have GARREREL = "S".
                 If IsUser("JALRAREL") Then
@@ -189,8 +187,7 @@ Module AccessoriesCalcs
                     End If
                 ElseIf IsUser("QUAVEVEL") Then
                     Why_Not = "not for QUAVEVEL"
-                    tmpString = Trim(AccLin.SIGLA_USER)
-                    If tmpString = "" Then 'assume the product is not available
+                    If Trim(AccLin.SIGLA_USER) = "" Then 'assume the product is not available
                         SelType = 0
                         AddWhy_Not()
                         GoTo NEXT_STEP_ACCS
@@ -391,8 +388,8 @@ Module AccessoriesCalcs
                 End If
 
                 '--------------------------------
-                Serie_string = ""
-                Serie_string_CodMag = ""
+                Sizes2T_List = ""
+                Sizes4T_List = ""
                 Four_T_Version_ = ""
                 Two_T_Version_ = ""
 
@@ -400,44 +397,44 @@ Module AccessoriesCalcs
                 ' Each series reads its own 2-pipe and 4-pipe size lists. Series not named here
                 ' leave both lists empty and go straight to NO_4T_NO_2T_SERIES.
                 If IS_CRC() Or IS_CRC_ECM() Then
-                    Serie_string = AccLin.Sizes2T_CRC
+                    Sizes2T_List = AccLin.Sizes2T_CRC
                 End If
 
                 If IS_CRSO() Or IS_CRS_ECM() Then
-                    Serie_string = AccLin.Sizes2T_SLIM
+                    Sizes2T_List = AccLin.Sizes2T_SLIM
                 End If
 
                 If IS_CRR() Or IS_CFR() Or IS_CFF_ECM() Then
-                    Serie_string = AccLin.Sizes2T_CRR
+                    Sizes2T_List = AccLin.Sizes2T_CRR
                 End If
 
                 If IS_CRT() Or IS_CRTECM() Then
-                    Serie_string = AccLin.Sizes2T_CRT
+                    Sizes2T_List = AccLin.Sizes2T_CRT
                 End If
 
                 '4 TUBI
                 If IS_CRC() Or IS_CRC_ECM() Then
-                    Serie_string_CodMag = AccLin.Sizes4T_CRC
+                    Sizes4T_List = AccLin.Sizes4T_CRC
                 End If
 
                 If IS_CRSO() Or IS_CRS_ECM() Then
-                    Serie_string_CodMag = AccLin.Sizes4T_SLIM
+                    Sizes4T_List = AccLin.Sizes4T_SLIM
                 End If
 
                 If IS_CRT() Or IS_CRTECM() Then
-                    Serie_string_CodMag = AccLin.Sizes4T_CRT
+                    Sizes4T_List = AccLin.Sizes4T_CRT
                 End If
 
-                Serie_string = Trim(Serie_string)
-                Serie_string_CodMag = Trim(Serie_string_CodMag)
+                Sizes2T_List = Trim(Sizes2T_List)
+                Sizes4T_List = Trim(Sizes4T_List)
 
-                If Serie_string = "" And Serie_string_CodMag = "" Then GoTo NO_4T_NO_2T_SERIES
+                If Sizes2T_List = "" And Sizes4T_List = "" Then GoTo NO_4T_NO_2T_SERIES
 
                 ' An empty 2-pipe list marks a 4-pipe-only item, which is dropped when NumOfCoils
                 ' = 1. An empty 4-pipe list marks a 2-pipe-only item, which is dropped when
                 ' NumOfCoils = 2. From here on failed tests do not jump, so every failing reason
                 ' is collected, joined by " / ".
-                If Serie_string = "" Then
+                If Sizes2T_List = "" Then
                     Why_Not = "For 4T"
                     ' only for 4T
                     If inp(ActualPos).NumOfCoils = 1 Then
@@ -446,7 +443,7 @@ Module AccessoriesCalcs
                         AddWhy_Not()
                     End If
                     Four_T_Version_ = "[4T]"
-                ElseIf Serie_string_CodMag = "" Then
+                ElseIf Sizes4T_List = "" Then
                     Why_Not = "For 2T"
                     ' only for 2T
                     If inp(ActualPos).NumOfCoils = 2 Then
@@ -459,8 +456,8 @@ Module AccessoriesCalcs
                     ' With both lists present, the size digits must appear in the list for the
                     ' coil count in use.
                     If mdIdx_Limit >= 0 Then
-                        Why_Not = "not for 2T size " & CStr(mdIdx_Limit)
-                        If InStr(Serie_string, Trim(Format(mdIdx_Limit, ""))) < 1 Then
+                        Why_Not = "not for 2T size " & mdIdx_Limit
+                        If InStr(Sizes2T_List, Trim(Format(mdIdx_Limit, ""))) < 1 Then
                             SelType = 0
                             AddWhy_Not()
                         End If
@@ -469,8 +466,8 @@ Module AccessoriesCalcs
                 ElseIf inp(ActualPos).NumOfCoils = 2 Then
 
                     If mdIdx_Limit >= 0 Then
-                        Why_Not = "not for 4T size " & CStr(mdIdx_Limit)
-                        If InStr(Serie_string_CodMag, Trim(Format(mdIdx_Limit, ""))) < 1 Then
+                        Why_Not = "not for 4T size " & mdIdx_Limit
+                        If InStr(Sizes4T_List, Trim(Format(mdIdx_Limit, ""))) < 1 Then
                             SelType = 0
                             AddWhy_Not()
                         End If
@@ -485,12 +482,12 @@ NO_4T_NO_2T_SERIES:
                 ' "2 3" give "(Main coil sizes 1 2 3; additional coil sizes 2 3)", which is stored
                 ' with the grid item.
                 If inp(ActualPos).NumOfCoils <> 1 Then
-                    If Not (Serie_string = "" Or Serie_string_CodMag = "") Then
-                        If Not Serie_string = Serie_string_CodMag Then
+                    If Not (Sizes2T_List = "" Or Sizes4T_List = "") Then
+                        If Not Sizes2T_List = Sizes4T_List Then
 
                             Warning_For_Case_where_coil_type_and_main_coil_sizes_differ = _
-                            "(Main coil sizes " & Serie_string & _
-                            "; additional coil sizes " & Serie_string_CodMag & ")"
+                            "(Main coil sizes " & Sizes2T_List & _
+                            "; additional coil sizes " & Sizes4T_List & ")"
                         End If
                     End If
                 End If
@@ -526,11 +523,11 @@ NO_4T_NO_2T_SERIES:
                 If SZ1 <> 0 Then
                     If mdIdx_Limit >= 0 Then
                         If mdIdx_Limit < SZ1 Then
-                            Why_Not = "not for size " & CStr(mdIdx_Limit)
+                            Why_Not = "not for size " & mdIdx_Limit
                             SelType = 0
                             AddWhy_Not()
                         ElseIf mdIdx_Limit > SZ2 Then
-                            Why_Not = "not for size " & CStr(mdIdx_Limit)
+                            Why_Not = "not for size " & mdIdx_Limit
                             SelType = 0
                             AddWhy_Not()
                         End If
@@ -713,17 +710,16 @@ NO_4T_NO_2T_SERIES:
                     End If
 
                 End If
-                ValveVers = Left(VERS, 1)
+                VersFirstChar = Left(VERS, 1)
                 If IS_IVIO_CODE = False Then
 
                     ' A VERS starting with "-" means any version. An empty VERS does not: if a
                     ' version code is set, the item is dropped. Example: VERS "IV-IO-" keeps units
                     ' with version "IO".
-                    If (ValveVers <> "-" And ValveVers <> " ") Then
+                    If (VersFirstChar <> "-" And VersFirstChar <> " ") Then
                         If Versione <> "" Then
                             If InStr(VERS, Versione & "-") <= 0 Then
-                                ValveVers = Versione
-                                Why_Not = "not for version " & ValveVers
+                                Why_Not = "not for version " & Versione
                                 SelType = 0
                                 AddWhy_Not()
                             End If
@@ -760,7 +756,7 @@ NEXT_STEP_ACCS:
                 ' applies.
                 If SelType = 0 Then
                     Call Set_Accessory_Pieces(AcsryRecNum, 0)
-                    GoTo SKIP_RECCCC
+                    GoTo SKIP_REC
                 Else
 
                     ' The grid holds 300 items at most. Further passing records are left out of
@@ -778,16 +774,16 @@ NEXT_STEP_ACCS:
                             StrTmp = Trim(AccLin.SIGLA)
                         End If
                         MSGs_2T_4T(AccGridNumOfItems) = Four_T_Version_ & Two_T_Version_
-                        MSGs_Valvs(AccGridNumOfItems) = Warning_For_Case_where_coil_type_and_main_coil_sizes_differ
+                        MSGs_CoilSizes(AccGridNumOfItems) = Warning_For_Case_where_coil_type_and_main_coil_sizes_differ
                         AcsorySIGLA(AccGridNumOfItems) = StrTmp
                     Else
                         'exit coz the max number of technical nodes reached
                         Call Set_Accessory_Pieces(AcsryRecNum, 0)
-                        GoTo SKIP_RECCCC
+                        GoTo SKIP_REC
                     End If
                 End If
 
-SKIP_RECCCC:
+SKIP_REC:
             Next AcsryRecNum
 
             '-----------------------------------
@@ -925,12 +921,12 @@ SKIP_RECCCC:
     ''' </summary>
     Public Sub Set_Accessory_Pieces(ByRef i As Short, ByRef pieces As Short)
         Try
-            Dim SB4 As Integer
+            Dim HighByte As Integer
             Dim iacc As Integer
             Dim Pcs_code As String
             Dim Pcs_code_larger_than_255 As String
             Dim Installation_Software_Code As Integer
-            Dim large_integer_equiv_to_255 As Integer
+            Dim MaxPieces As Integer
 
             Pcs_code = Chr(0)
             Pcs_code_larger_than_255 = Chr(0)
@@ -956,12 +952,12 @@ SKIP_RECCCC:
                         iacc = pieces
                         ' The cap is 65280, so the high byte never exceeds 255 and the low byte is
                         ' 0 at the cap.
-                        large_integer_equiv_to_255 = 255 * 256
-                        If iacc > large_integer_equiv_to_255 Then iacc = large_integer_equiv_to_255
+                        MaxPieces = 255 * 256
+                        If iacc > MaxPieces Then iacc = MaxPieces
                         If iacc < 0 Then iacc = 0
-                        SB4 = Int(iacc / 256)    'convert  the number of pieces to a string
-                        iacc = iacc - SB4 * 256  'compose of 2 bytes
-                        Pcs_code_larger_than_255 = Chr(SB4)
+                        HighByte = Int(iacc / 256)    'convert  the number of pieces to a string
+                        iacc = iacc - HighByte * 256  'compose of 2 bytes
+                        Pcs_code_larger_than_255 = Chr(HighByte)
                         Pcs_code = Chr(iacc)
                     End If
                 End If
@@ -1043,7 +1039,7 @@ SKIP_RECCCC:
     Public Function Give_Acc_Pieces(ByVal i As Short) As Integer
         Dim Pcs_code As String
         Dim Pcs_code_larger_than_255 As String
-        Dim acc_num As Integer
+        Dim pieces As Integer
         Dim Installation_Software_Code As Short
         If (i <= 0) Then
             Give_Acc_Pieces = 0
@@ -1059,17 +1055,17 @@ SKIP_RECCCC:
             ' count is not kept.
             If Installation_Software_Code < 5 Then
                 'null checksum => not installed
-                acc_num = Val(Pcs_code)
+                pieces = Val(Pcs_code)
             Else
                 If Installation_Software_Code < 9 Then
-                    acc_num = Asc(Pcs_code)
+                    pieces = Asc(Pcs_code)
                 Else
                     ' Inverse of the two-byte split in Set_Accessory_Pieces.
-                    acc_num = Asc(Pcs_code) + Asc(Pcs_code_larger_than_255) * 256
+                    pieces = Asc(Pcs_code) + Asc(Pcs_code_larger_than_255) * 256
                 End If
             End If
 
-            Give_Acc_Pieces = acc_num
+            Give_Acc_Pieces = pieces
 
         End If
 
@@ -1129,13 +1125,10 @@ SKIP_RECCCC:
             Dim DESCR As String = ""
             Dim PriceSab As String = ""
             Dim FlkAccNum As Integer
-            Dim iRow As Integer = 0
             ' Rows 0 to END_ROW - START_ROW inclusive are read. Example: start 5 and end 10 give
             ' six rows.
             Dim LastRow As Object = NEW_ACC_END_ROW - NEW_ACC_START_ROW
             Dim PIPE_ As Object = ""
-            Dim CIST_Numeric_CODES As New List(Of Integer)
-            Dim CIST_Motors_CODES As New List(Of Integer)
 
 
             ' For FAIR with SK, SK ECM or SKJ ECM the size stays mdIdx. The row tests below are
@@ -1162,7 +1155,7 @@ SKIP_RECCCC:
 
             End If
 
-            For j As Short = iRow To LastRow
+            For j As Short = 0 To LastRow
 
                 ' Every row shows its code, FAIR's too, whose row tests are skipped.
                 SigACC_Sab = Trim(TABLE_DATA(j)(_Col_ALFA_SIGLA_SAB))
