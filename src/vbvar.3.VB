@@ -154,7 +154,7 @@ Partial Module vbvar
                 F = "\"
 				SendPrn()
 
-				Dim JJKKLL3 As String = "0.00"
+				Dim priceFormat As String = "0.00"
 
 				If PUBLIC_DEFS.AccesoriesSelection = True Then
 					PREZ_TOT_LIST = 0
@@ -183,11 +183,11 @@ Partial Module vbvar
                     PREZ_TOT_NET = PrezzoTot_NET
 
                     For iisss As Short = 2 To TABS_NUM
-                        If iisss = 2 Then F = Format(ValueToPrint, JJKKLL3)
+                        If iisss = 2 Then F = Format(ValueToPrint, priceFormat)
                         If iisss = 3 Then F = Format(NumToPrint, "0")
-                        If iisss = 4 Then F = Format(PrezzoTot_LIST, JJKKLL3)
-                        If iisss = 5 Then F = Format(100 - (Sconto * 100), JJKKLL3)
-                        If iisss = 6 Then F = Format(PrezzoTot_NET, JJKKLL3)
+                        If iisss = 4 Then F = Format(PrezzoTot_LIST, priceFormat)
+                        If iisss = 5 Then F = Format(100 - (Sconto * 100), priceFormat)
+                        If iisss = 6 Then F = Format(PrezzoTot_NET, priceFormat)
 
                         Dim RangeOK As Boolean
                         RangeOK = True
@@ -260,11 +260,11 @@ Partial Module vbvar
                         PREZ_TOT_NET = PREZ_TOT_NET + PrezzoTot_NET
 
                         For iisss As Short = 2 To TABS_NUM
-                            If iisss = 2 Then F = Format(ValueToPrint, JJKKLL3)
+                            If iisss = 2 Then F = Format(ValueToPrint, priceFormat)
                             If iisss = 3 Then F = Format(NumToPrint, "0")
-                            If iisss = 4 Then F = Format(PrezzoTot_LIST, JJKKLL3)
-                            If iisss = 5 Then F = Format(100 - (Sconto * 100), JJKKLL3)
-                            If iisss = 6 Then F = Format(PrezzoTot_NET, JJKKLL3)
+                            If iisss = 4 Then F = Format(PrezzoTot_LIST, priceFormat)
+                            If iisss = 5 Then F = Format(100 - (Sconto * 100), priceFormat)
+                            If iisss = 6 Then F = Format(PrezzoTot_NET, priceFormat)
 
                             Dim RangeOK As Boolean
                             RangeOK = True
@@ -297,7 +297,7 @@ Partial Module vbvar
 				F = Wtabelle2.FramLin()
                 SendPrn()
 
-                F = Format(PREZ_TOT_LIST, JJKKLL3)
+                F = Format(PREZ_TOT_LIST, priceFormat)
                 LinSavedToLin_2 = F
 
                 If (InOff.StampoPrezNet And InOff.StampoPrezGross) <> 0 Then
@@ -308,7 +308,7 @@ Partial Module vbvar
 
                 If InOff.StampoPrezGross Then SendPrn()
 
-                F = Format(PREZ_TOT_NET, JJKKLL3)
+                F = Format(PREZ_TOT_NET, priceFormat)
                 LinSavedToLin_2 = F
 
                 If (InOff.StampoPrezNet And InOff.StampoPrezGross) <> 0 Then
