@@ -125,22 +125,22 @@ Partial Module vbvar
                     F = ""
                     Dim RangeOK As Boolean
 
-                    For iisss As Short = 1 To TABS_NUM
+                    For col As Short = 1 To TABS_NUM
                         RangeOK = True
 
                         If (InOff.StampoPrezNet And InOff.StampoPrezGross) = 0 Then
                             If InOff.StampoPrezGross Then
-                                If iisss > 4 Then RangeOK = False
+                                If col > 4 Then RangeOK = False
                             ElseIf InOff.StampoPrezNet Then
-                                If iisss = 2 Then RangeOK = False
-                                If iisss = 4 Then RangeOK = False
-                                If iisss = 5 Then RangeOK = False
+                                If col = 2 Then RangeOK = False
+                                If col = 4 Then RangeOK = False
+                                If col = 5 Then RangeOK = False
                             End If
                         End If
                         
                         If RangeOK Then
-                            F = F & Trim(LinValueSplit(iisss - 1))
-                            If iisss < TABS_NUM Then F = F & tb
+                            F = F & Trim(LinValueSplit(col - 1))
+                            If col < TABS_NUM Then F = F & tb
                         End If
 
 					Next
@@ -182,27 +182,27 @@ Partial Module vbvar
                     PREZ_TOT_LIST = PrezzoTot_LIST
                     PREZ_TOT_NET = PrezzoTot_NET
 
-                    For iisss As Short = 2 To TABS_NUM
-                        If iisss = 2 Then F = Format(ValueToPrint, priceFormat)
-                        If iisss = 3 Then F = Format(NumToPrint, "0")
-                        If iisss = 4 Then F = Format(PrezzoTot_LIST, priceFormat)
-                        If iisss = 5 Then F = Format(100 - (Sconto * 100), priceFormat)
-                        If iisss = 6 Then F = Format(PrezzoTot_NET, priceFormat)
+                    For col As Short = 2 To TABS_NUM
+                        If col = 2 Then F = Format(ValueToPrint, priceFormat)
+                        If col = 3 Then F = Format(NumToPrint, "0")
+                        If col = 4 Then F = Format(PrezzoTot_LIST, priceFormat)
+                        If col = 5 Then F = Format(100 - (Sconto * 100), priceFormat)
+                        If col = 6 Then F = Format(PrezzoTot_NET, priceFormat)
 
                         Dim RangeOK As Boolean
                         RangeOK = True
                         If (InOff.StampoPrezNet And InOff.StampoPrezGross) = 0 Then
                             If InOff.StampoPrezGross Then
-                                If iisss > 4 Then RangeOK = False
+                                If col > 4 Then RangeOK = False
                             ElseIf InOff.StampoPrezNet Then
-                                If iisss = 2 Then RangeOK = False
-                                If iisss = 4 Then RangeOK = False
-                                If iisss = 5 Then RangeOK = False
+                                If col = 2 Then RangeOK = False
+                                If col = 4 Then RangeOK = False
+                                If col = 5 Then RangeOK = False
                             End If
                         End If
 
                         If RangeOK = True Then
-                            If iisss < TABS_NUM Then F = F & tb
+                            If col < TABS_NUM Then F = F & tb
 
                             SendPrn()
                         End If
@@ -259,26 +259,26 @@ Partial Module vbvar
                         PREZ_TOT_LIST = PREZ_TOT_LIST + PrezzoTot_LIST
                         PREZ_TOT_NET = PREZ_TOT_NET + PrezzoTot_NET
 
-                        For iisss As Short = 2 To TABS_NUM
-                            If iisss = 2 Then F = Format(ValueToPrint, priceFormat)
-                            If iisss = 3 Then F = Format(NumToPrint, "0")
-                            If iisss = 4 Then F = Format(PrezzoTot_LIST, priceFormat)
-                            If iisss = 5 Then F = Format(100 - (Sconto * 100), priceFormat)
-                            If iisss = 6 Then F = Format(PrezzoTot_NET, priceFormat)
+                        For col As Short = 2 To TABS_NUM
+                            If col = 2 Then F = Format(ValueToPrint, priceFormat)
+                            If col = 3 Then F = Format(NumToPrint, "0")
+                            If col = 4 Then F = Format(PrezzoTot_LIST, priceFormat)
+                            If col = 5 Then F = Format(100 - (Sconto * 100), priceFormat)
+                            If col = 6 Then F = Format(PrezzoTot_NET, priceFormat)
 
                             Dim RangeOK As Boolean
                             RangeOK = True
                             If (InOff.StampoPrezNet And InOff.StampoPrezGross) = 0 Then
                                 If InOff.StampoPrezGross Then
-                                    If iisss > 4 Then RangeOK = False
+                                    If col > 4 Then RangeOK = False
                                 ElseIf InOff.StampoPrezNet Then
-                                    If iisss = 2 Then RangeOK = False
-                                    If iisss = 4 Then RangeOK = False
-                                    If iisss = 5 Then RangeOK = False
+                                    If col = 2 Then RangeOK = False
+                                    If col = 4 Then RangeOK = False
+                                    If col = 5 Then RangeOK = False
                                 End If
                             End If
                             If RangeOK = True Then
-                                If iisss < TABS_NUM Then F = F & tb
+                                If col < TABS_NUM Then F = F & tb
 
                                 SendPrn()
                             End If
