@@ -335,18 +335,18 @@ Partial Module vbvar
                 AccLin_NEW = Accessory_Strings_From_Sheet(AcsryRecNum - 3)
             End If
         Else
-            Dim Fainded As Boolean = False
+            Dim found As Boolean = False
             Dim num As Integer
             For x As Integer = 0 To UBound(Accessory_Strings_From_Sheet)
                 num = CInt(Accessory_Strings_From_Sheet(x)(A_NEW_ACC._Col_ACC_NUM))
                 If AcsryRecNum = num Then
                     AccLin_NEW = Accessory_Strings_From_Sheet(x)
-                    Fainded = True
+                    found = True
                     Exit For
                 End If
             Next
 
-            If Fainded = False Then AccLin_NEW = Accessory_Strings_From_Sheet(0)
+            If found = False Then AccLin_NEW = Accessory_Strings_From_Sheet(0)
         End If
 
 
