@@ -372,27 +372,27 @@ Partial Module vbvar
         Return 0
     End Function
     Public Function accNam_NEW(ByVal CodeAlso As Short) As String
-        Dim DimA As String
+        Dim descr As String
         Dim Sigla As String
 
         If IsUser("SYROTOR") And (IS_CRSL() Or IS_CRSL_ECM()) Then
-            DimA = Trim(AccLin_NEW(A_NEW_ACC._Col_DESCR))
+            descr = Trim(AccLin_NEW(A_NEW_ACC._Col_DESCR))
             Dim desc_2 As String = Trim(AccLin_NEW(A_NEW_ACC._Col_DESCR + 1))
             Dim desc_3 As String = Trim(AccLin_NEW(A_NEW_ACC._Col_DESCR + 2))
-            If desc_2 <> "" Then DimA = DimA & ", " & desc_2
-            If desc_3 <> "" Then DimA = DimA & ", " & desc_3
+            If desc_2 <> "" Then descr = descr & ", " & desc_2
+            If desc_3 <> "" Then descr = descr & ", " & desc_3
 
         Else
-            DimA = Trim(AccLin_NEW(A_NEW_ACC._Col_DESCR))
+            descr = Trim(AccLin_NEW(A_NEW_ACC._Col_DESCR))
         End If
 
         If CodeAlso > 0 Then
             Sigla = Trim(AccLin_NEW(A_NEW_ACC._Col_ALFA_SIGLA_SAB))
             If Sigla <> "" Then
-                DimA = DimA & " (" & Sigla & ")"
+                descr = descr & " (" & Sigla & ")"
             End If
         End If
-        Return DimA
+        Return descr
     End Function
     Private Function Get_AccLin_NEW(ByVal a As String) As String
         If a = "SIGLA" Then
