@@ -394,14 +394,14 @@ Partial Module vbvar
         End If
         Return descr
     End Function
-    Private Function Get_AccLin_NEW(ByVal a As String) As String
-        If a = "SIGLA" Then
+    Private Function Get_AccLin_NEW(ByVal fieldName As String) As String
+        If fieldName = "SIGLA" Then
             Return AccLin_NEW(A_NEW_ACC._Col_ALFA_SIGLA_SAB)
 
-        ElseIf a = "PARTE" Then
+        ElseIf fieldName = "PARTE" Then
             Return AccLin_NEW(A_NEW_ACC._Col_MAG_CODE_SAB)
 
-        ElseIf a = "SIGLA_USER" Then
+        ElseIf fieldName = "SIGLA_USER" Then
             Return AccLin_NEW(A_NEW_ACC._Col_ALFA_SIGLA_SAB)
         Else
             Return ""
