@@ -451,8 +451,8 @@ Partial Module vbvar
 			Dim LINEA_SPEEDS As String
 			LINEA_SPEEDS = FramLin()
 
-			Dim iiwwd As String
-			iiwwd = " ####0"
+			Dim airFlowFormat As String
+			airFlowFormat = " ####0"
 			If (Selected_Speed_Range = InpPosSpeed_1_TO_10V Or Selected_Speed_Range = InpPosSpeed_ALL Or Selected_Speed_Range = InpPosSpeed_5Standard) And Not SCELTA() Then
                 Dim TABS_DISTANCE_DATA As Single() = New Single() {32, 42, 52, 62, 72, 82, 92, 102, 112, 122}
                 ReDim Preserve TABS_DISTANCE_DATA(NumOfSpeeds - 1)
@@ -460,7 +460,7 @@ Partial Module vbvar
                 SetTabStops_RTFBox(TABS_DISTANCE_DATA)
 
                 USE_TABS = True
-				u = iiwwd
+				u = airFlowFormat
 				F = Trim(DESCR_FLAT)
                 For SpeedIdx = FIRST_POS_OF_SPEEDS_SAVED To LAST_POS_OF_SPEEDS_SAVED
                     F = F & " " & H_SPEED_NAME(SpeedIdx)
@@ -529,7 +529,7 @@ Partial Module vbvar
 			End If
 			If IS_CCN() Or IS_CCN_ECM() Then Coil = 1
 			If (Selected_Speed_Range = InpPosSpeed_1_TO_10V Or Selected_Speed_Range = InpPosSpeed_ALL Or Selected_Speed_Range = InpPosSpeed_5Standard) And Not SCELTA() Then
-                u = iiwwd
+                u = airFlowFormat
                 For SpeedIdx = FIRST_POS_OF_SPEEDS_SAVED To LAST_POS_OF_SPEEDS_SAVED
                     GiveAirFlow()
                     LefPack = 0
