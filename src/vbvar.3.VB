@@ -619,16 +619,16 @@ Partial Module vbvar
             If DBA_InOut_LINES_RQRD Then PrintDBA(1, 3)
             If DBA_InOut_LINES_RQRD Then PrintDBA(1, 2)
 
-            Dim ImballoTipo As String
-            ImballoTipo = ""
-            Dim ImballoCode As String
-            ImballoCode = ""
-            Give_Dimensions(ImballoCode, f1, ImballoTipo)
+            Dim dimNote As String
+            dimNote = ""
+            Dim dimDescr As String
+            dimDescr = ""
+            Give_Dimensions(dimDescr, f1, dimNote)
             If f1 <> "" Then
                 F = "\"
                 SendPrn()
-                F = ImballoCode
-                If ImballoTipo <> "" Then F = F & " " & ImballoTipo
+                F = dimDescr
+                If dimNote <> "" Then F = F & " " & dimNote
                 SendPrn()
                 F = f1
                 SendPrn()
@@ -746,9 +746,9 @@ Partial Module vbvar
                 rows.Add(valueRow(DBA_TEXT(wp, io), Function(sp) DBA_VALS(wp, io, sp), "0.0"))
             End If
         Next
-        Dim ImballoTipo As String = "", ImballoCode As String = ""
-        Give_Dimensions(ImballoCode, f1, ImballoTipo)
-        If f1 <> "" Then rows.Add({Trim(ImballoCode & " " & ImballoTipo), f1})
+        Dim dimNote As String = "", dimDescr As String = ""
+        Give_Dimensions(dimDescr, f1, dimNote)
+        If f1 <> "" Then rows.Add({Trim(dimDescr & " " & dimNote), f1})
         If IsUser("OEM") Then
             Dim d1 As String = "", c1 As String = "", d2 As String = "", c2 As String = ""
             Give_Connections(d1, c1, d2, c2)
