@@ -635,28 +635,28 @@ Partial Module vbvar
             End If
 
             If IsUser("OEM") Then
-                Dim a4 As String
-                a4 = ""
-                Dim aa2 As String
-                aa2 = ""
-                Dim aa1 As String
-                aa1 = ""
-                Dim aa3 As String
-                aa3 = ""
+                Dim c1 As String
+                c1 = ""
+                Dim c2 As String
+                c2 = ""
+                Dim d1 As String
+                d1 = ""
+                Dim d2 As String
+                d2 = ""
 
-                Give_Connections(aa1, a4, aa3, aa2)
+                Give_Connections(d1, c1, d2, c2)
                 F = "\"
                 SendPrn()
-                F = aa1
+                F = d1
                 SendPrn()
-                F = a4
+                F = c1
                 SendPrn()
                 If NumOfCoils = 2 Then
                     F = "\"
                     SendPrn()
-                    F = aa3
+                    F = d2
                     SendPrn()
-                    F = aa2
+                    F = c2
                     SendPrn()
                 End If
             End If
