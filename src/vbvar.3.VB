@@ -106,11 +106,11 @@ Partial Module vbvar
                 SetTabStops_RTFBox(TABS_DISTANCE_DATA)
                 USE_TABS = True
 
-				Dim LinSavedToLin_2 As String
+				Dim netPriceTitle As String
                 F = Wtabelle2.FramLin() & " " & Valuta
-                LinSavedToLin_2 = Wtabelle2.FramLin() & " " & Valuta
+                netPriceTitle = Wtabelle2.FramLin() & " " & Valuta
 
-                If InOff.StampoPrezNet Then F = LinSavedToLin_2
+                If InOff.StampoPrezNet Then F = netPriceTitle
 				SendPrn()
 
                 F = "\"
@@ -298,7 +298,7 @@ Partial Module vbvar
                 SendPrn()
 
                 F = Format(PREZ_TOT_LIST, priceFormat)
-                LinSavedToLin_2 = F
+                netPriceTitle = F
 
                 If (InOff.StampoPrezNet And InOff.StampoPrezGross) <> 0 Then
                     F = tb & tb & tb & F
@@ -309,7 +309,7 @@ Partial Module vbvar
                 If InOff.StampoPrezGross Then SendPrn()
 
                 F = Format(PREZ_TOT_NET, priceFormat)
-                LinSavedToLin_2 = F
+                netPriceTitle = F
 
                 If (InOff.StampoPrezNet And InOff.StampoPrezGross) <> 0 Then
                     F = tb & tb & F
