@@ -298,7 +298,6 @@ Partial Module vbvar
                 SendPrn()
 
                 F = Format(PREZ_TOT_LIST, priceFormat)
-                netPriceTitle = F
 
                 If (InOff.StampoPrezNet And InOff.StampoPrezGross) <> 0 Then
                     F = tb & tb & tb & F
@@ -309,7 +308,6 @@ Partial Module vbvar
                 If InOff.StampoPrezGross Then SendPrn()
 
                 F = Format(PREZ_TOT_NET, priceFormat)
-                netPriceTitle = F
 
                 If (InOff.StampoPrezNet And InOff.StampoPrezGross) <> 0 Then
                     F = tb & tb & F
