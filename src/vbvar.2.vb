@@ -342,37 +342,37 @@ STAMPO_PUNTI: If OutType = OUT_TYPE.PDF2 Then PDF2_Commit_TextBox()
 
     Private Sub PrintModel()
         PDF2_SECTION_TYPE = PDF2_SECTION.Box_AddText
-        Dim Table3OK As Boolean
+        Dim pageBreakAdded As Boolean
         FrameParm(30)
 
-        Table3OK = False
+        pageBreakAdded = False
         ' PDF_Y falls as the page fills, so this is true only when something is already below the
         ' header. The page break goes only before the first model after a common description, and
         ' the flag is cleared so later models do not force one.
         If OutType = OUT_TYPE.PDF2 And PDF_Y < PDF_Y_UNDER_HEADER - 0.1F Then
             If Is_First_Page_And_Descr_Printed Then
                 PDF2_PAGE_BREAK() 'Add a page break
-                Table3OK = True
+                pageBreakAdded = True
             End If
             Is_First_Page_And_Descr_Printed = False
         ElseIf OutType = OUT_TYPE.MS_WORD_VISIB Or OutType = OUT_TYPE.MS_WORD_INVISIB Then
             If Is_First_Page_And_Descr_Printed Then
                 ' 7 is Word's page-break type.
                 Selection.InsertBreak(7) 'Add a page break
-                Table3OK = True
+                pageBreakAdded = True
             End If
             Is_First_Page_And_Descr_Printed = False
         ElseIf OutType = OUT_TYPE.DOCX Then
             If Is_First_Page_And_Descr_Printed Then
                 DOCX_PAGE_BREAK() 'Add a page break
-                Table3OK = True
+                pageBreakAdded = True
             End If
             Is_First_Page_And_Descr_Printed = False
             DOCX_Current_Paragraph.Alignment = Novacode.Alignment.left
         End If
         ' After a page break the two blank lines are left out, so the model starts at the top of
         ' the new page.
-        If Table3OK = False Then
+        If pageBreakAdded = False Then
             F = "\" : SendPrn()
             F = "\" : SendPrn()
         End If
