@@ -442,20 +442,20 @@ STAMPO_PUNTI: If OutType = OUT_TYPE.PDF2 Then PDF2_Commit_TextBox()
     End Sub
 
     Private Sub PrintAccessor()
-        Dim n As Integer, b As Boolean
+        Dim lastCode As Integer, isSelected As Boolean
         ' For GARRINIX nothing is scanned. Accessories print only when StampoCondiz is nonzero, and
         ' every listed record is treated as selected.
         If IsUser("GARRINIX") = True Then
             If InOff.StampoCondiz = 0 Then GoTo NO_ACCESSORIES
         Else
             trov = 0
-            n = GET_Num_Acc()
+            lastCode = GET_Num_Acc()
             ' For these families the selection scan runs to 1000 codes instead of GET_Num_Acc().
-            If IS_SKJECM() Or IS_CFR() Or IS_CFF_ECM() Then n = 1000
+            If IS_SKJECM() Or IS_CFR() Or IS_CFF_ECM() Then lastCode = 1000
 
-            For CodAcc = 1 To n
-                b = AccessoriesCalcs.IsAccSelected(CodAcc)
-                If b Then trov = -1 : Exit For
+            For CodAcc = 1 To lastCode
+                isSelected = AccessoriesCalcs.IsAccSelected(CodAcc)
+                If isSelected Then trov = -1 : Exit For
             Next CodAcc
             ' trov is a Short used as a flag, so it must hold -1 for True: Not -1 is 0, but Not 1
             ' would be -2 and still count as True, skipping the accessories even when one was
@@ -529,17 +529,17 @@ STAMPO_PUNTI: If OutType = OUT_TYPE.PDF2 Then PDF2_Commit_TextBox()
         Dim num As Int16 = GET_Num_Acc()
         For CodAcc = 1 To num
             If IS_NEW_ACC() Then
-                b = AccessoriesCalcs.IsAccSelected(CodAcc)
+                isSelected = AccessoriesCalcs.IsAccSelected(CodAcc)
                 ' New accessory records are offset by two: code 1 reads record 3.
                 AcsryRecNum = CShort(CodAcc + 2)
             ElseIf IsUser("GARRINIX") Then
                 AcsryRecNum = AccessoriesCalcs.AcsoryRecno(CodAcc)
-                b = True
+                isSelected = True
             Else
                 AcsryRecNum = CodAcc
-                b = AccessoriesCalcs.IsAccSelected(CodAcc)
+                isSelected = AccessoriesCalcs.IsAccSelected(CodAcc)
             End If
-            If b Then
+            If isSelected Then
                 GetFileAcsry()
                 Dim s As String = accNam(2)
                 ' Accessories with an empty name are skipped. In PDF2 the number comes from
