@@ -415,15 +415,15 @@ STAMPO_PUNTI: If OutType = OUT_TYPE.PDF2 Then PDF2_Commit_TextBox()
             ' Only sensible power prints the cooling line. For total power the line is read but
             ' not sent, and PR is used instead.
             If inp(ActualPos).IsSensPower Then
-                isng = inp(ActualPos).Raff.PS
+                CoolingPower = inp(ActualPos).Raff.PS
                 SendPrn() 'Cooling line'
             Else
-                isng = inp(ActualPos).Raff.PR
+                CoolingPower = inp(ActualPos).Raff.PR
             End If
 
             F = FramLin() : SendPrn()
             ' The value is divided by F860 and printed with no decimals. The unit follows UniMis.
-            u = "#####0" : ValToPrint = CSng(isng / F860) : Print2()
+            u = "#####0" : ValToPrint = CSng(CoolingPower / F860) : Print2()
             If UniMis Then F = "W" Else F = "kcal/h"
             SendPrn()
         Else

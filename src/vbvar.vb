@@ -125,7 +125,7 @@ Partial Module vbvar
     Dim js As Short
     Dim Power As Single
     Dim COND_WATER As Single
-    Dim isng As Single
+    Dim CoolingPower As Single
     Dim v As Single
     Dim ValToPrint As Single
     Dim PREZ_TOT_LIST As Double
