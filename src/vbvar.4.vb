@@ -16,12 +16,12 @@ Partial Module vbvar
 
         For SpeedPos As Short = FIRST_POS_OF_SPEEDS_SAVED To LAST_POS_OF_SPEEDS_SAVED
 
-            ' INCHE holds the inlet sound power for this speed. If any speed has a value above
-            ' zero, the separate inlet and outlet lines are printed.
-            Dim INCHE As Single
+            ' If any speed has an inlet sound power above zero, the separate inlet and outlet
+            ' lines are printed.
+            Dim inletSoundPower As Single
             ' With a single speed, every position from FIRST to LAST gets the same _1speed values.
             If NumOfSpeeds_Full = 1 Then
-                INCHE = DBAW_in_1speed
+                inletSoundPower = DBAW_in_1speed
                 DBA_VALS(2, 1, SpeedPos) = DBAW_1speed
                 DBA_VALS(2, 2, SpeedPos) = DBAW_in_1speed
                 DBA_VALS(2, 3, SpeedPos) = DBAW_out_1speed
@@ -29,7 +29,7 @@ Partial Module vbvar
                 DBA_VALS(1, 2, SpeedPos) = DBAp_in_1speed
                 DBA_VALS(1, 3, SpeedPos) = DBAp_out_1speed
             Else
-                INCHE = H_DBAW_in(SpeedPos)
+                inletSoundPower = H_DBAW_in(SpeedPos)
                 DBA_VALS(2, 1, SpeedPos) = H_DBAW(SpeedPos)
                 DBA_VALS(2, 2, SpeedPos) = H_DBAW_in(SpeedPos)
                 DBA_VALS(2, 3, SpeedPos) = H_DBAW_out(SpeedPos)
@@ -38,7 +38,7 @@ Partial Module vbvar
                 DBA_VALS(1, 3, SpeedPos) = H_DBAp_out(SpeedPos)
             End If
 
-            If INCHE > 0 Then
+            If inletSoundPower > 0 Then
                 DBA_InOut_LINES_RQRD = True
             End If
         Next SpeedPos
