@@ -735,7 +735,7 @@ NO_4T_NO_2T_SERIES:
 
                 Dim CodMAG As String = AccLin.PARTE
                 ' GARREREL needs a warehouse code in PARTE and a non-zero price in
-                ' SorteList_PRICES. A code missing from the list counts as price 0.
+                ' SortedList_PRICES. A code missing from the list counts as price 0.
                 If IsUser("GARREREL") Then
                     If CodMAG = "" Or CodMAG = "-" Then
                         Why_Not = " Cod Mag missing for version GARREREL or FR"
@@ -743,8 +743,8 @@ NO_4T_NO_2T_SERIES:
                         AddWhy_Not()
                     Else
                         Price_Sab = ""
-                        If SorteList_PRICES.ContainsKey(CodMAG) Then
-                            Price_Sab = SorteList_PRICES(CodMAG)
+                        If SortedList_PRICES.ContainsKey(CodMAG) Then
+                            Price_Sab = SortedList_PRICES(CodMAG)
                         End If
                         Why_Not = AccLin.SIGLA & " price=0 for version GARREREL or FR"
                         If Val(Price_Sab) = 0 Then
@@ -1310,8 +1310,8 @@ SKIP_RECCCC:
                             GoTo END_OF_ONE_ACCESS_VERIF
                         Else
                             Dim Price_Sab As String = ""
-                            If SorteList_PRICES.ContainsKey(CodMAG) Then
-                                Price_Sab = SorteList_PRICES(CodMAG)
+                            If SortedList_PRICES.ContainsKey(CodMAG) Then
+                                Price_Sab = SortedList_PRICES(CodMAG)
                             End If
                             If Val(Price_Sab) = 0 Then
                                 INCLUDED_ = False

@@ -36,7 +36,7 @@ Module WTAB_DATITEC2
     Public GlycolConc_from_Index() As Single = {0, 10, 20, 30}
 
     ' List prices by part code; filled for the users whose prices come from a price list.
-    Public SorteList_PRICES As New SortedList(Of String, String)
+    Public SortedList_PRICES As New SortedList(Of String, String)
 
     ' The options of a CVP (and CFF ECM) execution: Esecuz is the sum of the codes of its options.
     Public Const CVP_indexof_TwoWayValve As Integer = 1
@@ -73,12 +73,12 @@ Module WTAB_DATITEC2
         Next
     End Sub
 
-    ''' <summary>Loads SorteList_PRICES from a text file of "part code, tab, price" lines.</summary>
+    ''' <summary>Loads SortedList_PRICES from a text file of "part code, tab, price" lines.</summary>
     Public Sub LoadPriceList(ByVal FileName As String)
-        SorteList_PRICES.Clear()
+        SortedList_PRICES.Clear()
         For Each line As String In IO.File.ReadAllLines(FileName, System.Text.Encoding.UTF8)
             Dim cells() As String = line.Split(CChar(vbTab))
-            If cells.Length > 1 Then SorteList_PRICES(cells(0)) = cells(1)
+            If cells.Length > 1 Then SortedList_PRICES(cells(0)) = cells(1)
         Next
     End Sub
 

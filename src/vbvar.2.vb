@@ -614,7 +614,7 @@ NO_ACCESSORIES:
             Try
                 Dim sPrice As String
                 sPrice = ""
-                If WTAB_DATITEC2.SorteList_PRICES.ContainsKey(CodiceMagaz) Then sPrice = WTAB_DATITEC2.SorteList_PRICES(CodiceMagaz)
+                If WTAB_DATITEC2.SortedList_PRICES.ContainsKey(CodiceMagaz) Then sPrice = WTAB_DATITEC2.SortedList_PRICES(CodiceMagaz)
 
                 ' A code missing from the list leaves sPrice empty, and Val("") is 0, so the price
                 ' becomes 0 with no message. Only an exception sets error code 64, and then

@@ -361,7 +361,7 @@ Partial Module vbvar
                 Dim prz As Single = Val(AccLin_NEW(A_NEW_ACC._Col_Price))
                 If IsUser("GARREREL") = True Then
                     Dim pr_s As String = ""
-                    If WTAB_DATITEC2.SorteList_PRICES.ContainsKey(AccMagaz) = True Then pr_s = WTAB_DATITEC2.SorteList_PRICES.Item(AccMagaz)
+                    If WTAB_DATITEC2.SortedList_PRICES.ContainsKey(AccMagaz) = True Then pr_s = WTAB_DATITEC2.SortedList_PRICES.Item(AccMagaz)
                     prz = Val(pr_s)
                 End If
                 Return prz

@@ -371,10 +371,10 @@ Partial Module vbvar
                 price = Utils.DecP(PUBLIC_DEFS.AccLin.prezzo3)
             ElseIf Utils.IsUser("GARREREL") Then
                 Dim priceText As String = ""
-                ' The GARREREL price is looked up by part code in SorteList_PRICES. A missing key
+                ' The GARREREL price is looked up by part code in SortedList_PRICES. A missing key
                 ' does not throw; the text stays as initialised.
-                If WTAB_DATITEC2.SorteList_PRICES.ContainsKey(PUBLIC_DEFS.AccLin.PARTE) Then
-                    priceText = WTAB_DATITEC2.SorteList_PRICES(PUBLIC_DEFS.AccLin.PARTE)
+                If WTAB_DATITEC2.SortedList_PRICES.ContainsKey(PUBLIC_DEFS.AccLin.PARTE) Then
+                    priceText = WTAB_DATITEC2.SortedList_PRICES(PUBLIC_DEFS.AccLin.PARTE)
                 End If
                 price = Val(priceText)
             ElseIf Utils.IsUser("SYROTOR") Then
@@ -542,8 +542,8 @@ Partial Module vbvar
                 ' column, not from a price column of the sheet.
                 Dim magCode As String = Accessory_Strings_From_Sheet(row)(A_MELREMEX.Table_Col_MAG_CODE_SAB)
                 Dim priceText As String = ""
-                If WTAB_DATITEC2.SorteList_PRICES.ContainsKey(magCode) Then
-                    priceText = WTAB_DATITEC2.SorteList_PRICES(magCode)
+                If WTAB_DATITEC2.SortedList_PRICES.ContainsKey(magCode) Then
+                    priceText = WTAB_DATITEC2.SortedList_PRICES(magCode)
                 End If
                 Return Val(priceText)
             End If
