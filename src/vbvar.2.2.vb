@@ -410,11 +410,11 @@ PrtOpDat_END:
     ''' every column when V is Nothing.
     ''' </summary>
     Private Sub PrtOpDatRow(ByVal U As String, ByVal V() As Single, ByVal First As Integer, ByVal Last As Integer, Optional ByVal Value As Single = 0)
-        Dim x As Integer = InStr(U, "#")
-        If x < 1 Then Exit Sub
-        Dim mask As String = Mid(U, x).Split(" "c)(0)
+        Dim hashPos As Integer = InStr(U, "#")
+        If hashPos < 1 Then Exit Sub
+        Dim mask As String = Mid(U, hashPos).Split(" "c)(0)
         Dim values As New List(Of Object)
-        F = RTrim(Left(U, x - 1))
+        F = RTrim(Left(U, hashPos - 1))
         For sp As Integer = First To Last
             F = F & " " & mask
             values.Add(If(V Is Nothing, Value, V(sp)))
