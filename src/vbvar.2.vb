@@ -423,13 +423,13 @@ STAMPO_PUNTI: If OutType = OUT_TYPE.PDF2 Then PDF2_Commit_TextBox()
 
             F = FramLin() : SendPrn()
             ' The value is divided by F860 and printed with no decimals. The unit follows UniMis.
-            u = "#####0" : ValToPrint = CSng(CoolingPower / F860) : Print2()
+            u = "#####0" : ValToPrint = CoolingPower / F860 : Print2()
             If UniMis Then F = "W" Else F = "kcal/h"
             SendPrn()
         Else
             F = FramLin() : SendPrn() 'OPTIONAL FIELD IN REQUIRED CONDITIONS
             u = "#####0"
-            ValToPrint = CSng(inp(ActualPos).Risc.PS / F860)
+            ValToPrint = inp(ActualPos).Risc.PS / F860
             Print2()
             If UniMis Then F = "W" Else F = "kcal/h"
             SendPrn()
