@@ -526,8 +526,7 @@ STAMPO_PUNTI: If OutType = OUT_TYPE.PDF2 Then PDF2_Commit_TextBox()
             DOCX_Current_Table.Rows(0).Cells(0).Paragraphs.First.Alignment = Novacode.Alignment.center
             DOCX_Current_Table.Rows(0).Cells(0).FillColor = Color.Bisque
         End If
-        Dim num As Int16 = GET_Num_Acc()
-        For CodAcc = 1 To num
+        For CodAcc = 1 To GET_Num_Acc()
             If IS_NEW_ACC() Then
                 isSelected = AccessoriesCalcs.IsAccSelected(CodAcc)
                 ' New accessory records are offset by two: code 1 reads record 3.

@@ -214,8 +214,7 @@ Partial Module vbvar
 				
                 End If ' If AccesoriesSelection = True Then Else
 
-				Dim JL3 As Int16 = GET_Num_Acc()
-				For CodAcc = 1 To JL3 'Number of Accessories (null if accs are not included)
+				For CodAcc = 1 To GET_Num_Acc() 'Number of Accessories (null if accs are not included)
 
                     Dim AccSel1 As Boolean
 
