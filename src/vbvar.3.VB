@@ -23,11 +23,6 @@ Partial Module vbvar
 
             ElseIf IS_SKJECM() = True Then
                 If IsUser("MELREMEX") = True Then
-                    Dim SKJ_ECM_VERS As Integer
-                    SKJ_ECM_VERS = inp(ActualPos).SK_Version_MB
-                    Dim ResType As Integer
-                    ResType = inp(ActualPos).SK_Version_Eectric_Res
-
                     Dim LangToPrint As Integer
                     LangToPrint = 0
                     If Lang_Name_Code = "IT" Then LangToPrint = 1
@@ -36,7 +31,7 @@ Partial Module vbvar
                     If Lang_Name_Code = "RU" Then LangToPrint = 4
 
                     MODEL_NAME_TO_PREZ = MELREMEX_SKJ_MODELDESCR(LangToPrint, mdIdx - 1, _
-                            CoilType - 1, SKJ_ECM_VERS, ResType)
+                            CoilType - 1, inp(ActualPos).SK_Version_MB, inp(ActualPos).SK_Version_Eectric_Res)
 
                 Else
                     MODEL_NAME_TO_PREZ = ModelP & " " + GET_SK_VERSION_NAME(mdIdx)
