@@ -559,7 +559,7 @@ Partial Module vbvar
     Private Function Name_Of_VERSIONS_CCN_Melremex() As String
 
         Dim CCN_MELREMEX_FILTER_DESCR, CCN_MELREMEX_HEIGHT_DESCR, CCN_MELREMEX_SPEED_RANGE_DESCR,
-            CCN_MELREMEX_CONN_SIDE_DESCR, CCN_MELREMEX_DESCR As String
+            CCN_MELREMEX_CONN_SIDE_DESCR As String
         Dim ptr As Integer
 
         CCN_MELREMEX_FILTER_DESCR = ""
@@ -581,10 +581,8 @@ Partial Module vbvar
         If inp(ActualPos).Connection_Side = 1 Then ptr = CCN_Melremex_idxRightSide Else ptr = CCN_Melremex_idxLeftSide
         CCN_MELREMEX_CONN_SIDE_DESCR = DescrOfVERSIONS_CCN_Melremex(ptr)
 
-        CCN_MELREMEX_DESCR = CCN_MELREMEX_FILTER_DESCR + " - " + CCN_MELREMEX_HEIGHT_DESCR + " - " + CCN_MELREMEX_SPEED_RANGE_DESCR + " - " +
+        Name_Of_VERSIONS_CCN_Melremex = CCN_MELREMEX_FILTER_DESCR + " - " + CCN_MELREMEX_HEIGHT_DESCR + " - " + CCN_MELREMEX_SPEED_RANGE_DESCR + " - " +
             CCN_MELREMEX_CONN_SIDE_DESCR
-
-        Name_Of_VERSIONS_CCN_Melremex = CCN_MELREMEX_DESCR
 
     End Function
     Public Sub DOCX_START()
