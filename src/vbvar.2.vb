@@ -47,7 +47,7 @@ Partial Module vbvar
                 DOCX_Current_Table.SetWidths(colWidths)
                 DOCX_Current_Table.Design = Novacode.TableDesign.None
                 DOCX_TABLE_ROW = 0
-            ElseIf OutType = 0 Then
+            ElseIf OutType = OUT_TYPE.rtf_BOX Then
                 SetTabStops_RTFBox({20, 80})
             Else
                 SetTabStops_WORD(20, "l", 95, "r", 100, "l", 100, "l", 100, "l", 100, "l", 100, "l", 100, "l")
@@ -575,8 +575,8 @@ NO_ACCESSORIES:
 
 
     Private Sub Give_MODEL_DESCR_BY_EXECUTION()
-        ' Output type 0 never gets an execution description.
-        If OutType = 0 Then
+        ' The rtf_BOX output never gets an execution description.
+        If OutType = OUT_TYPE.rtf_BOX Then
             MODEL_DESCR_BY_EXECUTION = ""
         Else
             If NumOfSpeeds_Full = 1 Then
