@@ -569,7 +569,7 @@ Partial Module vbvar
 			f1 = FramLin()
             u = "##0.00"
 			
-			If IsUser("MELREMEX") And (IS_CRSO() Or IS_CRS_ECM() Or IS_CRSL() Or IS_CRSL_ECM() Or IS_MTL() = True Or IS_CRSL() = True Or IS_CRSL_ECM() = True Or IS_MTL_ECM() = True) Then
+			If IsUser("MELREMEX") And (IS_CRSO() Or IS_CRS_ECM() Or IS_CRSL() Or IS_CRSL_ECM() Or IS_MTL() = True Or IS_MTL_ECM() = True) Then
 				F = "\"
                 SendPrn()
                 F = f1
