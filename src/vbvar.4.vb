@@ -196,7 +196,7 @@ Partial Module vbvar
 
         PrintAll()
 
-        ' For SK families this X is never printed, because of the check on 252.
+        ' For SK families this X is never printed, because of the check below.
         If IS_CRSO() Or IS_CRSL() Then
             X = 73
         Else
@@ -257,8 +257,8 @@ Partial Module vbvar
     Private Sub ModelDescrQuavevel()
         F = ModelP : SendPrn()
         ' Which text ends up in a1..f1 depends only on the position of each call in this sequence.
-        ' The result put in F on 288 is replaced on 291 before it is used. Keep the number and
-        ' order of the calls when editing.
+        ' The lines read into F are replaced before they are used. Keep the number and order of
+        ' the calls when editing.
         F = Wtabelle2.FramLin() : a1 = Wtabelle2.FramLin() : a2 = Wtabelle2.FramLin() : b7 = Wtabelle2.FramLin() : a3 = Wtabelle2.FramLin()
         a4 = Wtabelle2.FramLin() : a5 = Wtabelle2.FramLin() : b6 = Wtabelle2.FramLin() : a6 = Wtabelle2.FramLin() : F = Wtabelle2.FramLin()
         a7 = Wtabelle2.FramLin() : f1 = Wtabelle2.FramLin()
