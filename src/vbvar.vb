@@ -46,8 +46,6 @@ Partial Module vbvar
     Dim CodiceMagaz As String
     Dim MODEL_DESCR_BY_EXECUTION As String
     Dim LastFramNum As Integer
-    Dim DBA_CoilIdx As Short
-    Dim DBA_Diff As Short
     Dim USE_TABS As Boolean
     Dim TabCharPitch As Short
     Dim SelectedUnit As Integer
@@ -120,9 +118,7 @@ Partial Module vbvar
     Dim i As Short
     Dim X As Short
     Dim J As Short
-    Dim ixx As Short
 
-    Dim js As Short
     Dim Power As Single
     Dim COND_WATER As Single
     Dim CoolingPower As Single
@@ -130,7 +126,6 @@ Partial Module vbvar
     Dim ValToPrint As Single
     Dim PREZ_TOT_LIST As Double
     Dim PREZ_TOT_NET As Double
-    Dim IsAccIncl As Short
     Dim trov As Short
     Dim l As Short
     Dim SpeedIdx As Short
@@ -174,7 +169,6 @@ Partial Module vbvar
     Dim a As String
     Dim r As String
     Dim a1 As String
-    Dim a11 As String
     Dim a2 As String
     Dim a3 As String
     Dim a4 As String
@@ -192,7 +186,6 @@ Partial Module vbvar
     Dim TPag As String
     Dim n As String
     Dim F As String
-    Dim savf As String
 
     Dim ActualModelName_1speed_GARREREL As String
     Dim x_ActualModelName_1speed As String
@@ -270,7 +263,6 @@ Partial Module vbvar
     Dim PDF_Y_START As Single
     Dim PDF_Y_UNDER_HEADER As Single
     Dim box2 As PdfFileWriter.TextBox
-    Dim boxes() As PdfFileWriter.TextBox
     Dim PDF2_SECTION_TYPE As PDF2_SECTION
     Dim PDF2_TEXTBOX_INDENT As Single
     Dim PDF2_PAGE_NUMBER As Integer
@@ -294,7 +286,6 @@ Partial Module vbvar
     Dim MyTableStyle As Object
     Dim MyTableStyleName As String = ""
     Dim WdRng As Object
-    Dim ApplyWordBorder As Boolean
     Dim wdStory As Integer = 8
     Dim wdMove As Integer = 0
     Dim wdCollapseEnd As Integer = 0
@@ -309,7 +300,6 @@ Partial Module vbvar
     Dim LOGO_FILE_PATH As String
     Dim LOGO_SCALE_FACTOR As Single
     Dim XLSX_Document As SLDocument
-    Dim XLSX_LEFT_TEXT_STYLE As SLStyle
     Dim Excel_Format As Excel_Formats
 
     Public Sub GetFileAcsry()
