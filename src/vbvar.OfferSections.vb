@@ -47,7 +47,7 @@ Partial Module vbvar
                 DOCX_Current_Table.SetWidths(colWidths)
                 DOCX_Current_Table.Design = Novacode.TableDesign.None
                 DOCX_TABLE_ROW = 0
-            ElseIf OutType = 0 Then
+            ElseIf OutType = OUT_TYPE.rtf_BOX Then
                 SetTabStops_RTFBox({20, 80})
             Else
                 SetTabStops_WORD(20, "l", 95, "r", 100, "l", 100, "l", 100, "l", 100, "l", 100, "l", 100, "l")
@@ -342,37 +342,37 @@ STAMPO_PUNTI: If OutType = OUT_TYPE.PDF2 Then PDF2_Commit_TextBox()
 
     Private Sub PrintModel()
         PDF2_SECTION_TYPE = PDF2_SECTION.Box_AddText
-        Dim Table3OK As Boolean
+        Dim pageBreakAdded As Boolean
         FrameParm(30)
 
-        Table3OK = False
+        pageBreakAdded = False
         ' PDF_Y falls as the page fills, so this is true only when something is already below the
         ' header. The page break goes only before the first model after a common description, and
         ' the flag is cleared so later models do not force one.
         If OutType = OUT_TYPE.PDF2 And PDF_Y < PDF_Y_UNDER_HEADER - 0.1F Then
             If Is_First_Page_And_Descr_Printed Then
                 PDF2_PAGE_BREAK() 'Add a page break
-                Table3OK = True
+                pageBreakAdded = True
             End If
             Is_First_Page_And_Descr_Printed = False
         ElseIf OutType = OUT_TYPE.MS_WORD_VISIB Or OutType = OUT_TYPE.MS_WORD_INVISIB Then
             If Is_First_Page_And_Descr_Printed Then
                 ' 7 is Word's page-break type.
                 Selection.InsertBreak(7) 'Add a page break
-                Table3OK = True
+                pageBreakAdded = True
             End If
             Is_First_Page_And_Descr_Printed = False
         ElseIf OutType = OUT_TYPE.DOCX Then
             If Is_First_Page_And_Descr_Printed Then
                 DOCX_PAGE_BREAK() 'Add a page break
-                Table3OK = True
+                pageBreakAdded = True
             End If
             Is_First_Page_And_Descr_Printed = False
             DOCX_Current_Paragraph.Alignment = Novacode.Alignment.left
         End If
         ' After a page break the two blank lines are left out, so the model starts at the top of
         ' the new page.
-        If Table3OK = False Then
+        If pageBreakAdded = False Then
             F = "\" : SendPrn()
             F = "\" : SendPrn()
         End If
@@ -415,21 +415,21 @@ STAMPO_PUNTI: If OutType = OUT_TYPE.PDF2 Then PDF2_Commit_TextBox()
             ' Only sensible power prints the cooling line. For total power the line is read but
             ' not sent, and PR is used instead.
             If inp(ActualPos).IsSensPower Then
-                isng = inp(ActualPos).Raff.PS
+                CoolingPower = inp(ActualPos).Raff.PS
                 SendPrn() 'Cooling line'
             Else
-                isng = inp(ActualPos).Raff.PR
+                CoolingPower = inp(ActualPos).Raff.PR
             End If
 
             F = FramLin() : SendPrn()
             ' The value is divided by F860 and printed with no decimals. The unit follows UniMis.
-            u = "#####0" : ValToPrint = CSng(isng / F860) : Print2()
+            u = "#####0" : ValToPrint = CoolingPower / F860 : Print2()
             If UniMis Then F = "W" Else F = "kcal/h"
             SendPrn()
         Else
             F = FramLin() : SendPrn() 'OPTIONAL FIELD IN REQUIRED CONDITIONS
             u = "#####0"
-            ValToPrint = CSng(inp(ActualPos).Risc.PS / F860)
+            ValToPrint = inp(ActualPos).Risc.PS / F860
             Print2()
             If UniMis Then F = "W" Else F = "kcal/h"
             SendPrn()
@@ -442,20 +442,20 @@ STAMPO_PUNTI: If OutType = OUT_TYPE.PDF2 Then PDF2_Commit_TextBox()
     End Sub
 
     Private Sub PrintAccessor()
-        Dim n As Integer, b As Boolean
+        Dim lastCode As Integer, isSelected As Boolean
         ' For GARRINIX nothing is scanned. Accessories print only when StampoCondiz is nonzero, and
         ' every listed record is treated as selected.
         If IsUser("GARRINIX") = True Then
             If InOff.StampoCondiz = 0 Then GoTo NO_ACCESSORIES
         Else
             trov = 0
-            n = GET_Num_Acc()
+            lastCode = GET_Num_Acc()
             ' For these families the selection scan runs to 1000 codes instead of GET_Num_Acc().
-            If IS_SKJECM() Or IS_CFR() Or IS_CFF_ECM() Then n = 1000
+            If IS_SKJECM() Or IS_CFR() Or IS_CFF_ECM() Then lastCode = 1000
 
-            For CodAcc = 1 To n
-                b = AccessoriesCalcs.IsAccSelected(CodAcc)
-                If b Then trov = -1 : Exit For
+            For CodAcc = 1 To lastCode
+                isSelected = AccessoriesCalcs.IsAccSelected(CodAcc)
+                If isSelected Then trov = -1 : Exit For
             Next CodAcc
             ' trov is a Short used as a flag, so it must hold -1 for True: Not -1 is 0, but Not 1
             ' would be -2 and still count as True, skipping the accessories even when one was
@@ -526,20 +526,19 @@ STAMPO_PUNTI: If OutType = OUT_TYPE.PDF2 Then PDF2_Commit_TextBox()
             DOCX_Current_Table.Rows(0).Cells(0).Paragraphs.First.Alignment = Novacode.Alignment.center
             DOCX_Current_Table.Rows(0).Cells(0).FillColor = Color.Bisque
         End If
-        Dim num As Int16 = GET_Num_Acc()
-        For CodAcc = 1 To num
+        For CodAcc = 1 To GET_Num_Acc()
             If IS_NEW_ACC() Then
-                b = AccessoriesCalcs.IsAccSelected(CodAcc)
+                isSelected = AccessoriesCalcs.IsAccSelected(CodAcc)
                 ' New accessory records are offset by two: code 1 reads record 3.
                 AcsryRecNum = CShort(CodAcc + 2)
             ElseIf IsUser("GARRINIX") Then
                 AcsryRecNum = AccessoriesCalcs.AcsoryRecno(CodAcc)
-                b = True
+                isSelected = True
             Else
                 AcsryRecNum = CodAcc
-                b = AccessoriesCalcs.IsAccSelected(CodAcc)
+                isSelected = AccessoriesCalcs.IsAccSelected(CodAcc)
             End If
-            If b Then
+            If isSelected Then
                 GetFileAcsry()
                 Dim s As String = accNam(2)
                 ' Accessories with an empty name are skipped. In PDF2 the number comes from
@@ -576,8 +575,8 @@ NO_ACCESSORIES:
 
 
     Private Sub Give_MODEL_DESCR_BY_EXECUTION()
-        ' Output type 0 never gets an execution description.
-        If OutType = 0 Then
+        ' The rtf_BOX output never gets an execution description.
+        If OutType = OUT_TYPE.rtf_BOX Then
             MODEL_DESCR_BY_EXECUTION = ""
         Else
             If NumOfSpeeds_Full = 1 Then
@@ -614,7 +613,7 @@ NO_ACCESSORIES:
             Try
                 Dim sPrice As String
                 sPrice = ""
-                If WTAB_DATITEC2.SorteList_PRICES.ContainsKey(CodiceMagaz) Then sPrice = WTAB_DATITEC2.SorteList_PRICES(CodiceMagaz)
+                If WTAB_DATITEC2.SortedList_PRICES.ContainsKey(CodiceMagaz) Then sPrice = WTAB_DATITEC2.SortedList_PRICES(CodiceMagaz)
 
                 ' A code missing from the list leaves sPrice empty, and Val("") is 0, so the price
                 ' becomes 0 with no message. Only an exception sets error code 64, and then

@@ -23,11 +23,6 @@ Partial Module vbvar
 
             ElseIf IS_SKJECM() = True Then
                 If IsUser("MELREMEX") = True Then
-                    Dim SKJ_ECM_VERS As Integer
-                    SKJ_ECM_VERS = inp(ActualPos).SK_Version_MB
-                    Dim ResType As Integer
-                    ResType = inp(ActualPos).SK_Version_Eectric_Res
-
                     Dim LangToPrint As Integer
                     LangToPrint = 0
                     If Lang_Name_Code = "IT" Then LangToPrint = 1
@@ -36,7 +31,7 @@ Partial Module vbvar
                     If Lang_Name_Code = "RU" Then LangToPrint = 4
 
                     MODEL_NAME_TO_PREZ = MELREMEX_SKJ_MODELDESCR(LangToPrint, mdIdx - 1, _
-                            CoilType - 1, SKJ_ECM_VERS, ResType)
+                            CoilType - 1, inp(ActualPos).SK_Version_MB, inp(ActualPos).SK_Version_Eectric_Res)
 
                 Else
                     MODEL_NAME_TO_PREZ = ModelP & " " + GET_SK_VERSION_NAME(mdIdx)
@@ -106,11 +101,11 @@ Partial Module vbvar
                 SetTabStops_RTFBox(TABS_DISTANCE_DATA)
                 USE_TABS = True
 
-				Dim LinSavedToLin_2 As String
+				Dim netPriceTitle As String
                 F = Wtabelle2.FramLin() & " " & Valuta
-                LinSavedToLin_2 = Wtabelle2.FramLin() & " " & Valuta
+                netPriceTitle = Wtabelle2.FramLin() & " " & Valuta
 
-                If InOff.StampoPrezNet Then F = LinSavedToLin_2
+                If InOff.StampoPrezNet Then F = netPriceTitle
 				SendPrn()
 
                 F = "\"
@@ -125,22 +120,22 @@ Partial Module vbvar
                     F = ""
                     Dim RangeOK As Boolean
 
-                    For iisss As Short = 1 To TABS_NUM
+                    For col As Short = 1 To TABS_NUM
                         RangeOK = True
 
                         If (InOff.StampoPrezNet And InOff.StampoPrezGross) = 0 Then
                             If InOff.StampoPrezGross Then
-                                If iisss > 4 Then RangeOK = False
+                                If col > 4 Then RangeOK = False
                             ElseIf InOff.StampoPrezNet Then
-                                If iisss = 2 Then RangeOK = False
-                                If iisss = 4 Then RangeOK = False
-                                If iisss = 5 Then RangeOK = False
+                                If col = 2 Then RangeOK = False
+                                If col = 4 Then RangeOK = False
+                                If col = 5 Then RangeOK = False
                             End If
                         End If
                         
                         If RangeOK Then
-                            F = F & Trim(LinValueSplit(iisss - 1))
-                            If iisss < TABS_NUM Then F = F & tb
+                            F = F & Trim(LinValueSplit(col - 1))
+                            If col < TABS_NUM Then F = F & tb
                         End If
 
 					Next
@@ -154,7 +149,7 @@ Partial Module vbvar
                 F = "\"
 				SendPrn()
 
-				Dim JJKKLL3 As String = "0.00"
+				Dim priceFormat As String = "0.00"
 
 				If PUBLIC_DEFS.AccesoriesSelection = True Then
 					PREZ_TOT_LIST = 0
@@ -182,27 +177,27 @@ Partial Module vbvar
                     PREZ_TOT_LIST = PrezzoTot_LIST
                     PREZ_TOT_NET = PrezzoTot_NET
 
-                    For iisss As Short = 2 To TABS_NUM
-                        If iisss = 2 Then F = Format(ValueToPrint, JJKKLL3)
-                        If iisss = 3 Then F = Format(NumToPrint, "0")
-                        If iisss = 4 Then F = Format(PrezzoTot_LIST, JJKKLL3)
-                        If iisss = 5 Then F = Format(100 - (Sconto * 100), JJKKLL3)
-                        If iisss = 6 Then F = Format(PrezzoTot_NET, JJKKLL3)
+                    For col As Short = 2 To TABS_NUM
+                        If col = 2 Then F = Format(ValueToPrint, priceFormat)
+                        If col = 3 Then F = Format(NumToPrint, "0")
+                        If col = 4 Then F = Format(PrezzoTot_LIST, priceFormat)
+                        If col = 5 Then F = Format(100 - (Sconto * 100), priceFormat)
+                        If col = 6 Then F = Format(PrezzoTot_NET, priceFormat)
 
                         Dim RangeOK As Boolean
                         RangeOK = True
                         If (InOff.StampoPrezNet And InOff.StampoPrezGross) = 0 Then
                             If InOff.StampoPrezGross Then
-                                If iisss > 4 Then RangeOK = False
+                                If col > 4 Then RangeOK = False
                             ElseIf InOff.StampoPrezNet Then
-                                If iisss = 2 Then RangeOK = False
-                                If iisss = 4 Then RangeOK = False
-                                If iisss = 5 Then RangeOK = False
+                                If col = 2 Then RangeOK = False
+                                If col = 4 Then RangeOK = False
+                                If col = 5 Then RangeOK = False
                             End If
                         End If
 
                         If RangeOK = True Then
-                            If iisss < TABS_NUM Then F = F & tb
+                            If col < TABS_NUM Then F = F & tb
 
                             SendPrn()
                         End If
@@ -214,8 +209,7 @@ Partial Module vbvar
 				
                 End If ' If AccesoriesSelection = True Then Else
 
-				Dim JL3 As Int16 = GET_Num_Acc()
-				For CodAcc = 1 To JL3 'Number of Accessories (null if accs are not included)
+				For CodAcc = 1 To GET_Num_Acc() 'Number of Accessories (null if accs are not included)
 
                     Dim AccSel1 As Boolean
 
@@ -259,26 +253,26 @@ Partial Module vbvar
                         PREZ_TOT_LIST = PREZ_TOT_LIST + PrezzoTot_LIST
                         PREZ_TOT_NET = PREZ_TOT_NET + PrezzoTot_NET
 
-                        For iisss As Short = 2 To TABS_NUM
-                            If iisss = 2 Then F = Format(ValueToPrint, JJKKLL3)
-                            If iisss = 3 Then F = Format(NumToPrint, "0")
-                            If iisss = 4 Then F = Format(PrezzoTot_LIST, JJKKLL3)
-                            If iisss = 5 Then F = Format(100 - (Sconto * 100), JJKKLL3)
-                            If iisss = 6 Then F = Format(PrezzoTot_NET, JJKKLL3)
+                        For col As Short = 2 To TABS_NUM
+                            If col = 2 Then F = Format(ValueToPrint, priceFormat)
+                            If col = 3 Then F = Format(NumToPrint, "0")
+                            If col = 4 Then F = Format(PrezzoTot_LIST, priceFormat)
+                            If col = 5 Then F = Format(100 - (Sconto * 100), priceFormat)
+                            If col = 6 Then F = Format(PrezzoTot_NET, priceFormat)
 
                             Dim RangeOK As Boolean
                             RangeOK = True
                             If (InOff.StampoPrezNet And InOff.StampoPrezGross) = 0 Then
                                 If InOff.StampoPrezGross Then
-                                    If iisss > 4 Then RangeOK = False
+                                    If col > 4 Then RangeOK = False
                                 ElseIf InOff.StampoPrezNet Then
-                                    If iisss = 2 Then RangeOK = False
-                                    If iisss = 4 Then RangeOK = False
-                                    If iisss = 5 Then RangeOK = False
+                                    If col = 2 Then RangeOK = False
+                                    If col = 4 Then RangeOK = False
+                                    If col = 5 Then RangeOK = False
                                 End If
                             End If
                             If RangeOK = True Then
-                                If iisss < TABS_NUM Then F = F & tb
+                                If col < TABS_NUM Then F = F & tb
 
                                 SendPrn()
                             End If
@@ -297,8 +291,7 @@ Partial Module vbvar
 				F = Wtabelle2.FramLin()
                 SendPrn()
 
-                F = Format(PREZ_TOT_LIST, JJKKLL3)
-                LinSavedToLin_2 = F
+                F = Format(PREZ_TOT_LIST, priceFormat)
 
                 If (InOff.StampoPrezNet And InOff.StampoPrezGross) <> 0 Then
                     F = tb & tb & tb & F
@@ -308,8 +301,7 @@ Partial Module vbvar
 
                 If InOff.StampoPrezGross Then SendPrn()
 
-                F = Format(PREZ_TOT_NET, JJKKLL3)
-                LinSavedToLin_2 = F
+                F = Format(PREZ_TOT_NET, priceFormat)
 
                 If (InOff.StampoPrezNet And InOff.StampoPrezGross) <> 0 Then
                     F = tb & tb & F
@@ -335,18 +327,18 @@ Partial Module vbvar
                 AccLin_NEW = Accessory_Strings_From_Sheet(AcsryRecNum - 3)
             End If
         Else
-            Dim Fainded As Boolean = False
+            Dim found As Boolean = False
             Dim num As Integer
             For x As Integer = 0 To UBound(Accessory_Strings_From_Sheet)
                 num = CInt(Accessory_Strings_From_Sheet(x)(A_NEW_ACC._Col_ACC_NUM))
                 If AcsryRecNum = num Then
                     AccLin_NEW = Accessory_Strings_From_Sheet(x)
-                    Fainded = True
+                    found = True
                     Exit For
                 End If
             Next
 
-            If Fainded = False Then AccLin_NEW = Accessory_Strings_From_Sheet(0)
+            If found = False Then AccLin_NEW = Accessory_Strings_From_Sheet(0)
         End If
 
 
@@ -363,7 +355,7 @@ Partial Module vbvar
                 Dim prz As Single = Val(AccLin_NEW(A_NEW_ACC._Col_Price))
                 If IsUser("GARREREL") = True Then
                     Dim pr_s As String = ""
-                    If WTAB_DATITEC2.SorteList_PRICES.ContainsKey(AccMagaz) = True Then pr_s = WTAB_DATITEC2.SorteList_PRICES.Item(AccMagaz)
+                    If WTAB_DATITEC2.SortedList_PRICES.ContainsKey(AccMagaz) = True Then pr_s = WTAB_DATITEC2.SortedList_PRICES.Item(AccMagaz)
                     prz = Val(pr_s)
                 End If
                 Return prz
@@ -372,36 +364,36 @@ Partial Module vbvar
         Return 0
     End Function
     Public Function accNam_NEW(ByVal CodeAlso As Short) As String
-        Dim DimA As String
+        Dim descr As String
         Dim Sigla As String
 
         If IsUser("SYROTOR") And (IS_CRSL() Or IS_CRSL_ECM()) Then
-            DimA = Trim(AccLin_NEW(A_NEW_ACC._Col_DESCR))
+            descr = Trim(AccLin_NEW(A_NEW_ACC._Col_DESCR))
             Dim desc_2 As String = Trim(AccLin_NEW(A_NEW_ACC._Col_DESCR + 1))
             Dim desc_3 As String = Trim(AccLin_NEW(A_NEW_ACC._Col_DESCR + 2))
-            If desc_2 <> "" Then DimA = DimA & ", " & desc_2
-            If desc_3 <> "" Then DimA = DimA & ", " & desc_3
+            If desc_2 <> "" Then descr = descr & ", " & desc_2
+            If desc_3 <> "" Then descr = descr & ", " & desc_3
 
         Else
-            DimA = Trim(AccLin_NEW(A_NEW_ACC._Col_DESCR))
+            descr = Trim(AccLin_NEW(A_NEW_ACC._Col_DESCR))
         End If
 
         If CodeAlso > 0 Then
             Sigla = Trim(AccLin_NEW(A_NEW_ACC._Col_ALFA_SIGLA_SAB))
             If Sigla <> "" Then
-                DimA = DimA & " (" & Sigla & ")"
+                descr = descr & " (" & Sigla & ")"
             End If
         End If
-        Return DimA
+        Return descr
     End Function
-    Private Function Get_AccLin_NEW(ByVal a As String) As String
-        If a = "SIGLA" Then
+    Private Function Get_AccLin_NEW(ByVal fieldName As String) As String
+        If fieldName = "SIGLA" Then
             Return AccLin_NEW(A_NEW_ACC._Col_ALFA_SIGLA_SAB)
 
-        ElseIf a = "PARTE" Then
+        ElseIf fieldName = "PARTE" Then
             Return AccLin_NEW(A_NEW_ACC._Col_MAG_CODE_SAB)
 
-        ElseIf a = "SIGLA_USER" Then
+        ElseIf fieldName = "SIGLA_USER" Then
             Return AccLin_NEW(A_NEW_ACC._Col_ALFA_SIGLA_SAB)
         Else
             Return ""
@@ -451,8 +443,8 @@ Partial Module vbvar
 			Dim LINEA_SPEEDS As String
 			LINEA_SPEEDS = FramLin()
 
-			Dim iiwwd As String
-			iiwwd = " ####0"
+			Dim airFlowFormat As String
+			airFlowFormat = " ####0"
 			If (Selected_Speed_Range = InpPosSpeed_1_TO_10V Or Selected_Speed_Range = InpPosSpeed_ALL Or Selected_Speed_Range = InpPosSpeed_5Standard) And Not SCELTA() Then
                 Dim TABS_DISTANCE_DATA As Single() = New Single() {32, 42, 52, 62, 72, 82, 92, 102, 112, 122}
                 ReDim Preserve TABS_DISTANCE_DATA(NumOfSpeeds - 1)
@@ -460,7 +452,7 @@ Partial Module vbvar
                 SetTabStops_RTFBox(TABS_DISTANCE_DATA)
 
                 USE_TABS = True
-				u = iiwwd
+				u = airFlowFormat
 				F = Trim(DESCR_FLAT)
                 For SpeedIdx = FIRST_POS_OF_SPEEDS_SAVED To LAST_POS_OF_SPEEDS_SAVED
                     F = F & " " & H_SPEED_NAME(SpeedIdx)
@@ -529,7 +521,7 @@ Partial Module vbvar
 			End If
 			If IS_CCN() Or IS_CCN_ECM() Then Coil = 1
 			If (Selected_Speed_Range = InpPosSpeed_1_TO_10V Or Selected_Speed_Range = InpPosSpeed_ALL Or Selected_Speed_Range = InpPosSpeed_5Standard) And Not SCELTA() Then
-                u = iiwwd
+                u = airFlowFormat
                 For SpeedIdx = FIRST_POS_OF_SPEEDS_SAVED To LAST_POS_OF_SPEEDS_SAVED
                     GiveAirFlow()
                     LefPack = 0
@@ -577,7 +569,7 @@ Partial Module vbvar
 			f1 = FramLin()
             u = "##0.00"
 			
-			If IsUser("MELREMEX") And (IS_CRSO() Or IS_CRS_ECM() Or IS_CRSL() Or IS_CRSL_ECM() Or IS_MTL() = True Or IS_CRSL() = True Or IS_CRSL_ECM() = True Or IS_MTL_ECM() = True) Then
+			If IsUser("MELREMEX") And (IS_CRSO() Or IS_CRS_ECM() Or IS_CRSL() Or IS_CRSL_ECM() Or IS_MTL() = True Or IS_MTL_ECM() = True) Then
 				F = "\"
                 SendPrn()
                 F = f1
@@ -619,44 +611,44 @@ Partial Module vbvar
             If DBA_InOut_LINES_RQRD Then PrintDBA(1, 3)
             If DBA_InOut_LINES_RQRD Then PrintDBA(1, 2)
 
-            Dim ImballoTipo As String
-            ImballoTipo = ""
-            Dim ImballoCode As String
-            ImballoCode = ""
-            Give_Dimensions(ImballoCode, f1, ImballoTipo)
+            Dim dimNote As String
+            dimNote = ""
+            Dim dimDescr As String
+            dimDescr = ""
+            Give_Dimensions(dimDescr, f1, dimNote)
             If f1 <> "" Then
                 F = "\"
                 SendPrn()
-                F = ImballoCode
-                If ImballoTipo <> "" Then F = F & " " & ImballoTipo
+                F = dimDescr
+                If dimNote <> "" Then F = F & " " & dimNote
                 SendPrn()
                 F = f1
                 SendPrn()
             End If
 
             If IsUser("OEM") Then
-                Dim a4 As String
-                a4 = ""
-                Dim aa2 As String
-                aa2 = ""
-                Dim aa1 As String
-                aa1 = ""
-                Dim aa3 As String
-                aa3 = ""
+                Dim c1 As String
+                c1 = ""
+                Dim c2 As String
+                c2 = ""
+                Dim d1 As String
+                d1 = ""
+                Dim d2 As String
+                d2 = ""
 
-                Give_Connections(aa1, a4, aa3, aa2)
+                Give_Connections(d1, c1, d2, c2)
                 F = "\"
                 SendPrn()
-                F = aa1
+                F = d1
                 SendPrn()
-                F = a4
+                F = c1
                 SendPrn()
                 If NumOfCoils = 2 Then
                     F = "\"
                     SendPrn()
-                    F = aa3
+                    F = d2
                     SendPrn()
-                    F = aa2
+                    F = c2
                     SendPrn()
                 End If
             End If
@@ -746,9 +738,9 @@ Partial Module vbvar
                 rows.Add(valueRow(DBA_TEXT(wp, io), Function(sp) DBA_VALS(wp, io, sp), "0.0"))
             End If
         Next
-        Dim ImballoTipo As String = "", ImballoCode As String = ""
-        Give_Dimensions(ImballoCode, f1, ImballoTipo)
-        If f1 <> "" Then rows.Add({Trim(ImballoCode & " " & ImballoTipo), f1})
+        Dim dimNote As String = "", dimDescr As String = ""
+        Give_Dimensions(dimDescr, f1, dimNote)
+        If f1 <> "" Then rows.Add({Trim(dimDescr & " " & dimNote), f1})
         If IsUser("OEM") Then
             Dim d1 As String = "", c1 As String = "", d2 As String = "", c2 As String = ""
             Give_Connections(d1, c1, d2, c2)

@@ -16,12 +16,12 @@ Partial Module vbvar
 
         For SpeedPos As Short = FIRST_POS_OF_SPEEDS_SAVED To LAST_POS_OF_SPEEDS_SAVED
 
-            ' INCHE holds the inlet sound power for this speed. If any speed has a value above
-            ' zero, the separate inlet and outlet lines are printed.
-            Dim INCHE As Single
+            ' If any speed has an inlet sound power above zero, the separate inlet and outlet
+            ' lines are printed.
+            Dim inletSoundPower As Single
             ' With a single speed, every position from FIRST to LAST gets the same _1speed values.
             If NumOfSpeeds_Full = 1 Then
-                INCHE = DBAW_in_1speed
+                inletSoundPower = DBAW_in_1speed
                 DBA_VALS(2, 1, SpeedPos) = DBAW_1speed
                 DBA_VALS(2, 2, SpeedPos) = DBAW_in_1speed
                 DBA_VALS(2, 3, SpeedPos) = DBAW_out_1speed
@@ -29,7 +29,7 @@ Partial Module vbvar
                 DBA_VALS(1, 2, SpeedPos) = DBAp_in_1speed
                 DBA_VALS(1, 3, SpeedPos) = DBAp_out_1speed
             Else
-                INCHE = H_DBAW_in(SpeedPos)
+                inletSoundPower = H_DBAW_in(SpeedPos)
                 DBA_VALS(2, 1, SpeedPos) = H_DBAW(SpeedPos)
                 DBA_VALS(2, 2, SpeedPos) = H_DBAW_in(SpeedPos)
                 DBA_VALS(2, 3, SpeedPos) = H_DBAW_out(SpeedPos)
@@ -38,7 +38,7 @@ Partial Module vbvar
                 DBA_VALS(1, 3, SpeedPos) = H_DBAp_out(SpeedPos)
             End If
 
-            If INCHE > 0 Then
+            If inletSoundPower > 0 Then
                 DBA_InOut_LINES_RQRD = True
             End If
         Next SpeedPos
@@ -196,7 +196,7 @@ Partial Module vbvar
 
         PrintAll()
 
-        ' For SK families this X is never printed, because of the check on 252.
+        ' For SK families this X is never printed, because of the check below.
         If IS_CRSO() Or IS_CRSL() Then
             X = 73
         Else
@@ -257,8 +257,8 @@ Partial Module vbvar
     Private Sub ModelDescrQuavevel()
         F = ModelP : SendPrn()
         ' Which text ends up in a1..f1 depends only on the position of each call in this sequence.
-        ' The result put in F on 288 is replaced on 291 before it is used. Keep the number and
-        ' order of the calls when editing.
+        ' The lines read into F are replaced before they are used. Keep the number and order of
+        ' the calls when editing.
         F = Wtabelle2.FramLin() : a1 = Wtabelle2.FramLin() : a2 = Wtabelle2.FramLin() : b7 = Wtabelle2.FramLin() : a3 = Wtabelle2.FramLin()
         a4 = Wtabelle2.FramLin() : a5 = Wtabelle2.FramLin() : b6 = Wtabelle2.FramLin() : a6 = Wtabelle2.FramLin() : F = Wtabelle2.FramLin()
         a7 = Wtabelle2.FramLin() : f1 = Wtabelle2.FramLin()
@@ -559,7 +559,7 @@ Partial Module vbvar
     Private Function Name_Of_VERSIONS_CCN_Melremex() As String
 
         Dim CCN_MELREMEX_FILTER_DESCR, CCN_MELREMEX_HEIGHT_DESCR, CCN_MELREMEX_SPEED_RANGE_DESCR,
-            CCN_MELREMEX_CONN_SIDE_DESCR, CCN_MELREMEX_DESCR As String
+            CCN_MELREMEX_CONN_SIDE_DESCR As String
         Dim ptr As Integer
 
         CCN_MELREMEX_FILTER_DESCR = ""
@@ -581,10 +581,8 @@ Partial Module vbvar
         If inp(ActualPos).Connection_Side = 1 Then ptr = CCN_Melremex_idxRightSide Else ptr = CCN_Melremex_idxLeftSide
         CCN_MELREMEX_CONN_SIDE_DESCR = DescrOfVERSIONS_CCN_Melremex(ptr)
 
-        CCN_MELREMEX_DESCR = CCN_MELREMEX_FILTER_DESCR + " - " + CCN_MELREMEX_HEIGHT_DESCR + " - " + CCN_MELREMEX_SPEED_RANGE_DESCR + " - " +
+        Name_Of_VERSIONS_CCN_Melremex = CCN_MELREMEX_FILTER_DESCR + " - " + CCN_MELREMEX_HEIGHT_DESCR + " - " + CCN_MELREMEX_SPEED_RANGE_DESCR + " - " +
             CCN_MELREMEX_CONN_SIDE_DESCR
-
-        Name_Of_VERSIONS_CCN_Melremex = CCN_MELREMEX_DESCR
 
     End Function
     Public Sub DOCX_START()
