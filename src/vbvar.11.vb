@@ -120,7 +120,7 @@ Partial Module vbvar
 
             F = Wtabelle2.FramLin()                     'MODIF 20/09/2012
 
-            If JJ = 3 Then F = REPLACE_CARRENCY_SYMBOLS(F)    '10/07/2015
+            If JJ = 3 Then F = REPLACE_CURRENCY_SYMBOLS(F)    '10/07/2015
 
             ' Each header line must hold at least six "@"-separated fields, otherwise LineBreak(j
             ' - 1) goes out of range.

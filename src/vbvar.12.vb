@@ -474,7 +474,7 @@ Partial Module vbvar
         XLS_PrintLine0(-1, 1, 1)
         For JJ = 1 To 3
             F = FramLin()
-            If JJ = 3 Then F = REPLACE_CARRENCY_SYMBOLS(F)
+            If JJ = 3 Then F = REPLACE_CURRENCY_SYMBOLS(F)
             Parts = Split(F, "@")
             For k = 0 To 5
                 ' A piece ending in "-" joins the next one without the hyphen or a space.

@@ -119,7 +119,7 @@ Partial Module vbvar
                 For z2 As Short = 1 To 3
                     F = Wtabelle2.FramLin()
 
-                    If z2 = 3 Then F = vbvar.REPLACE_CARRENCY_SYMBOLS(F)
+                    If z2 = 3 Then F = REPLACE_CURRENCY_SYMBOLS(F)
                     Dim LinValueSplit() As String 'Save the row and split 
                     LinValueSplit = Split(F, "@")
                     F = ""

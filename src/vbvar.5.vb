@@ -94,7 +94,7 @@ Partial Module vbvar
         For Rig = 1 To 3
             F = Wtabelle2.FramLin()
             If Rig = 3 Then
-                F = REPLACE_CARRENCY_SYMBOLS(F)
+                F = REPLACE_CURRENCY_SYMBOLS(F)
             End If
             Dim Split_F() As String = Split(F, "@")
             NumOfPrintedColumns = 0

@@ -107,7 +107,7 @@ Partial Module vbvar
         Dim headings(5) As String
         For Rig As Integer = 1 To 3
             F = Wtabelle2.FramLin()
-            If Rig = 3 Then F = REPLACE_CARRENCY_SYMBOLS(F)
+            If Rig = 3 Then F = REPLACE_CURRENCY_SYMBOLS(F)
             Dim Split_F() As String = Split(F, "@")
             For c As Integer = 2 To 6
                 Dim txt As String = Trim(Split_F(c - 1))

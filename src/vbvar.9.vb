@@ -359,7 +359,7 @@ Partial Module vbvar
         VALUE = ""
         NOTE = ""
     End Sub
-    Private Function REPLACE_CARRENCY_SYMBOLS(ByVal A As String) As String
+    Private Function REPLACE_CURRENCY_SYMBOLS(ByVal A As String) As String
         If CURRENCY_CODE = 1 Then
             A = A.Replace("(€)", "(CHF)")
             A = A.Replace("€", "CHF")
