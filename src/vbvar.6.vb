@@ -252,7 +252,7 @@ Partial Module vbvar
     End If
 
     Dim Margin As PdfRectangle = New PdfRectangle(0.02, 0.02)
-    Table_Rows_In_Prevoius_pages = 0
+    Table_Rows_In_Previous_pages = 0
     PDF2_start_col = -1
     PDF2_end_col = -1
     PDF2_MERGE_text = ""
@@ -652,7 +652,7 @@ Partial Module vbvar
 
   ''' <summary>
   ''' The table raises this at the end of each page it fills and when it closes. Row indices stored
-  ''' for merging are table-wide, so subtracting Table_Rows_In_Prevoius_pages turns them into rows
+  ''' for merging are table-wide, so subtracting Table_Rows_In_Previous_pages turns them into rows
   ''' of the page just finished.
   ''' </summary>
   Private Sub PDF2_Table_TableEndEvent(ByVal Table As PdfFileWriter.PdfTable, ByVal TableEndPos As Double) Handles PDF2_Table.TableEndEvent
@@ -679,29 +679,29 @@ Partial Module vbvar
     If PDF2_start_col >= 0 Then
       Dim t As String = PDF2_MERGE_text
       ' On a continuation page the repeated header's merged text is prefixed with dots.
-      If Table_Rows_In_Prevoius_pages > 0 Then t = ".... " + t
+      If Table_Rows_In_Previous_pages > 0 Then t = ".... " + t
       PDF2_Merge_Cells(0, PDF2_start_col, PDF2_end_col, t)
     End If
 
     If DIMENSIONS_row > 0 And PDF2_end_col > 1 Then
-      PDF2_Merge_Cells(DIMENSIONS_row - Table_Rows_In_Prevoius_pages, 1, PDF2_end_col, PDF2_DIMENSION_text)
+      PDF2_Merge_Cells(DIMENSIONS_row - Table_Rows_In_Previous_pages, 1, PDF2_end_col, PDF2_DIMENSION_text)
       ' Resetting to -1 makes each merge happen only once, on the page where that row was drawn.
       DIMENSIONS_row = -1
     End If
 
     If CONNECTION_row > 0 And PDF2_end_col > 1 Then
-      PDF2_Merge_Cells(CONNECTION_row - Table_Rows_In_Prevoius_pages, 1, PDF2_end_col, PDF2_CONNECTION_text)
+      PDF2_Merge_Cells(CONNECTION_row - Table_Rows_In_Previous_pages, 1, PDF2_end_col, PDF2_CONNECTION_text)
       CONNECTION_row = -1
     End If
 
     If CONNECTION2_row > 0 And PDF2_end_col > 1 Then
-      PDF2_Merge_Cells(CONNECTION2_row - Table_Rows_In_Prevoius_pages, 1, PDF2_end_col, PDF2_CONNECTION2_text)
+      PDF2_Merge_Cells(CONNECTION2_row - Table_Rows_In_Previous_pages, 1, PDF2_end_col, PDF2_CONNECTION2_text)
       CONNECTION2_row = -1
     End If
 
     ' Must stay last: every merge above needs the count of rows on earlier pages, not including
     ' this page.
-    Table_Rows_In_Prevoius_pages = Table.RowNumber 'CONTEGGIO RIGHE TOTALI NELLE PAGINE PRECEDENTI
+    Table_Rows_In_Previous_pages = Table.RowNumber 'CONTEGGIO RIGHE TOTALI NELLE PAGINE PRECEDENTI
 
   End Sub
 
@@ -720,7 +720,7 @@ Partial Module vbvar
     Dim BottomBorderStyle As PdfFileWriter.PdfTableBorderStyle = PDF2_Table.Borders.CellHorBorder
     If row = 0 Then BottomBorderStyle = PDF2_Table.Borders.HeaderHorBorder
     ' The last row drawn on this page gets the table's bottom border.
-    If row = PDF2_Table.RowNumber - Table_Rows_In_Prevoius_pages Then BottomBorderStyle = PDF2_Table.Borders.BottomBorder
+    If row = PDF2_Table.RowNumber - Table_Rows_In_Previous_pages Then BottomBorderStyle = PDF2_Table.Borders.BottomBorder
 
     ' We need the vertical border to the left of the cell.
     Dim LeftBorderStyle As PdfFileWriter.PdfTableBorderStyle = PDF2_Table.Borders.CellVertBorder(start_col)
@@ -761,7 +761,7 @@ Partial Module vbvar
 
       Dim background As System.Drawing.Color
       ' Parity uses the table-wide row index so the fill matches the stripe drawn for that row.
-      If (row + Table_Rows_In_Prevoius_pages) Mod 2 <> 0 Then
+      If (row + Table_Rows_In_Previous_pages) Mod 2 <> 0 Then
         background = White
       Else
         background = Gainsboro

@@ -276,7 +276,7 @@ Partial Module vbvar
     Dim PDF2_PAGE_NUMBER As Integer
     Dim PDF2_2COLUMNS_TEXT As Boolean
     Dim PDF2_TABLE_CENTER_PAGE_WIDTH As Boolean
-    Dim Table_Rows_In_Prevoius_pages As Integer
+    Dim Table_Rows_In_Previous_pages As Integer
     Dim Table_Closed As Boolean
     ''' <summary>
     ''' A4 page size in inches.
