@@ -10,7 +10,7 @@ Partial Module vbvar
     ''' </summary>
     Private Sub DOCX_PrtPrez()
         tb = vbTab
-        Dim tabs_mm() As Single
+        Dim tabs_perc() As Single
 
         Dim i As Short
         Wtabelle2.FrameParm(33)
@@ -28,20 +28,20 @@ Partial Module vbvar
 
         ' Each width set adds up to 100: 6 columns when gross and net are both printed, 4 for
         ' gross only and 3 for net only.
-        Dim tabs1_mm() As Single = {61, 9, 5, 9, 7, 9}
-        Dim tabs2_mm() As Single = {74, 10, 6, 10}
-        Dim tabs3_mm() As Single = {83, 7, 10}
+        Dim tabs1_perc() As Single = {61, 9, 5, 9, 7, 9}
+        Dim tabs2_perc() As Single = {74, 10, 6, 10}
+        Dim tabs3_perc() As Single = {83, 7, 10}
 
         Dim NumOfColumns As Short = 6
 
-        tabs_mm = tabs1_mm
+        tabs_perc = tabs1_perc
         ' The six-column layout is used when both flags are set and also when neither is.
         If InOff.StampoPrezNet And InOff.StampoPrezGross Then
         Else
             If InOff.StampoPrezGross Then
-                tabs_mm = tabs2_mm
+                tabs_perc = tabs2_perc
             ElseIf InOff.StampoPrezNet Then
-                tabs_mm = tabs3_mm
+                tabs_perc = tabs3_perc
             End If
         End If
 
@@ -51,16 +51,16 @@ Partial Module vbvar
         DOCX_SECTION_TYPE = DOCX_SECTION.Simple_Text_With_Tabs
 
         ' The table starts with a single row and one column per width.
-        DOCX_Current_Table = DOCX_Current_Paragraph.InsertTableAfterSelf(1, tabs_mm.Length)
+        DOCX_Current_Table = DOCX_Current_Paragraph.InsertTableAfterSelf(1, tabs_perc.Length)
         DOCX_Current_Table.Design = Novacode.TableDesign.TableGrid
         DOCX_Current_Table.Alignment = Novacode.Alignment.center
         DOCX_TABLE_ROW = 0
 
         'First Line
         F = Wtabelle2.FramLin() + " " + Valuta
-        Dim Line1 = Wtabelle2.FramLin() + " " + Valuta
+        Dim NetTitle = Wtabelle2.FramLin() + " " + Valuta
         If InOff.StampoPrezNet <> 0 Then
-            F = Line1
+            F = NetTitle
         End If
         ' Template lines may carry '\' and '!' characters, which must not reach the document text.
         F = F.Replace("\", "")
@@ -69,7 +69,7 @@ Partial Module vbvar
         DOCX_TypeText(write_phrase)
         '.................................
 
-        DOCX_Current_Table.Rows(0).MergeCells(0, tabs_mm.Length - 1)
+        DOCX_Current_Table.Rows(0).MergeCells(0, tabs_perc.Length - 1)
         DOCX_Current_Table.Rows(0).Cells(0).FillColor = System.Drawing.Color.Bisque
 
         ' Merging leaves the old cells' paragraphs in the row. All but the first are removed,
@@ -99,7 +99,7 @@ Partial Module vbvar
             Dim Split_F() As String = Split(F, "@")
             NumOfPrintedColumns = 0
             For i = 1 To NumOfColumns
-                Dim print_colunm As Boolean = True
+                Dim print_column As Boolean = True
                 ' Gross only keeps fields 1-4. Net only drops fields 2, 4 and 5, keeping 1, 3 and
                 ' 6. These counts match the width sets above.
                 If InOff.StampoPrezNet And InOff.StampoPrezGross Then
@@ -107,24 +107,24 @@ Partial Module vbvar
                     If InOff.StampoPrezGross <> 0 Then
                         '1	GROSS PRICE (EURO)@-02-     @PCS-  @UNIT GROSS PRICE (EURO)@-02-     @TOT. GROSS PRICE (EURO)@-02-
                         If i > 4 Then
-                            print_colunm = False
+                            print_column = False
                         End If
                     ElseIf InOff.StampoPrezNet <> 0 Then
                         If i = 2 Then
-                            print_colunm = False
+                            print_column = False
                         End If
 
                         If i = 4 Then
-                            print_colunm = False
+                            print_column = False
                         End If
 
                         If i = 5 Then
-                            print_colunm = False
+                            print_column = False
                         End If
                     End If
                 End If
 
-                If print_colunm Then
+                If print_column Then
                     NumOfPrintedColumns += 1
                     ' Every template line must hold at least six "@"-separated fields.
                     LineText(NumOfPrintedColumns, Rig) = Trim(Split_F(i - 1))
@@ -208,31 +208,31 @@ Stampa_Unit:
             If j = 5 Then F = Format$(100 - (Sconto * 100), S2)
             If j = 6 Then F = Format$(TotNet, S2)
 
-            Dim print_colunm As Boolean = True
+            Dim print_column As Boolean = True
             If InOff.StampoPrezNet And InOff.StampoPrezGross Then
             Else
 
                 If InOff.StampoPrezGross <> 0 Then
                     '1	GROSS PRICE (EURO)@-02-     @PCS-  @UNIT GROSS PRICE (EURO)@-02-     @TOT. GROSS PRICE (EURO)@-02-
                     If j > 4 Then
-                        print_colunm = False
+                        print_column = False
                     End If
                 ElseIf InOff.StampoPrezNet <> 0 Then
                     If j = 2 Then
-                        print_colunm = False
+                        print_column = False
                     End If
 
                     If j = 4 Then
-                        print_colunm = False
+                        print_column = False
                     End If
 
                     If j = 5 Then
-                        print_colunm = False
+                        print_column = False
                     End If
                 End If
             End If
 
-            If print_colunm Then
+            If print_column Then
                 write_phrase = write_phrase & vbTab & F
             End If
         Next
@@ -294,30 +294,30 @@ Stampa_Accessori:
                     If j = 5 Then F = Format$(100 - (Sconto * 100), S2)
                     If j = 6 Then F = Format$(TotNet, S2)
 
-                    Dim print_colunm As Boolean = True
+                    Dim print_column As Boolean = True
                     If InOff.StampoPrezNet And InOff.StampoPrezGross Then
                     Else
                         If InOff.StampoPrezGross <> 0 Then
                             '1	GROSS PRICE (EURO)@-02-     @PCS-  @UNIT GROSS PRICE (EURO)@-02-     @TOT. GROSS PRICE (EURO)@-02-
                             If j > 4 Then
-                                print_colunm = False
+                                print_column = False
                             End If
                         ElseIf InOff.StampoPrezNet <> 0 Then
                             If j = 2 Then
-                                print_colunm = False
+                                print_column = False
                             End If
 
                             If j = 4 Then
-                                print_colunm = False
+                                print_column = False
                             End If
 
                             If j = 5 Then
-                                print_colunm = False
+                                print_column = False
                             End If
                         End If
                     End If
 
-                    If print_colunm Then
+                    If print_column Then
                         write_phrase = write_phrase & vbTab & F
                     End If
                 Next
@@ -373,11 +373,11 @@ Stampa_Accessori:
         Using stream As New System.IO.MemoryStream()
             Dim img As System.Drawing.Image
             If Image_File.Contains("PELNEDOR.") Then
-                Dim ressourcePath As System.IO.Stream = System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream(Image_File)
-                If ressourcePath Is Nothing Then
+                Dim resourceStream As System.IO.Stream = System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream(Image_File)
+                If resourceStream Is Nothing Then
                     Return Nothing
                 Else
-                    img = System.Drawing.Image.FromStream(ressourcePath)
+                    img = System.Drawing.Image.FromStream(resourceStream)
                 End If
             Else
                 img = System.Drawing.Image.FromFile(Image_File)
@@ -461,13 +461,13 @@ Stampa_Accessori:
         t.AutoFit = Novacode.AutoFit.Window
 
         Dim ROW As Novacode.Row = headerPage_Odd.Tables(0).Rows(0)
-        Dim OptStr_par As Novacode.Paragraph = ROW.Cells(0).Paragraphs.First
+        Dim logoCell_par As Novacode.Paragraph = ROW.Cells(0).Paragraphs.First
         ROW.Cells(0).VerticalAlignment = Novacode.VerticalAlignment.Top
         If LOGO_FILE_PATH <> "" Then
             ROW.Height = myImage.Height
-            OptStr_par.AppendPicture(myImage)
+            logoCell_par.AppendPicture(myImage)
         End If
-        OptStr_par.Alignment = Novacode.Alignment.left
+        logoCell_par.Alignment = Novacode.Alignment.left
 
         ROW.Cells(1).VerticalAlignment = Novacode.VerticalAlignment.Top
         Dim p2 = ROW.Cells(1).Paragraphs.First
@@ -481,30 +481,30 @@ Stampa_Accessori:
 
         t.InsertParagraphAfterSelf("")
 
-        Dim envoyeur_par1 As Novacode.Paragraph = documentDocX.Headers.first.Paragraphs.First
+        Dim firstHeader_par As Novacode.Paragraph = documentDocX.Headers.first.Paragraphs.First
         If LOGO_FILE_PATH <> "" Then
-            envoyeur_par1.AppendPicture(myImage)
+            firstHeader_par.AppendPicture(myImage)
         End If
-        envoyeur_par1.Alignment = Novacode.Alignment.right
+        firstHeader_par.Alignment = Novacode.Alignment.right
 
-        Dim headerPage_First = documentDocX.Footers.first
-        Dim headerPage_Odd2 = documentDocX.Footers.odd
+        Dim footerPage_First = documentDocX.Footers.first
+        Dim footerPage_Odd = documentDocX.Footers.odd
 
-        Dim envoyeur As Novacode.Footer = headerPage_First
+        Dim footer As Novacode.Footer = footerPage_First
         ' Pass 1 fills the first-page footer and pass 2 the footer of the other pages.
         For i As Short = 1 To 2
             If i = 2 Then
-                envoyeur = headerPage_Odd2
+                footer = footerPage_Odd
             End If
-            Dim envoyeur_par = envoyeur.Paragraphs.First
-            envoyeur_par.Alignment = Novacode.Alignment.center
+            Dim footer_par = footer.Paragraphs.First
+            footer_par.Alignment = Novacode.Alignment.center
 
             OptStr = EUROVENT_CERTIFIED + " - Software " + ProgramVersionEUROVENT
             If Certif_Message_EUROVENT <> "" Then
                 OptStr = OptStr + Chr(13) + Certif_Message_EUROVENT + " " + "http://" + Certif_Link_EUROVENT
             End If
 
-            envoyeur_par.InsertText(OptStr, False, DOCX_Current_Formatting)
+            footer_par.InsertText(OptStr, False, DOCX_Current_Formatting)
         Next
     End Sub
     ''' <summary>

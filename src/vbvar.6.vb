@@ -91,8 +91,8 @@ Partial Module vbvar
 
         Wtabelle2.FrameParm(33)
         F = Wtabelle2.FramLin() + " " + Valuta
-        Dim Line1 As String = Wtabelle2.FramLin() + " " + Valuta
-        If InOff.StampoPrezNet <> 0 Then F = Line1
+        Dim NetTitle As String = Wtabelle2.FramLin() + " " + Valuta
+        If InOff.StampoPrezNet <> 0 Then F = NetTitle
         F = F.Replace("\", "").Replace("!", "")
 
         PDF2_SECTION_TYPE = PDF2_SECTION.Table_Box_AddText
