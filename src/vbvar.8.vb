@@ -130,27 +130,26 @@ Partial Module vbvar
         If IsUser("MELREMEX") Then
             If InOff.NumOfPositions = 1 Then DRAWING_at_Position(1) = True : Exit Sub
             For Pos = 2 To InOff.NumOfPositions
-                ' The Pr variables hold this position and the Nx variables hold the previous one.
-                Dim FanTPr = inp(Pos).FanType, FanTNx = inp(Pos - 1).FanType
-                Dim MdIdxPr = inp(Pos).mdIdx, MdIdxNx = inp(Pos - 1).mdIdx
+                Dim FanT_This = inp(Pos).FanType, FanT_Prev = inp(Pos - 1).FanType
+                Dim MdIdx_This = inp(Pos).mdIdx, MdIdx_Prev = inp(Pos - 1).mdIdx
                 SameDrawing = True
-                If FanTPr <> FanTNx Then
+                If FanT_This <> FanT_Prev Then
                     SameDrawing = False
                 Else
                     If IS_SK() Or IS_SKECM() Then
                         ' Models 1 to 3 and models above 3 use different drawings.
-                        If MdIdxPr <= 3 And MdIdxNx > 3 Then
+                        If MdIdx_This <= 3 And MdIdx_Prev > 3 Then
                             SameDrawing = False
                         End If
-                        If MdIdxNx <= 3 And MdIdxPr > 3 Then
+                        If MdIdx_Prev <= 3 And MdIdx_This > 3 Then
                             SameDrawing = False
                         End If
                     End If
                     If IS_MTL() Then
-                        If MdIdxPr <= 5 And MdIdxNx > 5 Then
+                        If MdIdx_This <= 5 And MdIdx_Prev > 5 Then
                             SameDrawing = False
                         End If
-                        If MdIdxNx <= 5 And MdIdxPr > 5 Then
+                        If MdIdx_Prev <= 5 And MdIdx_This > 5 Then
                             SameDrawing = False
                         End If
                     End If
@@ -343,12 +342,12 @@ Partial Module vbvar
     ''' <param name="TABS">Percentual tab values</param>
     Private Sub SetTabStops_RTFBox(TABS() As Single)
         ' Tab values are percentages of the box width, e.g. width 800 and a tab of 25 give 200.
-        Dim PhMCMTos As Single = CSng(TextBox.ClientRectangle.Width / 100)
+        Dim PixelsPerPercent As Single = CSng(TextBox.ClientRectangle.Width / 100)
         Dim N_of_TABS As Integer = UBound(TABS)
         Dim i As Integer
         Dim TabPos(N_of_TABS) As Integer
         For i = 0 To N_of_TABS
-            TabPos(i) = CInt(TABS(i) * PhMCMTos)
+            TabPos(i) = CInt(TABS(i) * PixelsPerPercent)
         Next
         TextBox.SelectionTabs = TabPos
     End Sub
