@@ -396,11 +396,11 @@ Partial Module vbvar
         WORD_HeaderFooter()
 
         If OutType = OUT_TYPE.MS_WORD_VISIB Then
-            Dim Direction As Integer
-            Direction = 3
-            Dim Count As Integer
-            Count = 1
-            Selection.GoTo(Direction, Count)
+            Dim What As Integer
+            What = 3
+            Dim Which As Integer
+            Which = 1
+            Selection.GoTo(What, Which)
             Application.Visible = True
             Application.ScreenUpdating = True
             Application.DisplayAlerts = -1    'PREVENTS ASKING SAVE THE FILE
@@ -477,24 +477,22 @@ Partial Module vbvar
         Selection.InsertBreak(wdPageBreak)
         Selection.TypeParagraph()
         Selection.TypeText(" ")
-        ' Despite the names, MAG is the usable width: page width minus left and right margins.
-        ' Example: 595 - 57 - 57 = 481 points.
-        Dim LeftMagin As Single = ThisDocument.PageSetup.PageWidth
-        Dim TopMagin As Single = ThisDocument.PageSetup.LeftMargin
-        Dim RightMagin As Single = ThisDocument.PageSetup.RightMargin
-        Dim MAG As Single = LeftMagin - TopMagin - RightMagin
+        Dim PageWidth As Single = ThisDocument.PageSetup.PageWidth
+        Dim LeftMargin As Single = ThisDocument.PageSetup.LeftMargin
+        Dim RightMargin As Single = ThisDocument.PageSetup.RightMargin
+        Dim UsableWidth As Single = PageWidth - LeftMargin - RightMargin
 
-        Dim BottMagin As Single = ThisDocument.PageSetup.PageHeight
-        Dim vertTopMagin As Single = ThisDocument.PageSetup.TopMargin
-        Dim vertBottMAgin As Single = ThisDocument.PageSetup.BottomMargin
-        Dim verti_Magin As Single = BottMagin - vertBottMAgin - vertTopMagin
+        Dim PageHeight As Single = ThisDocument.PageSetup.PageHeight
+        Dim TopMargin As Single = ThisDocument.PageSetup.TopMargin
+        Dim BottomMargin As Single = ThisDocument.PageSetup.BottomMargin
+        Dim UsableHeight As Single = PageHeight - BottomMargin - TopMargin
 
         Dim theObject As Object
         theObject = ThisDocument.Shapes
 
         ' Both width and height are given, so the drawing is stretched to fill the text area
         ' regardless of its aspect ratio.
-        theObject.AddPicture(PicFile, False, True, 0.0F, 0.0F, MAG, verti_Magin)
+        theObject.AddPicture(PicFile, False, True, 0.0F, 0.0F, UsableWidth, UsableHeight)
 
         Selection.EndOf(wdStory, wdMove)
         Selection.Collapse(Direction:=Direction)
