@@ -149,7 +149,7 @@ Partial Module vbvar
 
     Private Sub WORD_CHK_PAGE_BREAK()
         'Chk forced page break --> add line 17/06/2014
-        Selection.EndOf(wdStory, wdMove) : Selection.TypeParagraph() : Selection.TypeText(" ") : System.Windows.Forms.Application.DoEvents()
+        Selection.EndOf(wdSection, wdMove) : Selection.TypeParagraph() : Selection.TypeText(" ") : System.Windows.Forms.Application.DoEvents()
         ' The pause and the second DoEvents give Word time to lay out the typed paragraph before
         ' its position is read.
         Thread.Sleep(100)

@@ -44,7 +44,7 @@ Partial Module vbvar
 
         ' This moves to the end of the document and adds a paragraph holding a space, so the table
         ' is inserted after the existing text. A direction of 0 collapses to the end.
-        Selection.EndOf(wdStory, wdMove)      ' Was wdLine
+        Selection.EndOf(wdSection, wdMove)      ' Was wdLine
         NumRowStart = 0
         Selection.Collapse(Direction:=NumRowStart)
         Selection.TypeParagraph()
@@ -325,7 +325,7 @@ Partial Module vbvar
         tbl.Rows.Alignment = 1                                  ' bug fix
 
         ' Fix bug on last table [o5]
-        Selection.EndOf(wdStory, wdMove)      ' Was wdLine
+        Selection.EndOf(wdSection, wdMove)      ' Was wdLine
         Selection.Collapse(Direction:=NumRowStart)
 
     End Sub
@@ -399,7 +399,7 @@ Partial Module vbvar
     ''' </summary>
     Private Sub WORD_PrintTable(ByVal Title As String, ByVal Widths() As Single, ByVal Rows As List(Of String()))
         Dim NumColum As Integer = Widths.Length
-        Selection.EndOf(wdStory, wdMove)
+        Selection.EndOf(wdSection, wdMove)
         Selection.Collapse(Direction:=0)
         Selection.TypeParagraph()
         rng = ThisDocument.Content
@@ -431,7 +431,7 @@ Partial Module vbvar
         tbl.Cell(1, 1).merge(tbl.Cell(1, NumColum))
         tbl.Cell(1, 1).Range.ParagraphFormat.Alignment = 1
         tbl.Cell(1, 1).Range.Font.Bold = True
-        Selection.EndOf(wdStory, wdMove)
+        Selection.EndOf(wdSection, wdMove)
         Selection.Collapse(Direction:=0)
     End Sub
 

@@ -467,7 +467,7 @@ Partial Module vbvar
 
         End If
         Dim Direction As Integer
-        Selection.EndOf(wdStory, wdMove)
+        Selection.EndOf(wdSection, wdMove)
         Direction = 0
         Selection.Collapse(Direction:=Direction)
         Selection.TypeParagraph()
@@ -494,7 +494,7 @@ Partial Module vbvar
         ' regardless of its aspect ratio.
         theObject.AddPicture(PicFile, False, True, 0.0F, 0.0F, UsableWidth, UsableHeight)
 
-        Selection.EndOf(wdStory, wdMove)
+        Selection.EndOf(wdSection, wdMove)
         Selection.Collapse(Direction:=Direction)
         Selection.TypeParagraph()
         ' Only the last position skips the break, which avoids a trailing blank page.

@@ -295,7 +295,7 @@ Partial Module vbvar
     Dim MyTableStyleName As String = ""
     Dim WdRng As Object
     Dim ApplyWordBorder As Boolean
-    Dim wdStory As Integer = 8
+    Dim wdSection As Integer = 8
     Dim wdMove As Integer = 0
     Dim wdCollapseEnd As Integer = 0
 
