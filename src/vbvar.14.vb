@@ -52,7 +52,7 @@ Partial Module vbvar
 
 #End Region
 
-    Partial Class ab
+    Class SectionNameHelpers
 
         ''' <summary>
         ''' Splits vbvar.u at its first "#". The text before it becomes the section name in F, and

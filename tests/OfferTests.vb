@@ -163,7 +163,7 @@ Public Class OfferTests
     Public Sub SectionNameHelpersCleanTheNameBeforeTheTag()
         Dim u = GetType(vbvar).GetField("u", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
         Dim f = GetType(vbvar).GetField("F", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
-        Dim helpers As New vbvar.ab
+        Dim helpers As New vbvar.SectionNameHelpers
         u.SetValue(Nothing, "Heating:  \ Data#12 more")
         helpers.FEED_SECTION_NAME()
         Assert.Equal("Heating Data", f.GetValue(Nothing))
