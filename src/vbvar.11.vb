@@ -14,7 +14,6 @@ Partial Module vbvar
         Dim MINIColumns As Int32() = {70, 6, 12}
         NumColum = 6
         Dim ColMain As Integer = 6                                  ' Number of columns
-        Dim NumRowStart As Integer
         Dim CondPrint As Boolean
         Dim CMPR, CPROG, TLIN1, TLIN2 As Single
         Dim TitPrez2 As String
@@ -43,15 +42,14 @@ Partial Module vbvar
         End If
 
         ' This moves to the end of the document and adds a paragraph holding a space, so the table
-        ' is inserted after the existing text. A direction of 0 collapses to the end.
+        ' is inserted after the existing text.
         Selection.EndOf(wdSection, wdMove)      ' Was wdLine
-        NumRowStart = 0
-        Selection.Collapse(Direction:=NumRowStart)
+        Selection.Collapse(Direction:=wdCollapseEnd)
         Selection.TypeParagraph()
         Selection.TypeText(" ")
         ' ---
         rng = ThisDocument.Content
-        rng.Collapse(NumRowStart)
+        rng.Collapse(wdCollapseEnd)
         ' ----- Prepare table -----
         tbl = Selection.Tables.Add(rng, 1, NumColum)
 
@@ -326,7 +324,7 @@ Partial Module vbvar
 
         ' Fix bug on last table [o5]
         Selection.EndOf(wdSection, wdMove)      ' Was wdLine
-        Selection.Collapse(Direction:=NumRowStart)
+        Selection.Collapse(Direction:=wdCollapseEnd)
 
     End Sub
 
