@@ -6,9 +6,9 @@ Partial Module vbvar
 
     Private Sub WORD_HeaderFooter()
         Dim Chemin As String
-        Dim bk, bk2, sh As Object
+        Dim Header, FirstPageHeader, HeaderRange As Object
         Dim _w, _h As Single
-        Dim T As String, QQ As Integer
+        Dim T As String, HeaderIndex As Integer
         Dim AlignRight As Integer
         Chemin = ""
         'logo PELNEDOR
@@ -60,11 +60,11 @@ Partial Module vbvar
         ' header width.
         If IsUser("VENTERRA") Then T = Space(Len(T))
         T = T & "    " & FramLin() & " "
-        QQ = 1
-        bk = ThisDocument.Sections(1).Headers(QQ)
+        HeaderIndex = 1
+        Header = ThisDocument.Sections(1).Headers(HeaderIndex)
         AlignRight = 2
-        sh = bk.Range
-        With sh
+        HeaderRange = Header.Range
+        With HeaderRange
             .ParagraphFormat.Alignment = AlignRight
             .Font.Size = 12
             .Font.Bold = True
@@ -74,12 +74,12 @@ Partial Module vbvar
             .Text = T : .Collapse(0)
 
             Try
-                .Fields.Add(sh, 33)       'VBA fields
+                .Fields.Add(HeaderRange, 33)       'VBA fields
             Catch ex As Exception
                 MsgBox(ex.ToString)
             End Try
-            bk.Range.Move(6)
-            bk.Range.insertAfter(" -")      'rajoute le 030214
+            Header.Range.Move(6)
+            Header.Range.insertAfter(" -")      'rajoute le 030214
 
             ' Only a logo on disk is checked for existence. Embedded-resource logos and an empty
             ' path skip this check.
@@ -89,26 +89,26 @@ Partial Module vbvar
                 'logo PELNEDOR
                 If Chemin.Contains("PELNEDOR.") Then
                     Dim stream As System.IO.Stream
-                    Dim I As Bitmap
+                    Dim Logo As Bitmap
                     ' Word's AddPicture needs a file path, so the embedded logo is written to
                     ' DRAWING.JPG. From here on Chemin points to that file.
                     stream = Assembly.GetExecutingAssembly().GetManifestResourceStream(Chemin)
-                    I = New Bitmap(stream)
+                    Logo = New Bitmap(stream)
                     Chemin = IO.Path.Combine(My.Computer.FileSystem.SpecialDirectories.CurrentUserApplicationData, "DRAWING.JPG")
-                    I.Save(Chemin, System.Drawing.Imaging.ImageFormat.Jpeg)
-                    I.Dispose() : stream.Dispose()
+                    Logo.Save(Chemin, System.Drawing.Imaging.ImageFormat.Jpeg)
+                    Logo.Dispose() : stream.Dispose()
                 End If
 
                 If Chemin <> "" Then
-                    bk.Shapes.AddPicture(Chemin, False, True, 0, 0, _w, _h)  'autre méthode avec fichier image
+                    Header.Shapes.AddPicture(Chemin, False, True, 0, 0, _w, _h)  'autre méthode avec fichier image
                 End If
             End If
         End With
-        QQ = 2      '26/02/14 modif footer impair 4
-        bk2 = ThisDocument.Sections(1).Headers(QQ)
+        HeaderIndex = 2      '26/02/14 modif footer impair 4
+        FirstPageHeader = ThisDocument.Sections(1).Headers(HeaderIndex)
 
         'PRINT the footnote bloc
-        bk2.Range.ParagraphFormat.Alignment = 2
+        FirstPageHeader.Range.ParagraphFormat.Alignment = 2
 
         WORD_PRINT_FOOT_NOTE()
 
@@ -117,29 +117,29 @@ Partial Module vbvar
         If Chemin <> "" Then
             'Cherche si le fichier image personnalisé est présent dans CurrentUserApp
             If Dir$(Chemin, vbNormal) <> "" Then
-                bk2.Shapes.AddPicture(Chemin, False, True, 0, 0, _w, _h)  'autre méthode avec fichier image
+                FirstPageHeader.Shapes.AddPicture(Chemin, False, True, 0, 0, _w, _h)  'autre méthode avec fichier image
             End If
         End If
     End Sub
 
     Private Sub WORD_PRINT_FOOT_NOTE()
-        Dim bk, sh As Object
-        bk = ThisDocument.Sections(1).Footers(1) 'PRINT the footnote  01/01/16
-        sh = bk.Range
-        sh.Font.Bold = -1 : sh.Font.Size = 10
+        Dim Footer, FooterRange As Object
+        Footer = ThisDocument.Sections(1).Footers(1) 'PRINT the footnote  01/01/16
+        FooterRange = Footer.Range
+        FooterRange.Font.Bold = -1 : FooterRange.Font.Size = 10
 
-        sh.Text = EUROVENT_CERTIFIED & " - Software " & ProgramVersionEUROVENT
-        If Certif_Message_EUROVENT <> "" Then sh.Text = sh.Text & vbCr & Certif_Message_EUROVENT & " http://" & Certif_Link_EUROVENT
+        FooterRange.Text = EUROVENT_CERTIFIED & " - Software " & ProgramVersionEUROVENT
+        If Certif_Message_EUROVENT <> "" Then FooterRange.Text = FooterRange.Text & vbCr & Certif_Message_EUROVENT & " http://" & Certif_Link_EUROVENT
 
-        sh.ParagraphFormat.Alignment = 1
-        sh = Nothing
+        FooterRange.ParagraphFormat.Alignment = 1
+        FooterRange = Nothing
         ' The page number goes in after the text, which would replace it.
-        bk.PageNumbers.Add(2)
+        Footer.PageNumbers.Add(2)
 
         ' Footers(2) is the first-page footer. Without this block the first page would lack the
         ' certification line.
-        bk = ThisDocument.Sections(1).Footers(2) 'PRINT the footnote
-        With bk.Range
+        Footer = ThisDocument.Sections(1).Footers(2) 'PRINT the footnote
+        With Footer.Range
             .Text = EUROVENT_CERTIFIED & " - Software " & ProgramVersionEUROVENT
             If Certif_Message_EUROVENT <> "" Then .Text = .Text & vbCr & Certif_Message_EUROVENT & " http://" & Certif_Link_EUROVENT
             .Font.Bold = -1 : .Font.Size = 10
