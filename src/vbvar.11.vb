@@ -17,12 +17,12 @@ Partial Module vbvar
         Dim CondPrint As Boolean
         Dim CMPR, CPROG, TLIN1, TLIN2 As Single
         Dim TitPrez2 As String
-        Dim LineBreak As String()
+        Dim Parts As String()
         Dim CodeTableCondition, CodeTableHeader As Integer
         '-----------------
         Dim ARR_appo(,) As String
         Dim JJ, j, k, SpareLin As Int16
-        Dim STRPrice As String
+        Dim HeaderPiece As String
         Dim FmtPrice As String
         Dim VLPr, VLMt, VLTot, VLTotN As Single
         Dim FLAG_NET_OR_GROSS As Boolean
@@ -120,9 +120,9 @@ Partial Module vbvar
 
             If JJ = 3 Then F = REPLACE_CURRENCY_SYMBOLS(F)    '10/07/2015
 
-            ' Each header line must hold at least six "@"-separated fields, otherwise LineBreak(j
-            ' - 1) goes out of range.
-            LineBreak = Split(F, "@")
+            ' Each header line must hold at least six "@"-separated fields, otherwise Parts(j - 1)
+            ' goes out of range.
+            Parts = Split(F, "@")
             k = 0
             For j = 1 To ColMain
                 ' This maps the six source columns onto the visible ones. Gross only drops 5 and
@@ -140,7 +140,7 @@ Partial Module vbvar
                 End If
                 If FLAG_NET_OR_GROSS Then
                     k += 1
-                    ARR_appo(k, JJ) = Trim(LineBreak(j - 1))
+                    ARR_appo(k, JJ) = Trim(Parts(j - 1))
                 End If
             Next
         Next
@@ -148,15 +148,15 @@ Partial Module vbvar
         For j = 2 To k
             F = ""
             For JJ = 1 To 3
-                STRPrice = ARR_appo(j, JJ)
+                HeaderPiece = ARR_appo(j, JJ)
 
                 ' A piece ending in "-" joins the next piece without the hyphen or a space. Other
                 ' pieces are separated by a space.
-                If STRPrice.EndsWith("-") Then
-                    STRPrice = STRPrice.Substring(0, STRPrice.Length - 1)
-                    F = F & STRPrice
+                If HeaderPiece.EndsWith("-") Then
+                    HeaderPiece = HeaderPiece.Substring(0, HeaderPiece.Length - 1)
+                    F = F & HeaderPiece
                 Else
-                    F = F & STRPrice & " "
+                    F = F & HeaderPiece & " "
                 End If
             Next
             tbl.Cell(RowCount, j).Range.Text = F
