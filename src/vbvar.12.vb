@@ -533,7 +533,7 @@ Partial Module vbvar
     ''' totals of the summary table.
     ''' </summary>
     Private Sub XLS_PrtPrez()
-        Dim f1 As Boolean
+        Dim PrintAcc As Boolean
         ' Writes a value (or a formula, text starting with "=") in column Col of the current row.
         ' Index 0 means the layout has no such column.
         Dim PutCell = Sub(Col As Integer, Value As Object, Decimals As Integer)
@@ -591,17 +591,17 @@ Partial Module vbvar
         End If
 
         For CodAcc = 1 To GET_Num_Acc()
-            f1 = IsAccSelected(CodAcc)
+            PrintAcc = IsAccSelected(CodAcc)
             If IS_NEW_ACC() Then
                 AcsryRecNum = CodAcc + 2
             ElseIf IsUser("GARRINIX") Then
                 AcsryRecNum = AcsoryRecno(CodAcc)
-                f1 = True
+                PrintAcc = True
             Else
                 AcsryRecNum = CodAcc
             End If
 
-            If f1 Then
+            If PrintAcc Then
                 ValToPrint = AcsrPrice(CodAcc)
                 If Not IS_MTL() AndAlso Not (IS_CCN() Or IS_CCN_ECM()) Then ValToPrint = ValToPrint * FattPrezzo
                 ValToPrint = Set_CHANGE(ValToPrint)

@@ -113,8 +113,7 @@ Partial Module vbvar
     Private Sub XLSX_PrtPrez()
 
         Dim j As Integer
-        ' This Boolean hides the module-level string of the same name inside this procedure.
-        Dim f1 As Boolean
+        Dim PrintAcc As Boolean
 
         Start_Row = XlsRow
 
@@ -263,17 +262,17 @@ PRN_ACC:
 
             ' For GARRINIX this value is replaced by True, so every accessory tied to the model is
             ' listed.
-            f1 = IsAccSelected(CodAcc)
+            PrintAcc = IsAccSelected(CodAcc)
             If IS_NEW_ACC() Then
                 AcsryRecNum = CodAcc + 2
             ElseIf IsUser("GARRINIX") Then
                 AcsryRecNum = AcsoryRecno(CodAcc)
-                f1 = True ' perchè deve visualizzare tutti gli accessori associati al modello
+                PrintAcc = True ' perchè deve visualizzare tutti gli accessori associati al modello
             Else
                 AcsryRecNum = CodAcc
             End If
 
-            If f1 Then 'ACCESSORIO SELEZIONATO
+            If PrintAcc Then 'ACCESSORIO SELEZIONATO
                 ValToPrint = AcsrPrice(CodAcc)
                 ' The factor is applied first, then the currency change, and rounding comes last.
                 ' The cell and the accessory total therefore use the same rounded value.
@@ -657,7 +656,7 @@ PRN_ACC:
     ''' elements: three values, each written into a merged pair of columns, and a marker where "tit"
     ''' keeps the body styles off.
     ''' </summary>
-    Private Sub XLSX_SummaryRow(f1() As Object)
+    Private Sub XLSX_SummaryRow(RowValues() As Object)
 
         XlsRow += 1
 
@@ -665,14 +664,14 @@ PRN_ACC:
         For k As Int16 = 0 To 2
             ' The merge comes before the value, and the value goes into the left cell of the pair.
             XLSX_Document.MergeWorksheetCells(XlsRow, col, XlsRow, col + 1)
-            If f1(k) Is Nothing Then f1(k) = ""
+            If RowValues(k) Is Nothing Then RowValues(k) = ""
             ' Only a Single price gets the two-decimal style here, so header text at this position
             ' is left alone.
-            If k = 2 AndAlso (TypeOf (f1(2)) Is Single) Then XLSX_Apply_NUMBER_FORMAT(col, 2)
-            XLSX_Document.SetCellValue(XlsRow, col, f1(k))
+            If k = 2 AndAlso (TypeOf (RowValues(2)) Is Single) Then XLSX_Apply_NUMBER_FORMAT(col, 2)
+            XLSX_Document.SetCellValue(XlsRow, col, RowValues(k))
             col += 2
         Next
-        If Not f1(3) = "tit" Then
+        If Not RowValues(3) = "tit" Then
             col = XlsDescrCol
             For k As Int16 = 0 To 1
                 ' The styles are set after the values and override the one applied while writing.
