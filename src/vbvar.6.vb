@@ -726,10 +726,9 @@ Partial Module vbvar
     Dim LeftBorderStyle As PdfFileWriter.PdfTableBorderStyle = PDF2_Table.Borders.CellVertBorder(start_col)
 
     ' We need the vertical border to the right of the cell.
-    Dim rScell As Integer = end_col
     ' end_col + 1 must not exceed the column count, since the right border lies after the last
     ' merged column.
-    Dim RightBorderStyle As PdfFileWriter.PdfTableBorderStyle = PDF2_Table.Borders.CellVertBorder(rScell + 1)
+    Dim RightBorderStyle As PdfFileWriter.PdfTableBorderStyle = PDF2_Table.Borders.CellVertBorder(end_col + 1)
 
     ' Calculate the top and bottom of the merged cell.
     Dim Bottom As Single = CSng(RowPositions(row + 1))
