@@ -623,8 +623,6 @@ Stampa_Accessori:
             DRAWING_FNM = Get_Drawing_File_Name()
             If DRAWING_FNM <> "" AndAlso (DRAWING_FNM.Contains("PELNEDOR.") OrElse Dir$(DRAWING_FNM) <> "") Then
 
-                Dim DrawingXL As String = DRAWING_FNM
-
                 DOCX_Current_Paragraph.InsertPageBreakAfterSelf()
 
                 Dim headerPage_Odd99 = documentDocX.Headers.odd
@@ -634,7 +632,7 @@ Stampa_Accessori:
                 Dim r_width = documentDocX.PageWidth - 7
                 Dim r_height = documentDocX.PageHeight - 7
                 ' Both sizes are given, so factor 1 does not resize the image.
-                myImage = Novacode_Picture(DrawingXL, 1, r_width, r_height)
+                myImage = Novacode_Picture(DRAWING_FNM, 1, r_width, r_height)
                 If myImage IsNot Nothing Then DOCX_Current_Paragraph.AppendPicture(myImage)
                 DOCX_Current_Paragraph.Alignment = Novacode.Alignment.center
 
