@@ -29,14 +29,14 @@ Partial Module vbvar
         SELECTED_COLUMN = inp(ActualPos).SELECTED_SPEED_COLUMN
         SelectedSpeedValue = inp(ActualPos).SelectSpeedValue
         ' Counts the filled speeds, e.g. FirstSpeed_FILLED 2 and LastSpeed_FILLED 4 give 3.
-        NumOfSpeeds = CShort((inp(ActualPos).LastSpeed_FILLED - inp(ActualPos).FirstSpeed_FILLED) + 1)
+        NumOfSpeeds = (inp(ActualPos).LastSpeed_FILLED - inp(ActualPos).FirstSpeed_FILLED) + 1
         LAST_POS_OF_SPEEDS_SAVED = NumOfSpeeds
         FIRST_POS_OF_SPEEDS_SAVED = 1
         ' Selected speed relative to the first filled one, e.g. speed 3 with first filled speed 2
         ' gives position 2.
-        SELECTED_POS_OF_SPEEDS_SAVED = CShort((inp(ActualPos).SelectSpeedValue - inp(ActualPos).FirstSpeed_FILLED) + 1)
+        SELECTED_POS_OF_SPEEDS_SAVED = (inp(ActualPos).SelectSpeedValue - inp(ActualPos).FirstSpeed_FILLED) + 1
         SELECTED_COLUMN = CShort(SELECTED_POS_OF_SPEEDS_SAVED)
-        NumOfSpeeds_Full = CShort((inp(ActualPos).LastSpeed - inp(ActualPos).FirstSpeed) + 1)
+        NumOfSpeeds_Full = (inp(ActualPos).LastSpeed - inp(ActualPos).FirstSpeed) + 1
         If inp(ActualPos).ResaMax = -3 Then
             NumOfSpeeds_Full = 3
         End If
@@ -57,10 +57,10 @@ Partial Module vbvar
             ' stay 1-based.
             NumOfSpeeds = LAST_POS_OF_SPEEDS_SAVED - FIRST_POS_OF_SPEEDS_SAVED + 1
             FIRST_POS_OF_SPEEDS_SAVED = 1
-            LAST_POS_OF_SPEEDS_SAVED = CShort(FIRST_POS_OF_SPEEDS_SAVED + NumOfSpeeds - 1)
+            LAST_POS_OF_SPEEDS_SAVED = FIRST_POS_OF_SPEEDS_SAVED + NumOfSpeeds - 1
             SELECTED_COLUMN = CShort(SELECTED_POS_OF_SPEEDS_SAVED)
         End If
-        NUM_OF_SPEEDS_FILLED = CShort((LAST_POS_OF_SPEEDS_SAVED - FIRST_POS_OF_SPEEDS_SAVED) + 1)
+        NUM_OF_SPEEDS_FILLED = (LAST_POS_OF_SPEEDS_SAVED - FIRST_POS_OF_SPEEDS_SAVED) + 1
 
         ' Only one accessory loader runs; the user checks take priority over IS_NEW_ACC.
         If IsUser("MELREMEX") Then
@@ -304,7 +304,7 @@ Partial Module vbvar
     Private Sub SelectionIndent()
         If OutType = OUT_TYPE.RTF_BOX Then
             ' Only the RTF box indents, e.g. Indent 200 gives 3000.
-            TextBox.SelectionIndent = CInt(15 * [Indent])
+            TextBox.SelectionIndent = 15 * [Indent]
         ElseIf OutType = OUT_TYPE.PDF2 Then
         Else
         End If
