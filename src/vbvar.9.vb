@@ -435,9 +435,7 @@ Partial Module vbvar
                 Threading.Thread.Sleep(10)
             Loop
 
-            Dim SaveChanges_ As Integer
-            SaveChanges_ = 0
-            Application.Application.Quit(SaveChanges_)
+            Application.Application.Quit(SaveChanges)
         End If
         Application = Nothing
         ThisDocument = Nothing
@@ -487,12 +485,9 @@ Partial Module vbvar
         Dim BottomMargin As Single = ThisDocument.PageSetup.BottomMargin
         Dim UsableHeight As Single = PageHeight - BottomMargin - TopMargin
 
-        Dim theObject As Object
-        theObject = ThisDocument.Shapes
-
         ' Both width and height are given, so the drawing is stretched to fill the text area
         ' regardless of its aspect ratio.
-        theObject.AddPicture(PicFile, False, True, 0.0F, 0.0F, UsableWidth, UsableHeight)
+        ThisDocument.Shapes.AddPicture(PicFile, False, True, 0.0F, 0.0F, UsableWidth, UsableHeight)
 
         Selection.EndOf(wdSection, wdMove)
         Selection.Collapse(Direction:=Direction)
