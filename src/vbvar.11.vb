@@ -15,7 +15,7 @@ Partial Module vbvar
         NumColum = 6
         Dim ColMain As Integer = 6                                  ' Number of columns
         Dim CondPrint As Boolean
-        Dim CMPR, CPROG, TLIN1, TLIN2 As Single
+        Dim CPROG As Single
         Dim TitPrez2 As String
         Dim Parts As String()
         Dim CodeTableCondition, CodeTableHeader As Integer
@@ -79,12 +79,9 @@ Partial Module vbvar
             .OutsideLineStyle = 7
         End With
         '-----
-        CMPR = ThisDocument.PageSetup.PageWidth
-        TLIN1 = ThisDocument.PageSetup.LeftMargin
-        TLIN2 = ThisDocument.PageSetup.RightMargin
         ' This is one percent of the printable width in points. For example, with a 595 pt page
         ' and 72 pt margins each side, it is 4.51 pt, so a 50 column is about 225 pt wide.
-        CPROG = (CMPR - TLIN1 - TLIN2) / 100
+        CPROG = (ThisDocument.PageSetup.PageWidth - ThisDocument.PageSetup.LeftMargin - ThisDocument.PageSetup.RightMargin) / 100
 
         tbl.Spacing = 0
 
@@ -219,9 +216,7 @@ Partial Module vbvar
             Next
         End If
 
-        Dim K1 As Int16 = GET_Num_Acc()
-
-        For CodAcc = 1 To K1
+        For CodAcc = 1 To GET_Num_Acc()
             CondPrint = AccessoriesCalcs.IsAccSelected(CodAcc)
             ' Which record an accessory reads, and whether unselected accessories are printed,
             ' depends on these checks. The second branch prints every accessory.
@@ -372,7 +367,7 @@ Partial Module vbvar
         For CodAcc = 1 To GET_Num_Acc()
             If IS_NEW_ACC() Then
                 b = AccessoriesCalcs.IsAccSelected(CodAcc)
-                AcsryRecNum = CShort(CodAcc + 2)
+                AcsryRecNum = CodAcc + 2
             ElseIf IsUser("GARRINIX") Then
                 AcsryRecNum = AccessoriesCalcs.AcsoryRecno(CodAcc)
                 b = True
