@@ -12,7 +12,7 @@ Partial Module vbvar
         ' The formula goes in through FormulaLocal, so the function name from XCEL_LocalSum must
         ' match Excel's UI language. If it doesn't, the cell is rejected, and On Error Resume Next
         ' leaves the total missing with no error.
-        Total.FormulaLocal = "=" & XCEL_LocalSum(XCEL_LANG_NUM) & "(" & ColName & CStr(XlsSumFrom) & ":" & ColName & CStr(XlsSumTo) & ")"
+        Total.FormulaLocal = "=" & XCEL_LocalSum(XCEL_LANG_NUM) & "(" & ColName & XlsSumFrom & ":" & ColName & XlsSumTo & ")"
         Total.VerticalAlignment = 2
         Total.Font.Bold = True
     End Sub
@@ -391,11 +391,8 @@ Partial Module vbvar
     Private Sub XlsSummaryTable()
         XlsRow = XlsRow + 2
         Dim col As Integer = XlsDescrCol
-        Dim aa, bb, c As Object
-        aa = objSheet.Cells(XlsRow, col)
         ' The title cell spans six columns, starting at the description column.
-        bb = objSheet.Cells(XlsRow, col + 5)
-        c = objSheet.Range(aa, bb)
+        Dim c As Object = objSheet.Range(objSheet.Cells(XlsRow, col), objSheet.Cells(XlsRow, col + 5))
         c.Merge
         c.HorizontalAlignment = 3
         c.VerticalAlignment = 2
