@@ -96,7 +96,7 @@ Partial Module vbvar
             LASTUBOUND -= 1
         End If
         Dim lenF, Last_Index, Start_Index As Integer
-        If OutType = 0 Then
+        If OutType = OUT_TYPE.rtf_BOX Then
             F = ""
             Last_Index = LASTUBOUND - Speed_Cols
             For R = 0 To Last_Index
@@ -464,10 +464,8 @@ Partial Module vbvar
             Exit Sub
 
         End If
-        Dim Direction As Integer
         Selection.EndOf(wdSection, wdMove)
-        Direction = 0
-        Selection.Collapse(Direction:=Direction)
+        Selection.Collapse(Direction:=wdCollapseEnd)
         Selection.TypeParagraph()
         Selection.TypeText(" ")
         Dim wdPageBreak As Integer
@@ -490,7 +488,7 @@ Partial Module vbvar
         ThisDocument.Shapes.AddPicture(PicFile, False, True, 0.0F, 0.0F, UsableWidth, UsableHeight)
 
         Selection.EndOf(wdSection, wdMove)
-        Selection.Collapse(Direction:=Direction)
+        Selection.Collapse(Direction:=wdCollapseEnd)
         Selection.TypeParagraph()
         ' Only the last position skips the break, which avoids a trailing blank page.
         If ActualPos <> InOff.NumOfPositions Then
