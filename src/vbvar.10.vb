@@ -69,9 +69,9 @@ Partial Module vbvar
             .Font.Size = 12
             .Font.Bold = True
             .Font.Italic = True
-            ' Collapse(0) moves to the end of the text, so the page-number field (type 33) is
-            ' added after it rather than over it.
-            .Text = T : .Collapse(0)
+            ' Collapse(wdCollapseEnd) moves to the end of the text, so the page-number field
+            ' (type 33) is added after it rather than over it.
+            .Text = T : .Collapse(wdCollapseEnd)
 
             Try
                 .Fields.Add(HeaderRange, 33)       'VBA fields
@@ -108,7 +108,7 @@ Partial Module vbvar
         FirstPageHeader = ThisDocument.Sections(1).Headers(HeaderIndex)
 
         'PRINT the footnote bloc
-        FirstPageHeader.Range.ParagraphFormat.Alignment = 2
+        FirstPageHeader.Range.ParagraphFormat.Alignment = AlignRight
 
         WORD_PRINT_FOOT_NOTE()
 

@@ -393,10 +393,10 @@ Partial Module vbvar
     Private Sub WORD_PrintTable(ByVal Title As String, ByVal Widths() As Single, ByVal Rows As List(Of String()))
         Dim NumColum As Integer = Widths.Length
         Selection.EndOf(wdSection, wdMove)
-        Selection.Collapse(Direction:=0)
+        Selection.Collapse(Direction:=wdCollapseEnd)
         Selection.TypeParagraph()
         rng = ThisDocument.Content
-        rng.Collapse(0)
+        rng.Collapse(wdCollapseEnd)
         tbl = Selection.Tables.Add(rng, 1, NumColum)
         tbl.Rows(1).HeadingFormat = True
         tbl.Rows.AllowBreakAcrossPages = False
@@ -425,7 +425,7 @@ Partial Module vbvar
         tbl.Cell(1, 1).Range.ParagraphFormat.Alignment = 1
         tbl.Cell(1, 1).Range.Font.Bold = True
         Selection.EndOf(wdSection, wdMove)
-        Selection.Collapse(Direction:=0)
+        Selection.Collapse(Direction:=wdCollapseEnd)
     End Sub
 
 End Module
