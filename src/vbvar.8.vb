@@ -457,13 +457,13 @@ Partial Module vbvar
 
         If Left(F, 1) = ">" Then
             ' The rest of a ">" string is discarded.
-            [Indent] += 200 : SelectionIndent() : Exit Sub
+            [Indent] += IndentDelta : SelectionIndent() : Exit Sub
         End If
 
         ' When the indent is already 0, "<" does nothing and is not printed.
         If F = "<" Then
             If [Indent] > 0 Then
-                [Indent] -= 200 : SelectionIndent() : Exit Sub
+                [Indent] -= IndentDelta : SelectionIndent() : Exit Sub
             End If
         Else
             If Left(F, 1) = "_" Then
