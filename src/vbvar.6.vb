@@ -189,7 +189,7 @@ Partial Module vbvar
         Dim widths(n) As Single
         Dim aligns(n) As Integer
         widths(0) = 40
-        aligns(0) = -1
+        aligns(0) = PDF_TAB_ALIGN.Left
         For k As Integer = 1 To n
             widths(k) = 10
         Next
@@ -322,10 +322,10 @@ Partial Module vbvar
         Dim justify As PdfFileWriter.TextBoxJustify
         Dim align As System.Drawing.ContentAlignment
         ' PDF_TABS_ALIGN needs an entry for every column: -1 left, 1 right, anything else centred.
-        If PDF_TABS_ALIGN(cl) = -1 Then 'sx
+        If PDF_TABS_ALIGN(cl) = PDF_TAB_ALIGN.Left Then 'sx
           align = ContentAlignment.MiddleLeft
           justify = PdfFileWriter.TextBoxJustify.Left
-        ElseIf PDF_TABS_ALIGN(cl) = 1 Then 'dx
+        ElseIf PDF_TABS_ALIGN(cl) = PDF_TAB_ALIGN.Right Then 'dx
           align = ContentAlignment.MiddleRight
           justify = PdfFileWriter.TextBoxJustify.Right
         Else 'center
@@ -395,9 +395,9 @@ Partial Module vbvar
             Dim justify As TextJustify
             If Tab_Index < 0 Then
               justify = TextJustify.Left
-            ElseIf PDF_TABS_ALIGN(Tab_Index) = -1 Then
+            ElseIf PDF_TABS_ALIGN(Tab_Index) = PDF_TAB_ALIGN.Left Then
               justify = TextJustify.Left
-            ElseIf PDF_TABS_ALIGN(Tab_Index) = 1 Then
+            ElseIf PDF_TABS_ALIGN(Tab_Index) = PDF_TAB_ALIGN.Right Then
               justify = TextJustify.Right
             Else
               justify = TextJustify.Center
