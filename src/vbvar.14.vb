@@ -22,7 +22,7 @@ Partial Module vbvar
     ''' value.
     ''' </summary>
     Private Enum DOCX_SECTION
-        Simple_Text = 0
+        Simple_Text = PDF2_SECTION.Simple_Text
         Simple_Text_With_Tabs = PDF2_SECTION.Simple_Text_With_Tabs
         Box_AddText = PDF2_SECTION.Box_AddText
         Table_Box_AddText = PDF2_SECTION.Table_Box_AddText
