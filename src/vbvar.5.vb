@@ -449,8 +449,6 @@ Stampa_Accessori:
         documentDocX.DifferentOddAndEvenPages = False
         Dim headerPage_Odd = documentDocX.Headers.odd
 
-        Dim p1 = headerPage_Odd.Paragraphs.First
-
         Dim t = headerPage_Odd.InsertTable(1, 2)
         Dim TabsWid() As Single = {0.2, 0.8}
         ' The logo cell takes 20% of the page width and the text cell 80%.
@@ -624,8 +622,6 @@ Stampa_Accessori:
             If DRAWING_FNM <> "" AndAlso (DRAWING_FNM.Contains("PELNEDOR.") OrElse Dir$(DRAWING_FNM) <> "") Then
 
                 DOCX_Current_Paragraph.InsertPageBreakAfterSelf()
-
-                Dim headerPage_Odd99 = documentDocX.Headers.odd
 
                 DOCX_Current_Paragraph = documentDocX.InsertParagraph(" ")
                 Dim myImage As Novacode.Picture
