@@ -776,8 +776,6 @@ Partial Module vbvar
 
     ' Create a text box to hold the text we are to display,
     ' as wide as the merged cell.
-    Dim CapHeight As Single = CSng(FontToUse.CapHeight(10))
-    Dim Remainder As Single = (Height - CapHeight) / 2
     Dim box1 As PdfFileWriter.TextBox = New PdfFileWriter.TextBox(Width, 0, 0.5)
     box1.AddText(FontToUse, 10, ForegroundColor, txt)
     box1.Terminate()
