@@ -3,10 +3,8 @@ Imports SpreadsheetLight
 Imports System.Data.OleDb
 Imports System.Data.SqlClient
 Imports System.Math
-Imports PELNEDOR.DB
 Imports DocumentFormat.OpenXml.Drawing.Diagrams
 Imports DocumentFormat.OpenXml.Drawing
-Imports PELNEDOR.modPOWER_INPUT_FORM
 
 Partial Module vbvar
 
@@ -58,7 +56,6 @@ Partial Module vbvar
             NumOfSpeeds = LAST_POS_OF_SPEEDS_SAVED - FIRST_POS_OF_SPEEDS_SAVED + 1
             FIRST_POS_OF_SPEEDS_SAVED = 1
             LAST_POS_OF_SPEEDS_SAVED = FIRST_POS_OF_SPEEDS_SAVED + NumOfSpeeds - 1
-            SELECTED_COLUMN = CShort(SELECTED_POS_OF_SPEEDS_SAVED)
         End If
         NUM_OF_SPEEDS_FILLED = (LAST_POS_OF_SPEEDS_SAVED - FIRST_POS_OF_SPEEDS_SAVED) + 1
 
