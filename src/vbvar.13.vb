@@ -548,7 +548,6 @@ PRN_ACC:
         XlsDescrCol = 6
         Dim col As Integer, col_start As Integer
         col_start = XlsDescrCol
-        col = col_start
         F = "Summary table"
         XLS_PrintLine0(-1, 1, 1)
 
