@@ -3,9 +3,6 @@ Imports DocumentFormat.OpenXml.Packaging
 Imports System.Windows.Forms.DataVisualization.Charting
 
 Partial Module vbvar
-#Region "Enumerations Definitions"
-
-#End Region
 #Region " File Type: Documents and Excel Names Extensions"
 
     Enum OUT_TYPE
