@@ -211,7 +211,7 @@ Partial Module vbvar
 
     Private Sub TypeText(txt As String)
         If OutType = OUT_TYPE.RTF_BOX Then
-            TextBox.SelectedText = txt
+            RtfBox.SelectedText = txt
         ElseIf OutType = OUT_TYPE.PDF2 Then
             PDF2_TypeText(txt)
         ElseIf OutType = OUT_TYPE.DOCX Then
@@ -227,9 +227,9 @@ Partial Module vbvar
             If OutType = OUT_TYPE.RTF_BOX Then
                 ' The font is restored after the line break so the next text keeps the current
                 ' style.
-                Dim SelFont = TextBox.SelectionFont
-                TextBox.SelectedText = Chr(13) & Chr(10)
-                TextBox.SelectionFont = SelFont
+                Dim SelFont = RtfBox.SelectionFont
+                RtfBox.SelectedText = Chr(13) & Chr(10)
+                RtfBox.SelectionFont = SelFont
             ElseIf OutType = OUT_TYPE.PDF2 Then
                 PDF2_ACapo()
             ElseIf OutType = OUT_TYPE.DOCX Then
@@ -248,9 +248,9 @@ Partial Module vbvar
             If yes Then
                 ' A new Font with one style replaces the whole style, so turning underline on or
                 ' off also drops bold.
-                TextBox.SelectionFont = New Font(TextBox.SelectionFont, FontStyle.Underline)
+                RtfBox.SelectionFont = New Font(RtfBox.SelectionFont, FontStyle.Underline)
             Else
-                TextBox.SelectionFont = New Font(TextBox.SelectionFont, FontStyle.Regular)
+                RtfBox.SelectionFont = New Font(RtfBox.SelectionFont, FontStyle.Regular)
             End If
         ElseIf OutType = OUT_TYPE.PDF2 Then
             If yes Then
@@ -269,9 +269,9 @@ Partial Module vbvar
         If OutType = OUT_TYPE.RTF_BOX Then
             If YES Then
                 ' Turning bold on or off resets any underline in the RTF box.
-                TextBox.SelectionFont = New Font(TextBox.SelectionFont, FontStyle.Bold)
+                RtfBox.SelectionFont = New Font(RtfBox.SelectionFont, FontStyle.Bold)
             Else
-                TextBox.SelectionFont = New Font(TextBox.SelectionFont, FontStyle.Regular)
+                RtfBox.SelectionFont = New Font(RtfBox.SelectionFont, FontStyle.Regular)
             End If
         ElseIf OutType = OUT_TYPE.PDF2 Then
             If YES Then
@@ -289,7 +289,7 @@ Partial Module vbvar
     Private Sub SelectionFontChangeName()
         If OutType = OUT_TYPE.RTF_BOX Then
             ' Only the size is kept, so any bold or underline is reset to regular.
-            TextBox.SelectionFont = New Font(SelFontName, TextBox.SelectionFont.SizeInPoints)
+            RtfBox.SelectionFont = New Font(SelFontName, RtfBox.SelectionFont.SizeInPoints)
         ElseIf OutType = OUT_TYPE.PDF2 Then
         ElseIf OutType = OUT_TYPE.DOCX Then
             DOCX_SetFontName()
@@ -301,7 +301,7 @@ Partial Module vbvar
     Private Sub SelectionIndent()
         If OutType = OUT_TYPE.RTF_BOX Then
             ' Only the RTF box indents, e.g. Indent 200 gives 3000.
-            TextBox.SelectionIndent = 15 * [Indent]
+            RtfBox.SelectionIndent = 15 * [Indent]
         ElseIf OutType = OUT_TYPE.PDF2 Then
         Else
         End If
@@ -339,14 +339,14 @@ Partial Module vbvar
     ''' <param name="TABS">Percentual tab values</param>
     Private Sub SetTabStops_RTFBox(TABS() As Single)
         ' Tab values are percentages of the box width, e.g. width 800 and a tab of 25 give 200.
-        Dim PixelsPerPercent As Single = CSng(TextBox.ClientRectangle.Width / 100)
+        Dim PixelsPerPercent As Single = CSng(RtfBox.ClientRectangle.Width / 100)
         Dim N_of_TABS As Integer = UBound(TABS)
         Dim i As Integer
         Dim TabPos(N_of_TABS) As Integer
         For i = 0 To N_of_TABS
             TabPos(i) = CInt(TABS(i) * PixelsPerPercent)
         Next
-        TextBox.SelectionTabs = TabPos
+        RtfBox.SelectionTabs = TabPos
     End Sub
 
     Private Sub TYPE_OFFERED_PRODUCT_LINE()

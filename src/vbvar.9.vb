@@ -128,7 +128,7 @@ Partial Module vbvar
                 End If
                 F = Chr(9) & F
                 ' Values are written straight into the text box rather than through SendPrn.
-                TextBox.SelectedText = F
+                RtfBox.SelectedText = F
             Next
             SelFontName = SelFontNameProp
             SelectionFontChangeName()

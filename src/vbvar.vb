@@ -52,7 +52,7 @@ Partial Module vbvar
     Dim TabCharPitch As Short
     Dim SelectedUnit As Integer
 
-    Dim TextBox As RichTextBox
+    Dim RtfBox As RichTextBox
 
     Dim OutType As OUT_TYPE
 
@@ -655,7 +655,7 @@ Partial Module vbvar
         System.Windows.Forms.Application.DoEvents()
 
         If OutType = OUT_TYPE.rtf_BOX Then
-            TextBox = OfferShow.Rich_Text
+            RtfBox = OfferShow.Rich_Text
 
         ElseIf OutType = OUT_TYPE.PDF2 Then
         ElseIf OutType = OUT_TYPE.DOCX Then
