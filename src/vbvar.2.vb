@@ -15,7 +15,7 @@ Partial Module vbvar
         NLM = CShort(66 - BottomMarg)
         ' PG is reset to 1 only when the header is printed.
         If InOff.StampoIntestaz = True Then PG = 1
-        Indent = 0
+        Indent = IndentStart
         Paragraf = 0
         ' A run of TopMarg1 "\" marks, one empty line each, gives the top margin. PDF2 moves PDF_Y
         ' down instead, and DOCX adds nothing.

@@ -691,7 +691,7 @@ Partial Module vbvar
         ' The positions that get a drawing are decided before any position is printed.
         Find_DRAWING_To_Print()
 
-        Indent = 0
+        Indent = IndentStart
 
         SelectionIndent()
 
