@@ -1,5 +1,5 @@
 ' This file stands for Microsoft Excel as the program drives it through late-bound COM automation
-' (CreateObject("Excel.Application"), vbvar.12.vb). It is own code, written from the program's
+' (CreateObject("Excel.Application"), vbvar.ExcelExport.vb). It is own code, written from the program's
 ' calls, and holds only the members the program uses. The workbook is kept in memory: the cells
 ' with their values and formulas (kept as text, not computed), number formats and fonts, the merged
 ' ranges, the column widths and the pictures. Where Excel would show the workbook (Visible = True)

@@ -1,6 +1,7 @@
 ' This file stands for Microsoft Word as the program drives it through late-bound COM automation
-' (CreateObject("Word.Application"), vbvar.9.vb, .10.vb, .11.vb and the Word lines of vbvar.8.vb).
-' It is own code, written from the program's calls, and holds only the members the program uses.
+' (CreateObject("Word.Application"), vbvar.PrintHelpers.vb, .WordHeaderFooter.vb, .WordTables.vb
+' and the Word lines of vbvar.TextOutput.vb). It is own code, written from the program's calls,
+' and holds only the members the program uses.
 ' The document is kept in memory: its paragraphs with their text and fonts, tables and their cells,
 ' page breaks, pictures, headers and footers. Where Word would show the document (Visible = True)
 ' it is written as plain text to the temp folder and handed to xdg-open; PrintOut writes it and
