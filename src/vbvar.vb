@@ -50,7 +50,7 @@ Partial Module vbvar
     Dim TabCharPitch As Short
     Dim SelectedUnit As Integer
 
-    Dim TextBox As RichTextBox
+    Dim RtfBox As RichTextBox
 
     Dim OutType As OUT_TYPE
 
@@ -268,7 +268,7 @@ Partial Module vbvar
     Dim PDF2_PAGE_NUMBER As Integer
     Dim PDF2_2COLUMNS_TEXT As Boolean
     Dim PDF2_TABLE_CENTER_PAGE_WIDTH As Boolean
-    Dim Table_Rows_In_Prevoius_pages As Integer
+    Dim Table_Rows_In_Previous_pages As Integer
     Dim Table_Closed As Boolean
     ''' <summary>
     ''' A4 page size in inches.
@@ -286,7 +286,7 @@ Partial Module vbvar
     Dim MyTableStyle As Object
     Dim MyTableStyleName As String = ""
     Dim WdRng As Object
-    Dim wdStory As Integer = 8
+    Dim wdSection As Integer = 8
     Dim wdMove As Integer = 0
     Dim wdCollapseEnd As Integer = 0
 
@@ -645,7 +645,7 @@ Partial Module vbvar
         System.Windows.Forms.Application.DoEvents()
 
         If OutType = OUT_TYPE.rtf_BOX Then
-            TextBox = OfferShow.Rich_Text
+            RtfBox = OfferShow.Rich_Text
 
         ElseIf OutType = OUT_TYPE.PDF2 Then
         ElseIf OutType = OUT_TYPE.DOCX Then
@@ -681,7 +681,7 @@ Partial Module vbvar
         ' The positions that get a drawing are decided before any position is printed.
         Find_DRAWING_To_Print()
 
-        Indent = 0
+        Indent = IndentStart
 
         SelectionIndent()
 

@@ -96,7 +96,7 @@ Partial Module vbvar
             LASTUBOUND -= 1
         End If
         Dim lenF, Last_Index, Start_Index As Integer
-        If OutType = 0 Then
+        If OutType = OUT_TYPE.rtf_BOX Then
             F = ""
             Last_Index = LASTUBOUND - Speed_Cols
             For R = 0 To Last_Index
@@ -128,7 +128,7 @@ Partial Module vbvar
                 End If
                 F = Chr(9) & F
                 ' Values are written straight into the text box rather than through SendPrn.
-                TextBox.SelectedText = F
+                RtfBox.SelectedText = F
             Next
             SelFontName = SelFontNameProp
             SelectionFontChangeName()
@@ -359,7 +359,7 @@ Partial Module vbvar
         VALUE = ""
         NOTE = ""
     End Sub
-    Private Function REPLACE_CARRENCY_SYMBOLS(ByVal A As String) As String
+    Private Function REPLACE_CURRENCY_SYMBOLS(ByVal A As String) As String
         If CURRENCY_CODE = 1 Then
             A = A.Replace("(€)", "(CHF)")
             A = A.Replace("€", "CHF")
@@ -396,11 +396,11 @@ Partial Module vbvar
         WORD_HeaderFooter()
 
         If OutType = OUT_TYPE.MS_WORD_VISIB Then
-            Dim Direction As Integer
-            Direction = 3
-            Dim Count As Integer
-            Count = 1
-            Selection.GoTo(Direction, Count)
+            Dim What As Integer
+            What = 3
+            Dim Which As Integer
+            Which = 1
+            Selection.GoTo(What, Which)
             Application.Visible = True
             Application.ScreenUpdating = True
             Application.DisplayAlerts = -1    'PREVENTS ASKING SAVE THE FILE
@@ -435,9 +435,7 @@ Partial Module vbvar
                 Threading.Thread.Sleep(10)
             Loop
 
-            Dim SaveChanges_ As Integer
-            SaveChanges_ = 0
-            Application.Application.Quit(SaveChanges_)
+            Application.Application.Quit(SaveChanges)
         End If
         Application = Nothing
         ThisDocument = Nothing
@@ -466,10 +464,8 @@ Partial Module vbvar
             Exit Sub
 
         End If
-        Dim Direction As Integer
-        Selection.EndOf(wdStory, wdMove)
-        Direction = 0
-        Selection.Collapse(Direction:=Direction)
+        Selection.EndOf(wdSection, wdMove)
+        Selection.Collapse(Direction:=wdCollapseEnd)
         Selection.TypeParagraph()
         Selection.TypeText(" ")
         Dim wdPageBreak As Integer
@@ -477,27 +473,22 @@ Partial Module vbvar
         Selection.InsertBreak(wdPageBreak)
         Selection.TypeParagraph()
         Selection.TypeText(" ")
-        ' Despite the names, MAG is the usable width: page width minus left and right margins.
-        ' Example: 595 - 57 - 57 = 481 points.
-        Dim LeftMagin As Single = ThisDocument.PageSetup.PageWidth
-        Dim TopMagin As Single = ThisDocument.PageSetup.LeftMargin
-        Dim RightMagin As Single = ThisDocument.PageSetup.RightMargin
-        Dim MAG As Single = LeftMagin - TopMagin - RightMagin
+        Dim PageWidth As Single = ThisDocument.PageSetup.PageWidth
+        Dim LeftMargin As Single = ThisDocument.PageSetup.LeftMargin
+        Dim RightMargin As Single = ThisDocument.PageSetup.RightMargin
+        Dim UsableWidth As Single = PageWidth - LeftMargin - RightMargin
 
-        Dim BottMagin As Single = ThisDocument.PageSetup.PageHeight
-        Dim vertTopMagin As Single = ThisDocument.PageSetup.TopMargin
-        Dim vertBottMAgin As Single = ThisDocument.PageSetup.BottomMargin
-        Dim verti_Magin As Single = BottMagin - vertBottMAgin - vertTopMagin
-
-        Dim theObject As Object
-        theObject = ThisDocument.Shapes
+        Dim PageHeight As Single = ThisDocument.PageSetup.PageHeight
+        Dim TopMargin As Single = ThisDocument.PageSetup.TopMargin
+        Dim BottomMargin As Single = ThisDocument.PageSetup.BottomMargin
+        Dim UsableHeight As Single = PageHeight - BottomMargin - TopMargin
 
         ' Both width and height are given, so the drawing is stretched to fill the text area
         ' regardless of its aspect ratio.
-        theObject.AddPicture(PicFile, False, True, 0.0F, 0.0F, MAG, verti_Magin)
+        ThisDocument.Shapes.AddPicture(PicFile, False, True, 0.0F, 0.0F, UsableWidth, UsableHeight)
 
-        Selection.EndOf(wdStory, wdMove)
-        Selection.Collapse(Direction:=Direction)
+        Selection.EndOf(wdSection, wdMove)
+        Selection.Collapse(Direction:=wdCollapseEnd)
         Selection.TypeParagraph()
         ' Only the last position skips the break, which avoids a trailing blank page.
         If ActualPos <> InOff.NumOfPositions Then

@@ -12,7 +12,7 @@ Partial Module vbvar
         ' The formula goes in through FormulaLocal, so the function name from XCEL_LocalSum must
         ' match Excel's UI language. If it doesn't, the cell is rejected, and On Error Resume Next
         ' leaves the total missing with no error.
-        Total.FormulaLocal = "=" & XCEL_LocalSum(XCEL_LANG_NUM) & "(" & ColName & CStr(XlsSumFrom) & ":" & ColName & CStr(XlsSumTo) & ")"
+        Total.FormulaLocal = "=" & XCEL_LocalSum(XCEL_LANG_NUM) & "(" & ColName & XlsSumFrom & ":" & ColName & XlsSumTo & ")"
         Total.VerticalAlignment = 2
         Total.Font.Bold = True
     End Sub
@@ -391,11 +391,8 @@ Partial Module vbvar
     Private Sub XlsSummaryTable()
         XlsRow = XlsRow + 2
         Dim col As Integer = XlsDescrCol
-        Dim aa, bb, c As Object
-        aa = objSheet.Cells(XlsRow, col)
         ' The title cell spans six columns, starting at the description column.
-        bb = objSheet.Cells(XlsRow, col + 5)
-        c = objSheet.Range(aa, bb)
+        Dim c As Object = objSheet.Range(objSheet.Cells(XlsRow, col), objSheet.Cells(XlsRow, col + 5))
         c.Merge
         c.HorizontalAlignment = 3
         c.VerticalAlignment = 2
@@ -474,7 +471,7 @@ Partial Module vbvar
         XLS_PrintLine0(-1, 1, 1)
         For JJ = 1 To 3
             F = FramLin()
-            If JJ = 3 Then F = REPLACE_CARRENCY_SYMBOLS(F)
+            If JJ = 3 Then F = REPLACE_CURRENCY_SYMBOLS(F)
             Parts = Split(F, "@")
             For k = 0 To 5
                 ' A piece ending in "-" joins the next one without the hyphen or a space.
@@ -533,7 +530,7 @@ Partial Module vbvar
     ''' totals of the summary table.
     ''' </summary>
     Private Sub XLS_PrtPrez()
-        Dim f1 As Boolean
+        Dim PrintAcc As Boolean
         ' Writes a value (or a formula, text starting with "=") in column Col of the current row.
         ' Index 0 means the layout has no such column.
         Dim PutCell = Sub(Col As Integer, Value As Object, Decimals As Integer)
@@ -591,17 +588,17 @@ Partial Module vbvar
         End If
 
         For CodAcc = 1 To GET_Num_Acc()
-            f1 = IsAccSelected(CodAcc)
+            PrintAcc = IsAccSelected(CodAcc)
             If IS_NEW_ACC() Then
                 AcsryRecNum = CodAcc + 2
             ElseIf IsUser("GARRINIX") Then
                 AcsryRecNum = AcsoryRecno(CodAcc)
-                f1 = True
+                PrintAcc = True
             Else
                 AcsryRecNum = CodAcc
             End If
 
-            If f1 Then
+            If PrintAcc Then
                 ValToPrint = AcsrPrice(CodAcc)
                 If Not IS_MTL() AndAlso Not (IS_CCN() Or IS_CCN_ECM()) Then ValToPrint = ValToPrint * FattPrezzo
                 ValToPrint = Set_CHANGE(ValToPrint)

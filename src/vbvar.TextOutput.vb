@@ -3,10 +3,8 @@ Imports SpreadsheetLight
 Imports System.Data.OleDb
 Imports System.Data.SqlClient
 Imports System.Math
-Imports PELNEDOR.DB
 Imports DocumentFormat.OpenXml.Drawing.Diagrams
 Imports DocumentFormat.OpenXml.Drawing
-Imports PELNEDOR.modPOWER_INPUT_FORM
 
 Partial Module vbvar
 
@@ -29,14 +27,14 @@ Partial Module vbvar
         SELECTED_COLUMN = inp(ActualPos).SELECTED_SPEED_COLUMN
         SelectedSpeedValue = inp(ActualPos).SelectSpeedValue
         ' Counts the filled speeds, e.g. FirstSpeed_FILLED 2 and LastSpeed_FILLED 4 give 3.
-        NumOfSpeeds = CShort((inp(ActualPos).LastSpeed_FILLED - inp(ActualPos).FirstSpeed_FILLED) + 1)
+        NumOfSpeeds = (inp(ActualPos).LastSpeed_FILLED - inp(ActualPos).FirstSpeed_FILLED) + 1
         LAST_POS_OF_SPEEDS_SAVED = NumOfSpeeds
         FIRST_POS_OF_SPEEDS_SAVED = 1
         ' Selected speed relative to the first filled one, e.g. speed 3 with first filled speed 2
         ' gives position 2.
-        SELECTED_POS_OF_SPEEDS_SAVED = CShort((inp(ActualPos).SelectSpeedValue - inp(ActualPos).FirstSpeed_FILLED) + 1)
+        SELECTED_POS_OF_SPEEDS_SAVED = (inp(ActualPos).SelectSpeedValue - inp(ActualPos).FirstSpeed_FILLED) + 1
         SELECTED_COLUMN = CShort(SELECTED_POS_OF_SPEEDS_SAVED)
-        NumOfSpeeds_Full = CShort((inp(ActualPos).LastSpeed - inp(ActualPos).FirstSpeed) + 1)
+        NumOfSpeeds_Full = (inp(ActualPos).LastSpeed - inp(ActualPos).FirstSpeed) + 1
         If inp(ActualPos).ResaMax = -3 Then
             NumOfSpeeds_Full = 3
         End If
@@ -57,10 +55,9 @@ Partial Module vbvar
             ' stay 1-based.
             NumOfSpeeds = LAST_POS_OF_SPEEDS_SAVED - FIRST_POS_OF_SPEEDS_SAVED + 1
             FIRST_POS_OF_SPEEDS_SAVED = 1
-            LAST_POS_OF_SPEEDS_SAVED = CShort(FIRST_POS_OF_SPEEDS_SAVED + NumOfSpeeds - 1)
-            SELECTED_COLUMN = CShort(SELECTED_POS_OF_SPEEDS_SAVED)
+            LAST_POS_OF_SPEEDS_SAVED = FIRST_POS_OF_SPEEDS_SAVED + NumOfSpeeds - 1
         End If
-        NUM_OF_SPEEDS_FILLED = CShort((LAST_POS_OF_SPEEDS_SAVED - FIRST_POS_OF_SPEEDS_SAVED) + 1)
+        NUM_OF_SPEEDS_FILLED = (LAST_POS_OF_SPEEDS_SAVED - FIRST_POS_OF_SPEEDS_SAVED) + 1
 
         ' Only one accessory loader runs; the user checks take priority over IS_NEW_ACC.
         If IsUser("MELREMEX") Then
@@ -130,27 +127,26 @@ Partial Module vbvar
         If IsUser("MELREMEX") Then
             If InOff.NumOfPositions = 1 Then DRAWING_at_Position(1) = True : Exit Sub
             For Pos = 2 To InOff.NumOfPositions
-                ' The Pr variables hold this position and the Nx variables hold the previous one.
-                Dim FanTPr = inp(Pos).FanType, FanTNx = inp(Pos - 1).FanType
-                Dim MdIdxPr = inp(Pos).mdIdx, MdIdxNx = inp(Pos - 1).mdIdx
+                Dim FanT_This = inp(Pos).FanType, FanT_Prev = inp(Pos - 1).FanType
+                Dim MdIdx_This = inp(Pos).mdIdx, MdIdx_Prev = inp(Pos - 1).mdIdx
                 SameDrawing = True
-                If FanTPr <> FanTNx Then
+                If FanT_This <> FanT_Prev Then
                     SameDrawing = False
                 Else
                     If IS_SK() Or IS_SKECM() Then
                         ' Models 1 to 3 and models above 3 use different drawings.
-                        If MdIdxPr <= 3 And MdIdxNx > 3 Then
+                        If MdIdx_This <= 3 And MdIdx_Prev > 3 Then
                             SameDrawing = False
                         End If
-                        If MdIdxNx <= 3 And MdIdxPr > 3 Then
+                        If MdIdx_Prev <= 3 And MdIdx_This > 3 Then
                             SameDrawing = False
                         End If
                     End If
                     If IS_MTL() Then
-                        If MdIdxPr <= 5 And MdIdxNx > 5 Then
+                        If MdIdx_This <= 5 And MdIdx_Prev > 5 Then
                             SameDrawing = False
                         End If
-                        If MdIdxNx <= 5 And MdIdxPr > 5 Then
+                        If MdIdx_Prev <= 5 And MdIdx_This > 5 Then
                             SameDrawing = False
                         End If
                     End If
@@ -215,7 +211,7 @@ Partial Module vbvar
 
     Private Sub TypeText(txt As String)
         If OutType = OUT_TYPE.RTF_BOX Then
-            TextBox.SelectedText = txt
+            RtfBox.SelectedText = txt
         ElseIf OutType = OUT_TYPE.PDF2 Then
             PDF2_TypeText(txt)
         ElseIf OutType = OUT_TYPE.DOCX Then
@@ -231,9 +227,9 @@ Partial Module vbvar
             If OutType = OUT_TYPE.RTF_BOX Then
                 ' The font is restored after the line break so the next text keeps the current
                 ' style.
-                Dim SelFont = TextBox.SelectionFont
-                TextBox.SelectedText = Chr(13) & Chr(10)
-                TextBox.SelectionFont = SelFont
+                Dim SelFont = RtfBox.SelectionFont
+                RtfBox.SelectedText = Chr(13) & Chr(10)
+                RtfBox.SelectionFont = SelFont
             ElseIf OutType = OUT_TYPE.PDF2 Then
                 PDF2_ACapo()
             ElseIf OutType = OUT_TYPE.DOCX Then
@@ -252,9 +248,9 @@ Partial Module vbvar
             If yes Then
                 ' A new Font with one style replaces the whole style, so turning underline on or
                 ' off also drops bold.
-                TextBox.SelectionFont = New Font(TextBox.SelectionFont, FontStyle.Underline)
+                RtfBox.SelectionFont = New Font(RtfBox.SelectionFont, FontStyle.Underline)
             Else
-                TextBox.SelectionFont = New Font(TextBox.SelectionFont, FontStyle.Regular)
+                RtfBox.SelectionFont = New Font(RtfBox.SelectionFont, FontStyle.Regular)
             End If
         ElseIf OutType = OUT_TYPE.PDF2 Then
             If yes Then
@@ -273,9 +269,9 @@ Partial Module vbvar
         If OutType = OUT_TYPE.RTF_BOX Then
             If YES Then
                 ' Turning bold on or off resets any underline in the RTF box.
-                TextBox.SelectionFont = New Font(TextBox.SelectionFont, FontStyle.Bold)
+                RtfBox.SelectionFont = New Font(RtfBox.SelectionFont, FontStyle.Bold)
             Else
-                TextBox.SelectionFont = New Font(TextBox.SelectionFont, FontStyle.Regular)
+                RtfBox.SelectionFont = New Font(RtfBox.SelectionFont, FontStyle.Regular)
             End If
         ElseIf OutType = OUT_TYPE.PDF2 Then
             If YES Then
@@ -293,7 +289,7 @@ Partial Module vbvar
     Private Sub SelectionFontChangeName()
         If OutType = OUT_TYPE.RTF_BOX Then
             ' Only the size is kept, so any bold or underline is reset to regular.
-            TextBox.SelectionFont = New Font(SelFontName, TextBox.SelectionFont.SizeInPoints)
+            RtfBox.SelectionFont = New Font(SelFontName, RtfBox.SelectionFont.SizeInPoints)
         ElseIf OutType = OUT_TYPE.PDF2 Then
         ElseIf OutType = OUT_TYPE.DOCX Then
             DOCX_SetFontName()
@@ -305,7 +301,7 @@ Partial Module vbvar
     Private Sub SelectionIndent()
         If OutType = OUT_TYPE.RTF_BOX Then
             ' Only the RTF box indents, e.g. Indent 200 gives 3000.
-            TextBox.SelectionIndent = CInt(15 * [Indent])
+            RtfBox.SelectionIndent = 15 * [Indent]
         ElseIf OutType = OUT_TYPE.PDF2 Then
         Else
         End If
@@ -343,14 +339,14 @@ Partial Module vbvar
     ''' <param name="TABS">Percentual tab values</param>
     Private Sub SetTabStops_RTFBox(TABS() As Single)
         ' Tab values are percentages of the box width, e.g. width 800 and a tab of 25 give 200.
-        Dim PhMCMTos As Single = CSng(TextBox.ClientRectangle.Width / 100)
+        Dim PixelsPerPercent As Single = CSng(RtfBox.ClientRectangle.Width / 100)
         Dim N_of_TABS As Integer = UBound(TABS)
         Dim i As Integer
         Dim TabPos(N_of_TABS) As Integer
         For i = 0 To N_of_TABS
-            TabPos(i) = CInt(TABS(i) * PhMCMTos)
+            TabPos(i) = CInt(TABS(i) * PixelsPerPercent)
         Next
-        TextBox.SelectionTabs = TabPos
+        RtfBox.SelectionTabs = TabPos
     End Sub
 
     Private Sub TYPE_OFFERED_PRODUCT_LINE()
@@ -458,13 +454,13 @@ Partial Module vbvar
 
         If Left(F, 1) = ">" Then
             ' The rest of a ">" string is discarded.
-            [Indent] += 200 : SelectionIndent() : Exit Sub
+            [Indent] += IndentDelta : SelectionIndent() : Exit Sub
         End If
 
         ' When the indent is already 0, "<" does nothing and is not printed.
         If F = "<" Then
             If [Indent] > 0 Then
-                [Indent] -= 200 : SelectionIndent() : Exit Sub
+                [Indent] -= IndentDelta : SelectionIndent() : Exit Sub
             End If
         Else
             If Left(F, 1) = "_" Then

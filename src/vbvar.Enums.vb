@@ -3,9 +3,6 @@ Imports DocumentFormat.OpenXml.Packaging
 Imports System.Windows.Forms.DataVisualization.Charting
 
 Partial Module vbvar
-#Region "Enumerations Definitions"
-
-#End Region
 #Region " File Type: Documents and Excel Names Extensions"
 
     Enum OUT_TYPE
@@ -22,7 +19,7 @@ Partial Module vbvar
     ''' value.
     ''' </summary>
     Private Enum DOCX_SECTION
-        Simple_Text = 0
+        Simple_Text = PDF2_SECTION.Simple_Text
         Simple_Text_With_Tabs = PDF2_SECTION.Simple_Text_With_Tabs
         Box_AddText = PDF2_SECTION.Box_AddText
         Table_Box_AddText = PDF2_SECTION.Table_Box_AddText
@@ -52,7 +49,7 @@ Partial Module vbvar
 
 #End Region
 
-    Partial Class ab
+    Class SectionNameHelpers
 
         ''' <summary>
         ''' Splits vbvar.u at its first "#". The text before it becomes the section name in F, and

@@ -14,16 +14,15 @@ Partial Module vbvar
         Dim MINIColumns As Int32() = {70, 6, 12}
         NumColum = 6
         Dim ColMain As Integer = 6                                  ' Number of columns
-        Dim NumRowStart As Integer
         Dim CondPrint As Boolean
-        Dim CMPR, CPROG, TLIN1, TLIN2 As Single
+        Dim CPROG As Single
         Dim TitPrez2 As String
-        Dim LineBreak As String()
+        Dim Parts As String()
         Dim CodeTableCondition, CodeTableHeader As Integer
         '-----------------
         Dim ARR_appo(,) As String
         Dim JJ, j, k, SpareLin As Int16
-        Dim STRPrice As String
+        Dim HeaderPiece As String
         Dim FmtPrice As String
         Dim VLPr, VLMt, VLTot, VLTotN As Single
         Dim FLAG_NET_OR_GROSS As Boolean
@@ -43,15 +42,14 @@ Partial Module vbvar
         End If
 
         ' This moves to the end of the document and adds a paragraph holding a space, so the table
-        ' is inserted after the existing text. A direction of 0 collapses to the end.
-        Selection.EndOf(wdStory, wdMove)      ' Was wdLine
-        NumRowStart = 0
-        Selection.Collapse(Direction:=NumRowStart)
+        ' is inserted after the existing text.
+        Selection.EndOf(wdSection, wdMove)      ' Was wdLine
+        Selection.Collapse(Direction:=wdCollapseEnd)
         Selection.TypeParagraph()
         Selection.TypeText(" ")
         ' ---
         rng = ThisDocument.Content
-        rng.Collapse(NumRowStart)
+        rng.Collapse(wdCollapseEnd)
         ' ----- Prepare table -----
         tbl = Selection.Tables.Add(rng, 1, NumColum)
 
@@ -81,12 +79,9 @@ Partial Module vbvar
             .OutsideLineStyle = 7
         End With
         '-----
-        CMPR = ThisDocument.PageSetup.PageWidth
-        TLIN1 = ThisDocument.PageSetup.LeftMargin
-        TLIN2 = ThisDocument.PageSetup.RightMargin
         ' This is one percent of the printable width in points. For example, with a 595 pt page
         ' and 72 pt margins each side, it is 4.51 pt, so a 50 column is about 225 pt wide.
-        CPROG = (CMPR - TLIN1 - TLIN2) / 100
+        CPROG = (ThisDocument.PageSetup.PageWidth - ThisDocument.PageSetup.LeftMargin - ThisDocument.PageSetup.RightMargin) / 100
 
         tbl.Spacing = 0
 
@@ -120,11 +115,11 @@ Partial Module vbvar
 
             F = Wtabelle2.FramLin()                     'MODIF 20/09/2012
 
-            If JJ = 3 Then F = REPLACE_CARRENCY_SYMBOLS(F)    '10/07/2015
+            If JJ = 3 Then F = REPLACE_CURRENCY_SYMBOLS(F)    '10/07/2015
 
-            ' Each header line must hold at least six "@"-separated fields, otherwise LineBreak(j
-            ' - 1) goes out of range.
-            LineBreak = Split(F, "@")
+            ' Each header line must hold at least six "@"-separated fields, otherwise Parts(j - 1)
+            ' goes out of range.
+            Parts = Split(F, "@")
             k = 0
             For j = 1 To ColMain
                 ' This maps the six source columns onto the visible ones. Gross only drops 5 and
@@ -142,7 +137,7 @@ Partial Module vbvar
                 End If
                 If FLAG_NET_OR_GROSS Then
                     k += 1
-                    ARR_appo(k, JJ) = Trim(LineBreak(j - 1))
+                    ARR_appo(k, JJ) = Trim(Parts(j - 1))
                 End If
             Next
         Next
@@ -150,15 +145,15 @@ Partial Module vbvar
         For j = 2 To k
             F = ""
             For JJ = 1 To 3
-                STRPrice = ARR_appo(j, JJ)
+                HeaderPiece = ARR_appo(j, JJ)
 
                 ' A piece ending in "-" joins the next piece without the hyphen or a space. Other
                 ' pieces are separated by a space.
-                If STRPrice.EndsWith("-") Then
-                    STRPrice = STRPrice.Substring(0, STRPrice.Length - 1)
-                    F = F & STRPrice
+                If HeaderPiece.EndsWith("-") Then
+                    HeaderPiece = HeaderPiece.Substring(0, HeaderPiece.Length - 1)
+                    F = F & HeaderPiece
                 Else
-                    F = F & STRPrice & " "
+                    F = F & HeaderPiece & " "
                 End If
             Next
             tbl.Cell(RowCount, j).Range.Text = F
@@ -221,9 +216,7 @@ Partial Module vbvar
             Next
         End If
 
-        Dim K1 As Int16 = GET_Num_Acc()
-
-        For CodAcc = 1 To K1
+        For CodAcc = 1 To GET_Num_Acc()
             CondPrint = AccessoriesCalcs.IsAccSelected(CodAcc)
             ' Which record an accessory reads, and whether unselected accessories are printed,
             ' depends on these checks. The second branch prints every accessory.
@@ -325,8 +318,8 @@ Partial Module vbvar
         tbl.Rows.Alignment = 1                                  ' bug fix
 
         ' Fix bug on last table [o5]
-        Selection.EndOf(wdStory, wdMove)      ' Was wdLine
-        Selection.Collapse(Direction:=NumRowStart)
+        Selection.EndOf(wdSection, wdMove)      ' Was wdLine
+        Selection.Collapse(Direction:=wdCollapseEnd)
 
     End Sub
 
@@ -374,7 +367,7 @@ Partial Module vbvar
         For CodAcc = 1 To GET_Num_Acc()
             If IS_NEW_ACC() Then
                 b = AccessoriesCalcs.IsAccSelected(CodAcc)
-                AcsryRecNum = CShort(CodAcc + 2)
+                AcsryRecNum = CodAcc + 2
             ElseIf IsUser("GARRINIX") Then
                 AcsryRecNum = AccessoriesCalcs.AcsoryRecno(CodAcc)
                 b = True
@@ -399,11 +392,11 @@ Partial Module vbvar
     ''' </summary>
     Private Sub WORD_PrintTable(ByVal Title As String, ByVal Widths() As Single, ByVal Rows As List(Of String()))
         Dim NumColum As Integer = Widths.Length
-        Selection.EndOf(wdStory, wdMove)
-        Selection.Collapse(Direction:=0)
+        Selection.EndOf(wdSection, wdMove)
+        Selection.Collapse(Direction:=wdCollapseEnd)
         Selection.TypeParagraph()
         rng = ThisDocument.Content
-        rng.Collapse(0)
+        rng.Collapse(wdCollapseEnd)
         tbl = Selection.Tables.Add(rng, 1, NumColum)
         tbl.Rows(1).HeadingFormat = True
         tbl.Rows.AllowBreakAcrossPages = False
@@ -431,8 +424,8 @@ Partial Module vbvar
         tbl.Cell(1, 1).merge(tbl.Cell(1, NumColum))
         tbl.Cell(1, 1).Range.ParagraphFormat.Alignment = 1
         tbl.Cell(1, 1).Range.Font.Bold = True
-        Selection.EndOf(wdStory, wdMove)
-        Selection.Collapse(Direction:=0)
+        Selection.EndOf(wdSection, wdMove)
+        Selection.Collapse(Direction:=wdCollapseEnd)
     End Sub
 
 End Module

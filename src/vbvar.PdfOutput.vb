@@ -91,8 +91,8 @@ Partial Module vbvar
 
         Wtabelle2.FrameParm(33)
         F = Wtabelle2.FramLin() + " " + Valuta
-        Dim Line1 As String = Wtabelle2.FramLin() + " " + Valuta
-        If InOff.StampoPrezNet <> 0 Then F = Line1
+        Dim NetTitle As String = Wtabelle2.FramLin() + " " + Valuta
+        If InOff.StampoPrezNet <> 0 Then F = NetTitle
         F = F.Replace("\", "").Replace("!", "")
 
         PDF2_SECTION_TYPE = PDF2_SECTION.Table_Box_AddText
@@ -107,7 +107,7 @@ Partial Module vbvar
         Dim headings(5) As String
         For Rig As Integer = 1 To 3
             F = Wtabelle2.FramLin()
-            If Rig = 3 Then F = REPLACE_CARRENCY_SYMBOLS(F)
+            If Rig = 3 Then F = REPLACE_CURRENCY_SYMBOLS(F)
             Dim Split_F() As String = Split(F, "@")
             For c As Integer = 2 To 6
                 Dim txt As String = Trim(Split_F(c - 1))
@@ -189,7 +189,7 @@ Partial Module vbvar
         Dim widths(n) As Single
         Dim aligns(n) As Integer
         widths(0) = 40
-        aligns(0) = -1
+        aligns(0) = PDF_TAB_ALIGN.Left
         For k As Integer = 1 To n
             widths(k) = 10
         Next
@@ -252,7 +252,7 @@ Partial Module vbvar
     End If
 
     Dim Margin As PdfRectangle = New PdfRectangle(0.02, 0.02)
-    Table_Rows_In_Prevoius_pages = 0
+    Table_Rows_In_Previous_pages = 0
     PDF2_start_col = -1
     PDF2_end_col = -1
     PDF2_MERGE_text = ""
@@ -322,10 +322,10 @@ Partial Module vbvar
         Dim justify As PdfFileWriter.TextBoxJustify
         Dim align As System.Drawing.ContentAlignment
         ' PDF_TABS_ALIGN needs an entry for every column: -1 left, 1 right, anything else centred.
-        If PDF_TABS_ALIGN(cl) = -1 Then 'sx
+        If PDF_TABS_ALIGN(cl) = PDF_TAB_ALIGN.Left Then 'sx
           align = ContentAlignment.MiddleLeft
           justify = PdfFileWriter.TextBoxJustify.Left
-        ElseIf PDF_TABS_ALIGN(cl) = 1 Then 'dx
+        ElseIf PDF_TABS_ALIGN(cl) = PDF_TAB_ALIGN.Right Then 'dx
           align = ContentAlignment.MiddleRight
           justify = PdfFileWriter.TextBoxJustify.Right
         Else 'center
@@ -395,9 +395,9 @@ Partial Module vbvar
             Dim justify As TextJustify
             If Tab_Index < 0 Then
               justify = TextJustify.Left
-            ElseIf PDF_TABS_ALIGN(Tab_Index) = -1 Then
+            ElseIf PDF_TABS_ALIGN(Tab_Index) = PDF_TAB_ALIGN.Left Then
               justify = TextJustify.Left
-            ElseIf PDF_TABS_ALIGN(Tab_Index) = 1 Then
+            ElseIf PDF_TABS_ALIGN(Tab_Index) = PDF_TAB_ALIGN.Right Then
               justify = TextJustify.Right
             Else
               justify = TextJustify.Center
@@ -652,7 +652,7 @@ Partial Module vbvar
 
   ''' <summary>
   ''' The table raises this at the end of each page it fills and when it closes. Row indices stored
-  ''' for merging are table-wide, so subtracting Table_Rows_In_Prevoius_pages turns them into rows
+  ''' for merging are table-wide, so subtracting Table_Rows_In_Previous_pages turns them into rows
   ''' of the page just finished.
   ''' </summary>
   Private Sub PDF2_Table_TableEndEvent(ByVal Table As PdfFileWriter.PdfTable, ByVal TableEndPos As Double) Handles PDF2_Table.TableEndEvent
@@ -679,29 +679,29 @@ Partial Module vbvar
     If PDF2_start_col >= 0 Then
       Dim t As String = PDF2_MERGE_text
       ' On a continuation page the repeated header's merged text is prefixed with dots.
-      If Table_Rows_In_Prevoius_pages > 0 Then t = ".... " + t
+      If Table_Rows_In_Previous_pages > 0 Then t = ".... " + t
       PDF2_Merge_Cells(0, PDF2_start_col, PDF2_end_col, t)
     End If
 
     If DIMENSIONS_row > 0 And PDF2_end_col > 1 Then
-      PDF2_Merge_Cells(DIMENSIONS_row - Table_Rows_In_Prevoius_pages, 1, PDF2_end_col, PDF2_DIMENSION_text)
+      PDF2_Merge_Cells(DIMENSIONS_row - Table_Rows_In_Previous_pages, 1, PDF2_end_col, PDF2_DIMENSION_text)
       ' Resetting to -1 makes each merge happen only once, on the page where that row was drawn.
       DIMENSIONS_row = -1
     End If
 
     If CONNECTION_row > 0 And PDF2_end_col > 1 Then
-      PDF2_Merge_Cells(CONNECTION_row - Table_Rows_In_Prevoius_pages, 1, PDF2_end_col, PDF2_CONNECTION_text)
+      PDF2_Merge_Cells(CONNECTION_row - Table_Rows_In_Previous_pages, 1, PDF2_end_col, PDF2_CONNECTION_text)
       CONNECTION_row = -1
     End If
 
     If CONNECTION2_row > 0 And PDF2_end_col > 1 Then
-      PDF2_Merge_Cells(CONNECTION2_row - Table_Rows_In_Prevoius_pages, 1, PDF2_end_col, PDF2_CONNECTION2_text)
+      PDF2_Merge_Cells(CONNECTION2_row - Table_Rows_In_Previous_pages, 1, PDF2_end_col, PDF2_CONNECTION2_text)
       CONNECTION2_row = -1
     End If
 
     ' Must stay last: every merge above needs the count of rows on earlier pages, not including
     ' this page.
-    Table_Rows_In_Prevoius_pages = Table.RowNumber 'CONTEGGIO RIGHE TOTALI NELLE PAGINE PRECEDENTI
+    Table_Rows_In_Previous_pages = Table.RowNumber 'CONTEGGIO RIGHE TOTALI NELLE PAGINE PRECEDENTI
 
   End Sub
 
@@ -720,16 +720,15 @@ Partial Module vbvar
     Dim BottomBorderStyle As PdfFileWriter.PdfTableBorderStyle = PDF2_Table.Borders.CellHorBorder
     If row = 0 Then BottomBorderStyle = PDF2_Table.Borders.HeaderHorBorder
     ' The last row drawn on this page gets the table's bottom border.
-    If row = PDF2_Table.RowNumber - Table_Rows_In_Prevoius_pages Then BottomBorderStyle = PDF2_Table.Borders.BottomBorder
+    If row = PDF2_Table.RowNumber - Table_Rows_In_Previous_pages Then BottomBorderStyle = PDF2_Table.Borders.BottomBorder
 
     ' We need the vertical border to the left of the cell.
     Dim LeftBorderStyle As PdfFileWriter.PdfTableBorderStyle = PDF2_Table.Borders.CellVertBorder(start_col)
 
     ' We need the vertical border to the right of the cell.
-    Dim rScell As Integer = end_col
     ' end_col + 1 must not exceed the column count, since the right border lies after the last
     ' merged column.
-    Dim RightBorderStyle As PdfFileWriter.PdfTableBorderStyle = PDF2_Table.Borders.CellVertBorder(rScell + 1)
+    Dim RightBorderStyle As PdfFileWriter.PdfTableBorderStyle = PDF2_Table.Borders.CellVertBorder(end_col + 1)
 
     ' Calculate the top and bottom of the merged cell.
     Dim Bottom As Single = CSng(RowPositions(row + 1))
@@ -761,7 +760,7 @@ Partial Module vbvar
 
       Dim background As System.Drawing.Color
       ' Parity uses the table-wide row index so the fill matches the stripe drawn for that row.
-      If (row + Table_Rows_In_Prevoius_pages) Mod 2 <> 0 Then
+      If (row + Table_Rows_In_Previous_pages) Mod 2 <> 0 Then
         background = White
       Else
         background = Gainsboro
@@ -777,8 +776,6 @@ Partial Module vbvar
 
     ' Create a text box to hold the text we are to display,
     ' as wide as the merged cell.
-    Dim CapHeight As Single = CSng(FontToUse.CapHeight(10))
-    Dim Remainder As Single = (Height - CapHeight) / 2
     Dim box1 As PdfFileWriter.TextBox = New PdfFileWriter.TextBox(Width, 0, 0.5)
     box1.AddText(FontToUse, 10, ForegroundColor, txt)
     box1.Terminate()
