@@ -460,23 +460,23 @@ Partial Friend Class CalcGrid
                     End If
                 End If
 
-                For j = 1 To LastTxtsPrint : Tex0tAtCol(j) = Txts(j, (r)) : Next j
+                For j = 1 To LastTxtsPrint : Text0AtCol(j) = Txts(j, (r)) : Next j
                 'condizioni funzionamento SOLO su RIGA 1
                 If r = 0 Then
                     For i = 1 To LastTxtsPrint
                         'partial
-                        j = InStr(Tex0tAtCol(i), " ")
+                        j = InStr(Text0AtCol(i), " ")
                         If j > 0 Then
-                            a = Strings.Left(Tex0tAtCol(i), j - 1)
+                            a = Strings.Left(Text0AtCol(i), j - 1)
                             If i = 1 Then
                                 TextAtCol(i) = LSet(a, Len(TextAtCol(i)))
                             Else
                                 TextAtCol(i) = RSet(a, Len(TextAtCol(i)))
                             End If
-                            Tex0tAtCol(i) = Mid(Tex0tAtCol(i), j + 1)
+                            Text0AtCol(i) = Mid(Text0AtCol(i), j + 1)
                         Else
                             TextAtCol(i) = AlignText0AtCol(i)
-                            Tex0tAtCol(i) = ""
+                            Text0AtCol(i) = ""
                         End If
                     Next i
                     ''fun. txt
@@ -518,22 +518,22 @@ Partial Friend Class CalcGrid
                         PDF2_START_TABLE()
                     End If
                     idx = 0
-                    For j = 1 To LastTxtsPrint : Tex0tAtCol(j) = Txts(j, idx) : Next j
+                    For j = 1 To LastTxtsPrint : Text0AtCol(j) = Txts(j, idx) : Next j
                     For i = 1 To LastTxtsPrint
                         'partial
-                        j = InStr(Tex0tAtCol(i), " ")
+                        j = InStr(Text0AtCol(i), " ")
                         If j > 0 Then
-                            a = Strings.Left(Tex0tAtCol(i), j - 1)
+                            a = Strings.Left(Text0AtCol(i), j - 1)
                             If i = 1 Then
                                 TextAtCol(i) = LSet(a, Len(TextAtCol(i)))
                             Else
                                 TextAtCol(i) = RSet(a, Len(TextAtCol(i)))
                             End If
 
-                            Tex0tAtCol(i) = Mid(Tex0tAtCol(i), j + 1)
+                            Text0AtCol(i) = Mid(Text0AtCol(i), j + 1)
                         Else
                             TextAtCol(i) = AlignText0AtCol(i)
-                            Tex0tAtCol(i) = ""
+                            Text0AtCol(i) = ""
                         End If
                     Next i
                     ''fun. txt
@@ -559,7 +559,7 @@ Partial Friend Class CalcGrid
                     PrintOneLin(0, True)
                     ' This branch takes the place of the normal row output, so data row r is
                     ' printed here, after the repeated header.
-                    For j = 1 To LastTxtsPrint : Tex0tAtCol(j) = Txts(j, r) : Next j
+                    For j = 1 To LastTxtsPrint : Text0AtCol(j) = Txts(j, r) : Next j
                     For i = 1 To LastTxtsPrint
                         TextAtCol(i) = AlignText0AtCol(i)
                     Next i

@@ -131,9 +131,9 @@ Partial Friend Class CalcGrid
     Private Function AlignText0AtCol(ByVal Col As Integer) As Object
         Dim aligned As Object
         If Col = CalcGrid_Util.CCols.Modello Then
-            aligned = LSet(" " & CalcGrid_Util.Tex0tAtCol(Col), Len(CalcGrid_Util.TextAtCol(Col)))
+            aligned = LSet(" " & CalcGrid_Util.Text0AtCol(Col), Len(CalcGrid_Util.TextAtCol(Col)))
         Else
-            aligned = RSet(CalcGrid_Util.Tex0tAtCol(Col), Len(CalcGrid_Util.TextAtCol(Col)))
+            aligned = RSet(CalcGrid_Util.Text0AtCol(Col), Len(CalcGrid_Util.TextAtCol(Col)))
         End If
         Return aligned
     End Function

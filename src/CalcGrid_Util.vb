@@ -42,7 +42,7 @@ Module CalcGrid_Util
 
     ''' <summary>The texts of the line being printed, padded to their column, and the header texts still to print.</summary>
     Public TextAtCol(CCols.Listino) As String
-    Public Tex0tAtCol(CCols.Listino) As String
+    Public Text0AtCol(CCols.Listino) As String
 
     ''' <summary>The PDF width (inch) of each column, and of each printed column in print order.</summary>
     Public PDF_ColumnWidth(CCols.Listino) As Single
