@@ -204,7 +204,7 @@ Partial Friend Class CalcGrid
         End If
     End Sub
 
-    Private Sub Calcolo2_KeyPress(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs)
+    Private Sub CalcGrid_KeyPress(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs)
         Dim KeyAscii As Short = Strings.Asc(eventArgs.KeyChar)
         ' Tab is cleared here as well as in KeyDown, so no tab character reaches the grid.
         If KeyAscii = 9 Then

@@ -88,7 +88,7 @@ Partial Friend Class CalcGrid
     End Sub
 
 
-    Private Sub Cmd_Melremex_View_3Speeds_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) 'STANDARD SPEED ONLY VERSION
+    Private Sub Cmd_Trane_View_3Speeds_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) 'STANDARD SPEED ONLY VERSION
         ' Every global and input value changed for the detail calculation is saved here and put
         ' back in Finally. The grid's own selection therefore survives, even when ExeCalc or the
         ' detail form throws.

@@ -127,7 +127,7 @@ Partial Friend Class CalcGrid
 
         AddHandler Load, AddressOf _Load
         AddHandler KeyDown, AddressOf Me_KeyDown
-        AddHandler KeyPress, AddressOf Calcolo2_KeyPress
+        AddHandler KeyPress, AddressOf CalcGrid_KeyPress
         AddHandler FormClosing, AddressOf CalcGrid_FormClosing
         AddHandler FormClosed, AddressOf _FormClosed
         AddHandler Layout, AddressOf MyForm_Layout
@@ -147,7 +147,7 @@ Partial Friend Class CalcGrid
         AddHandler CmdSelectAll.Click, AddressOf SelectAll_Click
         AddHandler CmdExcel.Click, AddressOf CmdExcel_Click
         AddHandler CmdExport.Click, AddressOf CmdExport_Click
-        AddHandler Cmd_Trane_View_3Speeds.Click, AddressOf Cmd_Melremex_View_3Speeds_Click
+        AddHandler Cmd_Trane_View_3Speeds.Click, AddressOf Cmd_Trane_View_3Speeds_Click
         AddHandler Cmd_Diagram.Click, AddressOf Cmd_Diagram_Click
         AddHandler GrupLinesByFunction.CheckedChanged, AddressOf GrupLinesByFunction_CheckedChanged
         AddHandler GrupLinesByFunction.Click, AddressOf GrupLinesByFunction_Click
