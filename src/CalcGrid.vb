@@ -169,12 +169,12 @@ Partial Friend Class CalcGrid
 
             ' The single cell of this outer table holds both the header table and the data table,
             ' so both share one width fitted to the page.
-            Dim Table_5_Rows_1_column = documentDocX.InsertTable(1, 1)
-            FULL_DOC_CELL = Table_5_Rows_1_column.Rows(0).Cells(0)
+            Dim Table_1_Row_1_column = documentDocX.InsertTable(1, 1)
+            FULL_DOC_CELL = Table_1_Row_1_column.Rows(0).Cells(0)
 
-            Table_5_Rows_1_column.Design = Novacode.TableDesign.None
-            Table_5_Rows_1_column.Alignment = Novacode.Alignment.left
-            Table_5_Rows_1_column.AutoFit = Novacode.AutoFit.Window
+            Table_1_Row_1_column.Design = Novacode.TableDesign.None
+            Table_1_Row_1_column.Alignment = Novacode.Alignment.left
+            Table_1_Row_1_column.AutoFit = Novacode.AutoFit.Window
 
             ' The left cell (70%) takes the header text and the right cell (30%) takes the logo.
             Dim Table_1_Row_2_column = FULL_DOC_CELL.InsertTable(1, 2)
