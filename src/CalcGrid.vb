@@ -160,9 +160,9 @@ Partial Friend Class CalcGrid
 
 
             Dim Image_File As String = ""
-            Dim Image_Width As Single
+            Dim Scale_Factor As Single
 
-            Excel_DOCX_Logo_Parameters(Image_File, Image_Width)
+            Excel_DOCX_Logo_Parameters(Image_File, Scale_Factor)
 
             Dim Img_Wd As Integer = 0
             Dim Img_Ht As Integer = 0
@@ -194,7 +194,7 @@ Partial Friend Class CalcGrid
                 Dim Paragraph_2 = Table_1_Row_2_column.Rows(0).Cells(1).Paragraphs.First
                 Table_1_Row_2_column.Rows(0).Cells(1).VerticalAlignment = VerticalAlignment.Top
 
-                Dim P As Picture = Novacode_Picture(Image_File, Image_Width, Img_Wd, Img_Ht)
+                Dim P As Picture = Novacode_Picture(Image_File, Scale_Factor, Img_Wd, Img_Ht)
                 If P Is Nothing Then
                 Else
                     Paragraph_2.AppendPicture(P)
@@ -316,12 +316,12 @@ Partial Friend Class CalcGrid
                 Dest_Height = bmp.Height
             Else
                 If Dest_Width = 0 Then
-                    'Calcolo le dimensioni dell'immagine in funzione della larghezza dell'Img_Wdtabella e Image_Width
+                    'Calcolo le dimensioni dell'immagine in funzione della larghezza della tabella e Scale_Factor
                     Dest_Width = bmp.Width / Scale_Factor
                 End If
 
                 If Dest_Height = 0 Then
-                    'Calcolo le dimensioni dell'immagine in funzione dell'altezzadella tabella e Image_Width
+                    'Calcolo le dimensioni dell'immagine in funzione dell'altezza della tabella e Scale_Factor
                     Dest_Height = bmp.Height / Scale_Factor
                 End If
 
@@ -560,13 +560,13 @@ Partial Friend Class CalcGrid
         bitm.Save(image_path, System.Drawing.Imaging.ImageFormat.Jpeg)
         bitm.Dispose() : stream.Dispose()
         ' Factor 4 shows the logo at a quarter of its pixel size.
-        Dim Image_Width As Single = 4
+        Dim Scale_Factor As Single = 4
 
         Dim Img_Wd As Integer = 0
         Dim Img_Ht As Integer = 0
 
 
-        Dim P As Picture = Novacode_Picture(image_path, Image_Width, Img_Wd, Img_Ht)
+        Dim P As Picture = Novacode_Picture(image_path, Scale_Factor, Img_Wd, Img_Ht)
         Paragraph.AppendPicture(P)
 
         Paragraph.Alignment = Alignment.left
