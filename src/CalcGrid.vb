@@ -86,7 +86,7 @@ Partial Friend Class CalcGrid
             SetPseudoColWidths()
 
 
-            Dim FileNam As String
+            Dim TempDir As String
             Dim FILE_ID As Short
 
 
@@ -96,7 +96,7 @@ Partial Friend Class CalcGrid
             ' is taken. If suffix 9 is also in use, the export stops with a message; Finally still
             ' restores the cursor.
             Do
-                FileNam = My.Computer.FileSystem.SpecialDirectories.Temp
+                TempDir = My.Computer.FileSystem.SpecialDirectories.Temp
                 Dim FilePref_EXT As String
                 If IsUser("CARRIER") Then
                     FilePref_EXT = "\" & ProgramVersionEUROVENT
@@ -109,7 +109,7 @@ Partial Friend Class CalcGrid
                 End If
                 ' Str puts a leading blank before positive numbers, so Trim is needed to get "_0"
                 ' rather than "_ 0".
-                ProjArchiv = FileNam & FilePref_EXT & "_" & Trim$(Str(FILE_ID)) & ".docx"
+                ProjArchiv = TempDir & FilePref_EXT & "_" & Trim$(Str(FILE_ID)) & ".docx"
                 If FileInUse(ProjArchiv) Then
                 Else
                     Exit Do
