@@ -664,7 +664,7 @@ Partial Friend Class CalcGrid
         PrintOneLin0()
 
         ' Only the speed line is written bold.
-        XSL_Bold = True
+        XLS_Bold = True
         xIdx1 = inp(ActualPos).speed
         ' With speed given by voltage from performance, the speed line is built but not printed.
         If (Selected_Speed_Range = InpPosSpeed_VOLTS_From_Performance) Then
@@ -684,7 +684,7 @@ Partial Friend Class CalcGrid
         If (Selected_Speed_Range <> InpPosSpeed_VOLTS_From_Performance) Then
             PrintOneLin0()
         End If
-        XSL_Bold = False
+        XLS_Bold = False
 
         a = FramLin()
         If ExtPressIdx > 0 Then

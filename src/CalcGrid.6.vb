@@ -281,7 +281,7 @@ Partial Friend Class CalcGrid
 
     ''' <summary>
     ''' Always advances one row, so an empty "a" leaves a blank line. Non-empty text goes into cells
-    ''' Col to col_end, merged, in Lucida Console, bold when XSL_Bold is set.
+    ''' Col to col_end, merged, in Lucida Console, bold when XLS_Bold is set.
     ''' </summary>
     Private Sub XLSX_PrintLine0(Optional ByVal Col As Integer = 2, Optional ByVal col_end As Integer = 16)
         XlsRow = XlsRow + 1
@@ -296,7 +296,7 @@ Partial Friend Class CalcGrid
                 OPT_DATS_STYLE_BOLD.SetFont("Lucida Console", 12)
                 OPT_DATS_STYLE_BOLD.Font.Bold = True
             End If
-            If XSL_Bold Then
+            If XLS_Bold Then
                 XLSX_Document.SetCellStyle(XlsRow, Col, OPT_DATS_STYLE_BOLD)
                 Exit Sub
             End If

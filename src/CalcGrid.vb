@@ -37,7 +37,7 @@ Partial Friend Class CalcGrid
     Dim gRows As Short
     Dim GRow As Short
     Dim pRow As Short
-    Dim XSL_Bold As Boolean
+    Dim XLS_Bold As Boolean
     Dim FanType As Short
     Dim ByCouples As Boolean
     Private Shared oldColumn As Integer
@@ -667,7 +667,7 @@ Partial Friend Class CalcGrid
             ORIEN_PORTRAIT.Checked = True
         End If
 
-        XSL_Bold = False
+        XLS_Bold = False
 
         SetFormIcon(Me)
         Me.KeyPreview = True
