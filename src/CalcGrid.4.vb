@@ -411,7 +411,7 @@ Partial Friend Class CalcGrid
         a = ""
 
 
-        Dim Result, oPage As PdfFileWriter.PdfImage
+        Dim Result, oPdfImg As PdfFileWriter.PdfImage
         Dim pci As PdfFileWriter.PdfImageControl
 
         If IsUser("ZENVORO") Then
@@ -483,7 +483,7 @@ Partial Friend Class CalcGrid
         pci = New PdfFileWriter.PdfImageControl
         pci.ImageQuality = 75
 
-        oPage = New PdfFileWriter.PdfImage(Document, uiImage, pci)
+        oPdfImg = New PdfFileWriter.PdfImage(Document, uiImage, pci)
 
         Dim im_w As Single
         Dim im_H As Single
@@ -493,7 +493,7 @@ Partial Friend Class CalcGrid
 
         im_X = PDF2_PageWidth - im_w - 0.5
         im_Y = PDF2_PageHeight - im_H - 0.5
-        Contents.DrawImage(oPage, im_X, im_Y, im_w, im_H)
+        Contents.DrawImage(oPdfImg, im_X, im_Y, im_w, im_H)
         uiImage.Dispose()
     End Sub
 
