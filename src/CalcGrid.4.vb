@@ -222,7 +222,7 @@ Partial Friend Class CalcGrid
     End Sub
 
     Private Sub PDF2_Set_Column_Widths()
-        Dim Avalaible_Width As Single = PDF2_PageWidth - 1.0
+        Dim Available_Width As Single = PDF2_PageWidth - 1.0
         Dim W As Single
         Dim Total_Reshaped_Widths As Single
         Dim Wid As Integer
@@ -235,7 +235,7 @@ Partial Friend Class CalcGrid
             ' Widths are shared out in proportion to Col_Wid across the page width minus the two
             ' 0.5 inch side margins. For example, with 7 in available and Col_Wid 10, 20, 0, 10,
             ' the widths are 1.75, 3.5, skipped and 1.75 in.
-            W = Avalaible_Width * Col_Wid(i) / Total_Reshaped_Widths
+            W = Available_Width * Col_Wid(i) / Total_Reshaped_Widths
             PDF_ColumnWidth(i) = W
             ' Zero-width columns are left out, so PDF2_ColumnWidth is indexed by printed column,
             ' not by i.
