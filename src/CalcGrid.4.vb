@@ -35,11 +35,11 @@ Partial Friend Class CalcGrid
         ' The unit number is read from the current row before FillData rebuilds the grid. In
         ' couples mode each unit takes two rows: unit 3 is row 5 (3*2-1) with couples and row 3
         ' without. GRow is 1-based.
-        Dim aux As Double = Val(grd.Rows(GRow - 1).Cells(CCols.num).Value)
+        Dim UnitNum As Double = Val(grd.Rows(GRow - 1).Cells(CCols.num).Value)
         If ByCouples Then
-            GRow = CShort(aux * 2 - 1)
+            GRow = CShort(UnitNum * 2 - 1)
         Else
-            GRow = CShort(aux)
+            GRow = CShort(UnitNum)
         End If
         pRow = GRow
         SetInitialOrder()
