@@ -54,7 +54,7 @@ Partial Friend Class CalcGrid
             oImage = New Bitmap(S)
             If oImage IsNot Nothing Then
                 'Calculate the ratio between height and width of the image
-                Dim ImgWid As Single = oImage.Height / oImage.Width
+                Dim ImageAspectRatio As Single = oImage.Height / oImage.Width
                 'Get the image object
                 Dim oImageCtrl As PdfImageControl = New PdfImageControl
                 oImageCtrl.ImageQuality = 75
@@ -62,7 +62,7 @@ Partial Friend Class CalcGrid
                 ' The logo takes the other 20%. On an 8.5 in page it is 1.5 in wide, from 0.5 to
                 ' 2.0 in, which leaves the 0.1 in gap before the note at 2.1 in.
                 Dim Img_Width As Single = (PDF2_PageWidth - 1) * Perc_Wid * 0.01
-                Dim Img_Height As Single = Img_Width * ImgWid
+                Dim Img_Height As Single = Img_Width * ImageAspectRatio
                 Dim Img_x As Single = 0.5
                 ' Img_y is the bottom of the image, so its top edge sits 0.05 in below the top of
                 ' the note at PDF_Y + 0.5.
