@@ -36,8 +36,8 @@ Partial Friend Class CalcGrid
             Foot_Note.AddText(ArialBold, TxtHeig, DrawStyle.Normal, "CONTOSO participates in the ECP program for Fan Coil Units (Ducted and non Ducted). The certified performances, conditions and the certification of the software must be verified at: ")
 
             Dim HTTP As String = "http://www.eurovent-Certification.com"
-            Dim ArialBold_Italic As PdfFont = PdfFont.CreatePdfFont(Document, "Arial", FontStyle.Italic, True)
-            Foot_Note.AddText(ArialBold_Italic, TxtHeig, DrawStyle.Normal, Drawing.Color.Blue, HTTP, HTTP)
+            Dim ArialItalic As PdfFont = PdfFont.CreatePdfFont(Document, "Arial", FontStyle.Italic, True)
+            Foot_Note.AddText(ArialItalic, TxtHeig, DrawStyle.Normal, Drawing.Color.Blue, HTTP, HTTP)
             a = vbCrLf & EUROVENT_CERTIFIED & "  --  Software " & ProgramVersionEUROVENT
             Foot_Note.AddText(ArialBold, TxtHeig, DrawStyle.Normal, a)
             'this is necessary to allineate the picture to the right of text-box
