@@ -123,7 +123,7 @@ Partial Friend Class CalcGrid
             ' newH = 117 * 631 / 2089, about 35.3 pt.
             Dim newH As Single = newW * ImgHig / ImgWid
             Dim TopMargin As Single = ThisDocument.PageSetup.TopMargin
-            Dim sSections As Object = ThisDocument.Shapes
+            Dim DocShapes As Object = ThisDocument.Shapes
             Dim Fl_Name As String
             ' Only a path containing ":\" is taken as absolute. Anything else is resolved against
             ' the current directory.
@@ -140,7 +140,7 @@ Partial Friend Class CalcGrid
             If File.Exists(Fl_Name) Then
                 ' The picture is embedded rather than linked, so the file on disk is not needed
                 ' later.
-                sSections.AddPicture(Fl_Name, False, True, orgH_Position, orgV_Position, newW, newH)
+                DocShapes.AddPicture(Fl_Name, False, True, orgH_Position, orgV_Position, newW, newH)
             End If
         Catch ex As Exception
             Dim ey As Exception = ex
@@ -158,9 +158,9 @@ Partial Friend Class CalcGrid
             Return
         End If
         'This section is the same for everyone 
-        Dim mySection As Object
-        mySection = ThisDocument.Sections(1).Footers(1)
-        With mySection.Range
+        Dim myFooter As Object
+        myFooter = ThisDocument.Sections(1).Footers(1)
+        With myFooter.Range
             .Font.Bold = -1
             .Font.Size = 12
             .Font.color = vbBlack
@@ -174,7 +174,7 @@ Partial Friend Class CalcGrid
             .ParagraphFormat.Alignment = 1
         End With
         ' 2 aligns the page number to the right. It is added after the text, which would replace it.
-        mySection.PageNumbers.Add(2)
+        myFooter.PageNumbers.Add(2)
     End Sub
 
     Private Sub WORD_PrintOneLin(ByVal Print_Accessory As Short)
