@@ -131,13 +131,13 @@ Partial Friend Class CalcGrid
         Dim FIRST_TOP_ROW As Integer
         Dim FINAL_BOT_ROW As Integer
         Dim COL_NOME As Integer
-        Dim MAXLEN_PREZZO As Integer
+        Dim LAST_TEXT_COL As Integer
 
         FIRST_TOP_ROW = XlsRow + 1
         FINAL_BOT_ROW = XlsRow + PUBLIC_DEFS.NumOfRows + 1
 
         COL_NOME = 1
-        MAXLEN_PREZZO = 0
+        LAST_TEXT_COL = 0
 
         For il = 0 To PUBLIC_DEFS.NumOfRows
             XlsRow = XlsRow + 1
@@ -160,10 +160,10 @@ Partial Friend Class CalcGrid
                             XLSX_Document.SetCellValueNumeric(XlsRow, kl, a)
                         Else
                             XLSX_Document.SetCellValue(XlsRow, kl, a)
-                            ' MAXLEN_PREZZO ends as the rightmost sheet column holding text. Every
+                            ' LAST_TEXT_COL ends as the rightmost sheet column holding text. Every
                             ' style range below stops at that column.
-                            If kl > MAXLEN_PREZZO Then
-                                MAXLEN_PREZZO = kl
+                            If kl > LAST_TEXT_COL Then
+                                LAST_TEXT_COL = kl
                             End If
                         End If
                     End If
@@ -209,19 +209,19 @@ Partial Friend Class CalcGrid
             BotStyle = STYLE_RES
         End If
 
-        XLSX_Document.SetCellStyle(FIRST_TOP_ROW, COL_NOME + 1, FIRST_TOP_ROW, MAXLEN_PREZZO, STYLE_HEADER)
-        XLSX_Document.SetCellStyle(FIRST_TOP_ROW, COL_NOME, FIRST_TOP_ROW, MAXLEN_PREZZO, STYLE_HEADER)
+        XLSX_Document.SetCellStyle(FIRST_TOP_ROW, COL_NOME + 1, FIRST_TOP_ROW, LAST_TEXT_COL, STYLE_HEADER)
+        XLSX_Document.SetCellStyle(FIRST_TOP_ROW, COL_NOME, FIRST_TOP_ROW, LAST_TEXT_COL, STYLE_HEADER)
 
         ' Data styling starts at COL_NOME + 1, so the first column of the data rows gets no border
         ' or colour.
-        XLSX_Document.SetCellStyle(FIRST_TOP_ROW + 1, COL_NOME + 1, FIRST_TOP_ROW + PUBLIC_DEFS.ymax, MAXLEN_PREZZO, TopStyle)
+        XLSX_Document.SetCellStyle(FIRST_TOP_ROW + 1, COL_NOME + 1, FIRST_TOP_ROW + PUBLIC_DEFS.ymax, LAST_TEXT_COL, TopStyle)
 
         If BotStyle IsNot Nothing Then
             ' The bottom band runs from the row after the top band down to FINAL_BOT_ROW.
-            XLSX_Document.SetCellStyle(FIRST_TOP_ROW + 1 + PUBLIC_DEFS.ymax, COL_NOME + 1, FINAL_BOT_ROW, MAXLEN_PREZZO, BotStyle)
+            XLSX_Document.SetCellStyle(FIRST_TOP_ROW + 1 + PUBLIC_DEFS.ymax, COL_NOME + 1, FINAL_BOT_ROW, LAST_TEXT_COL, BotStyle)
         End If
 
-        XLSX_Document.AutoFitColumn(COL_NOME, MAXLEN_PREZZO)
+        XLSX_Document.AutoFitColumn(COL_NOME, LAST_TEXT_COL)
         XLSX_Document.AutoFitRow(FIRST_TOP_ROW, FINAL_BOT_ROW)
     End Sub
 
