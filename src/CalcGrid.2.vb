@@ -588,7 +588,7 @@ Partial Friend Class CalcGrid
     End Sub
 
     Private Sub DoPrint(ByRef idx0 As Short)
-        Dim tmp_string_0 As String
+        Dim Indent As String
         OutType = idx0
 
         'FILE DI STAMPA: TXD_FILE
@@ -608,35 +608,35 @@ Partial Friend Class CalcGrid
 
             FrameParm(97)
             ' Each contact line is indented by five spaces under the frame line.
-            tmp_string_0 = "     "
-            a = tmp_string_0 & FramLin()
+            Indent = "     "
+            a = Indent & FramLin()
             PrintOneLin0()
 
-            a = tmp_string_0
+            a = Indent
             PrintOneLin0()
 
-            a = tmp_string_0 & My_Settings.Nome
+            a = Indent & My_Settings.Nome
             PrintOneLin0()
 
-            a = tmp_string_0 & My_Settings.Cognome
+            a = Indent & My_Settings.Cognome
             PrintOneLin0()
 
-            a = tmp_string_0 & My_Settings.Societa
+            a = Indent & My_Settings.Societa
             PrintOneLin0()
 
-            a = tmp_string_0 & My_Settings.Indirizzo
+            a = Indent & My_Settings.Indirizzo
             PrintOneLin0()
 
-            a = tmp_string_0 & My_Settings.CAP & " " & My_Settings.Citta & " (" & My_Settings.Provincia & ")"
+            a = Indent & My_Settings.CAP & " " & My_Settings.Citta & " (" & My_Settings.Provincia & ")"
             PrintOneLin0()
 
-            a = tmp_string_0 & My_Settings.Stato
+            a = Indent & My_Settings.Stato
             PrintOneLin0()
 
-            a = tmp_string_0 & "Tel. " & My_Settings.Telefono & " - Fax " & My_Settings.Fax
+            a = Indent & "Tel. " & My_Settings.Telefono & " - Fax " & My_Settings.Fax
             PrintOneLin0()
 
-            a = tmp_string_0 & "e-mail: " & My_Settings.Email
+            a = Indent & "e-mail: " & My_Settings.Email
             PrintOneLin0()
         End If
 
