@@ -39,7 +39,7 @@ Partial Friend Class CalcGrid
 
     Private Sub FillData()
 
-        Dim idx1(PUBLIC_DEFS.LastTxts) As Object
+        Dim RowValues(PUBLIC_DEFS.LastTxts) As Object
         Dim tdr As DataGridViewRow
         Dim IDX0, k As Short
         Dim idx As Integer
@@ -106,23 +106,23 @@ Partial Friend Class CalcGrid
                         ' Every row not yet marked becomes selected when the grid is filled.
                         If (selecteds(idx) = 0) Then
                             selecteds(idx) = 1
-                            idx1(0) = LblChecked.Image
+                            RowValues(CCols.Selection) = LblChecked.Image
                         End If
                     Else
-                        idx1(0) = " "
+                        RowValues(CCols.Selection) = " "
                     End If
 
                     For k = 1 To LastTxts
-                        idx1(k) = Txts(k, idxRow)
+                        RowValues(k) = Txts(k, idxRow)
                     Next k
 
                     If (AddNewRows) Then
                         tdr = New DataGridViewRow()
                         CreatingRows.Add(tdr)
-                        tdr.CreateCells(grd, idx1)
+                        tdr.CreateCells(grd, RowValues)
 
                     Else
-                        grd.Rows(idx).SetValues(idx1)
+                        grd.Rows(idx).SetValues(RowValues)
                     End If
 
                 End If  'IF idx = 0 Then  'Titles
