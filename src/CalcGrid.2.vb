@@ -647,7 +647,7 @@ Partial Friend Class CalcGrid
 
     Private Sub PrtOpDat()
         'stampa selezione variabili in campo
-        Dim xIdx1 As Short
+        Dim SpeedRangeIdx As Short
 
         ' Fun chooses which variable set the following values come from, so it must be set before
         ' PrtOpDat is called.
@@ -665,20 +665,20 @@ Partial Friend Class CalcGrid
 
         ' Only the speed line is written bold.
         XLS_Bold = True
-        xIdx1 = inp(ActualPos).speed
+        SpeedRangeIdx = inp(ActualPos).speed
         ' With speed given by voltage from performance, the speed line is built but not printed.
         If (Selected_Speed_Range = InpPosSpeed_VOLTS_From_Performance) Then
             a = " -- "
         Else
-            a = Speed_Range_Names_in_input(xIdx1)
+            a = Speed_Range_Names_in_input(SpeedRangeIdx)
         End If
         PDF2_USE_TABS = True
         ' For fan type 9 with ResaMax other than 0 and -2 and a single fixed speed, the voltage
         ' name is appended.
         If FanType = 9 AndAlso (inp(ActualPos).ResaMax <> 0 AndAlso inp(ActualPos).ResaMax <> -2) AndAlso
-                (xIdx1 <> Speed_Functions.InpPosSpeed_3Standard AndAlso xIdx1 <> Speed_Functions.InpPosSpeed_ALL AndAlso xIdx1 <> Speed_Functions.InpPosSpeed_m3h AndAlso xIdx1 <> Speed_Functions.InpPosSpeed_1_TO_10V AndAlso Not (xIdx1 >= Speed_Functions.InpPosSpeed_1_OF_10V And Speed_Functions.InpPosSpeed_1_OF_10V > 0)) Then
+                (SpeedRangeIdx <> Speed_Functions.InpPosSpeed_3Standard AndAlso SpeedRangeIdx <> Speed_Functions.InpPosSpeed_ALL AndAlso SpeedRangeIdx <> Speed_Functions.InpPosSpeed_m3h AndAlso SpeedRangeIdx <> Speed_Functions.InpPosSpeed_1_TO_10V AndAlso Not (SpeedRangeIdx >= Speed_Functions.InpPosSpeed_1_OF_10V And Speed_Functions.InpPosSpeed_1_OF_10V > 0)) Then
             mdIdx = FirstMd
-            a = a & " (" & VelocNam_CRS_ECM_19(ActualSpeed_From_ActualSpeedIdx(FanType, xIdx1)) & "olt)"
+            a = a & " (" & VelocNam_CRS_ECM_19(ActualSpeed_From_ActualSpeedIdx(FanType, SpeedRangeIdx)) & "olt)"
         End If
         a = FramLin() & ": " & a
         If (Selected_Speed_Range <> InpPosSpeed_VOLTS_From_Performance) Then
