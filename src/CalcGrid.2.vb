@@ -587,9 +587,9 @@ Partial Friend Class CalcGrid
         XlsLastRow = XlsRow
     End Sub
 
-    Private Sub DoPrint(ByRef idx0 As Short)
+    Private Sub DoPrint(ByRef OutputType As Short)
         Dim Indent As String
-        OutType = idx0
+        OutType = OutputType
 
         'FILE DI STAMPA: TXD_FILE
         '-------------------------------
