@@ -688,15 +688,15 @@ Partial Friend Class CalcGrid
 
         a = FramLin()
         If ExtPressIdx > 0 Then
-            Dim u As Single
+            Dim ExtPressValue As Single
             ' When pressure is typed in, ExtPressIdx holds the value itself rather than an index
             ' into the table.
             If (EXT_PRESS_BY_TEXT_BOX()) Then
-                u = ExtPressIdx
+                ExtPressValue = ExtPressIdx
             Else
-                u = FC(FanType).ExtPress(ExtPressIdx)
+                ExtPressValue = FC(FanType).ExtPress(ExtPressIdx)
             End If
-            a = USING_(a, u)
+            a = USING_(a, ExtPressValue)
             PrintOneLin0()
         End If
 
