@@ -145,7 +145,7 @@ Partial Friend Class CalcGrid
             Next IDX0
 
             ' ENABLE EXPORT W/ EUROVENT ? INFO IN STATUS STRIP
-            If (OutType <> 6) Then
+            If (OutType <> OUT_TYPE.PDF2) Then
                 If out_of_scope_of_Eurovent Then ToolStripStatusLabel1.Text = out_of_scope_text
             End If
 
@@ -205,8 +205,8 @@ Partial Friend Class CalcGrid
                 Exit Sub
             End If
             ProjArchiv = .FileName
-            ' For OutType 6 only the file name is needed, so OpenArchDat is not called.
-            If (OutType = 6) Then Exit Sub
+            ' For OutType PDF2 only the file name is needed, so OpenArchDat is not called.
+            If (OutType = OUT_TYPE.PDF2) Then Exit Sub
             OpenArchDat()
             ' A file that cannot be opened is reported and counts as not chosen.
             If Err.Number <> 0 Then
@@ -226,7 +226,7 @@ Partial Friend Class CalcGrid
 
             File_Is_for_Save_TEXTS = True
             File_Is_for_Save_PDF = 0
-            OutType = 0
+            OutType = OUT_TYPE.FILE
             Call SelectExportFile("(*.txt)|*.txt")
             ' FileClose runs only when a file was chosen.
             If Parm.PressedKey = 10 Then  'not selected
@@ -442,12 +442,12 @@ Partial Friend Class CalcGrid
 
         Try
             For r = 0 To PUBLIC_DEFS.NumOfRows
-                If (OutType = 5) Then
+                If (OutType = OUT_TYPE.WORD) Then
                     Dim Msg As String = r & " / " & PUBLIC_DEFS.NumOfRows
                     Update_PROGRESS_OF_CALC(Msg)
                 End If
-                ' Keeps the form responsive during long outputs; OutType 5 also reports progress
-                ' per row.
+                ' Keeps the form responsive during long outputs; OutType WORD also reports
+                ' progress per row.
                 System.Windows.Forms.Application.DoEvents()
 
                 If AllowSelectionOfRows Then
@@ -484,11 +484,11 @@ Partial Friend Class CalcGrid
 
 
                     j = Len(TextAtCol(CCols.Modello))
-                    ' For OutType 0 and 3 the name is written into blanks of the column width. Mid
-                    ' assignment never lengthens a string, so a longer name is cut: width 8 and a
-                    ' 12-character name keep the first 8 characters. Other outputs take the whole
-                    ' name.
-                    If OutType = 0 Or OutType = 3 Then
+                    ' For OutType FILE and PRINT_NEW the name is written into blanks of the column
+                    ' width. Mid assignment never lengthens a string, so a longer name is cut: width
+                    ' 8 and a 12-character name keep the first 8 characters. Other outputs take the
+                    ' whole name.
+                    If OutType = OUT_TYPE.FILE Or OutType = OUT_TYPE.PRINT_NEW Then
                         TextAtCol(CCols.Modello) = Space(j)
                         Mid(TextAtCol(CCols.Modello), 1) = a
                     Else
@@ -512,7 +512,7 @@ Partial Friend Class CalcGrid
                 ElseIf r = y2minFound Then
                     ' The open PDF table is closed and a new one started, so the second block gets
                     ' its own table and header.
-                    If (OutType = 6) Then
+                    If (OutType = OUT_TYPE.PDF2) Then
                         Table_Closed = True
                         PDF2_Table.Close()
                         PDF2_START_TABLE()
@@ -540,7 +540,7 @@ Partial Friend Class CalcGrid
                     a = FunzNam(fncts(2))
 
                     j = Len(TextAtCol(CCols.Modello))
-                    If OutType = 0 Or OutType = 3 Then
+                    If OutType = OUT_TYPE.FILE Or OutType = OUT_TYPE.PRINT_NEW Then
                         TextAtCol(CCols.Modello) = Space(j)
                         Mid(TextAtCol(CCols.Modello), 1) = a
                     Else
@@ -573,8 +573,8 @@ Partial Friend Class CalcGrid
 
             Next r
 
-            ' The out-of-scope note follows the table in every output except OutType 6.
-            If (OutType <> 6) AndAlso out_of_scope_of_Eurovent Then
+            ' The out-of-scope note follows the table in every output except OutType PDF2.
+            If (OutType <> OUT_TYPE.PDF2) AndAlso out_of_scope_of_Eurovent Then
                 a = out_of_scope_text
                 PrintOneLin0()
             End If

@@ -45,19 +45,19 @@ Partial Friend Class CalcGrid
 
     ''' <summary>
     ''' The first three branches write through their own writers. The others join the column texts
-    ''' 1..LastTxtsPrint into the field a. Type 0 writes that line to file number 1, type 3 appends
+    ''' 1..LastTxtsPrint into the field a. FILE writes that line to file number 1, PRINT_NEW appends
     ''' it to documentContents, and any other type builds it but outputs nothing.
     ''' </summary>
     Private Sub PrintOneLin(Optional ByVal Print_Accessory As Short = 0, Optional ByVal Is_Header As Boolean = False)
-        If OutType = 6 Then
+        If OutType = OUT_TYPE.PDF2 Then
             PDF2_PrintOneLin(Is_Header)
             Exit Sub
         End If
-        If OutType = 5 Then
+        If OutType = OUT_TYPE.WORD Then
             WORD_PrintOneLin(Print_Accessory)
             Exit Sub
         End If
-        If OutType = 9 Then
+        If OutType = OUT_TYPE.DOCX Then
             DOCX_PrintOneLin(Is_Header)
             Exit Sub
         End If
@@ -65,45 +65,45 @@ Partial Friend Class CalcGrid
         For i = 1 To LastTxtsPrint
             a = a & CalcGrid_Util.TextAtCol(i)
         Next
-        If OutType = 0 Then
+        If OutType = OUT_TYPE.FILE Then
             PrintLine(1, a)
             Exit Sub
         End If
-        If OutType = 3 Then
+        If OutType = OUT_TYPE.PRINT_NEW Then
             documentContents = documentContents & a & vbCrLf
         End If
     End Sub
 
     ''' <summary>
-    ''' This prints the field a as the caller left it. Type 8 ignores a and writes its own fixed
-    ''' Excel line.
+    ''' This prints the field a as the caller left it. EXCEL_xlsx ignores a and writes its own
+    ''' fixed Excel line.
     ''' </summary>
     Private Sub PrintOneLin0()
-        If OutType = 8 Then
+        If OutType = OUT_TYPE.EXCEL_xlsx Then
             XLSX_PrintLine0(2, 16)
             Exit Sub
         End If
-        If OutType = 0 Then
+        If OutType = OUT_TYPE.FILE Then
             PrintLine(1, a)
             Exit Sub
         End If
-        If OutType = 3 Then
+        If OutType = OUT_TYPE.PRINT_NEW Then
             documentContents = documentContents & a & vbCrLf
             Exit Sub
         End If
-        If OutType = 6 Then
+        If OutType = OUT_TYPE.PDF2 Then
             PDF2_Print_TEXT(a)
             Exit Sub
         End If
-        If OutType = 5 Then
+        If OutType = OUT_TYPE.WORD Then
             WORD_Print_TEXT(a)
             Exit Sub
         End If
-        If OutType = 9 Then
+        If OutType = OUT_TYPE.DOCX Then
             DOCX_Print_TEXT(a)
             Exit Sub
         End If
-        If OutType = 7 Then
+        If OutType = OUT_TYPE.LABEL Then
             Dim k As Short
             ' Each Replace halves runs of spaces, so 5 spaces become 3, then 2, then 1. Ten passes
             ' shrink any run of up to 1024 spaces to a single space.
@@ -490,26 +490,26 @@ Partial Friend Class CalcGrid
     End Sub
 
     ''' <summary>
-    ''' Output type 3 collects every line in documentContents, which becomes the text the page
-    ''' printer uses.
+    ''' Output type PRINT_NEW collects every line in documentContents, which becomes the text the
+    ''' page printer uses.
     ''' </summary>
     Private Sub ReadDocument()
         SetPseudoColWidths()
         Dim docName As String = "testPage.txt"
         PrintDocument1.DocumentName = docName
         documentContents = ""
-        DoPrint(3)
+        DoPrint(OUT_TYPE.PRINT_NEW)
         stringToPrint = documentContents
     End Sub
 
     Private Sub Cmd_PDF_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        OutType = 6
+        OutType = OUT_TYPE.PDF2
         PDFVIEW = Utils.PDF_VIEW.SAVE
         PDF_Cmd_OnClick()
     End Sub
 
     Private Sub CMD_PDF_VIEW_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        OutType = 6
+        OutType = OUT_TYPE.PDF2
         PDFVIEW = Utils.PDF_VIEW.SAVE_AND_VIEW
         PDF_Cmd_OnClick()
     End Sub

@@ -172,9 +172,9 @@ Partial Friend Class CalcGrid
 
     Private Sub PRINT_FOOT_NOTE()
 
-        ' The footnote is written only for OutType 0. The link line is added only when a
+        ' The footnote is written only for OutType FILE. The link line is added only when a
         ' certification message exists and this is not the ATLAS version.
-        If OutType = 0 Then
+        If OutType = OUT_TYPE.FILE Then
             a = ""
             PrintOneLin0()
 
@@ -204,9 +204,9 @@ Partial Friend Class CalcGrid
         If DPW_CHART Then Exit Sub
 
         Dim diagram As New CalcGrid_Chart()
-        ' PRINT_OPT_DATS runs with OutType 7 after LABEL_OF_DIAGRAMS has been pointed at the
+        ' PRINT_OPT_DATS runs with OutType LABEL after LABEL_OF_DIAGRAMS has been pointed at the
         ' chart's notes label and cleared.
-        OutType = 7
+        OutType = OUT_TYPE.LABEL
         LABEL_OF_DIAGRAMS = diagram.lbl_NOTES
 
         LABEL_OF_DIAGRAMS.Text = ""
@@ -308,7 +308,7 @@ Partial Friend Class CalcGrid
 
     Private Sub PDF2_EXPORT()
 
-        OutType = 6
+        OutType = OUT_TYPE.PDF2
         Dim P As Drawing.Printing.PrintDocument
         P = New Drawing.Printing.PrintDocument()
 

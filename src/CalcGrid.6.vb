@@ -32,9 +32,9 @@ Partial Friend Class CalcGrid
 
         If CLICKSTOP <> 0 Then Exit Sub
 
-        ' OutType 8 matters downstream: any value other than 9 makes Excel_DOCX_Logo_Parameters
-        ' extract the logo resource to disk before it is loaded.
-        OutType = 8
+        ' OutType EXCEL_xlsx matters downstream: any value other than DOCX makes
+        ' Excel_DOCX_Logo_Parameters extract the logo resource to disk before it is loaded.
+        OutType = OUT_TYPE.EXCEL_xlsx
 
         SetPseudoColWidths()
 
@@ -348,100 +348,100 @@ Partial Friend Class CalcGrid
         XlsFirstRow = 4
         If IsUser("ZENVORO") Then
             File_Path = "PELNEDOR.logo_medio.jpg"
-            ' When OutType is 9, File_Path is left as the resource name and nothing is written to
+            ' When OutType is DOCX, File_Path is left as the resource name and nothing is written to
             ' disk.
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 5
             XlsFirstRow += 4
         ElseIf IsUser("QUAVEVEL") Then
             File_Path = "PELNEDOR.logo.bmp"
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 4
             XlsFirstRow += 2
         ElseIf IsUser("MILAZO") Then
             File_Path = "PELNEDOR.HO_Logo_4c_rot.jpg"
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 2
             XlsFirstRow += 2
         ElseIf IsUser("WELNOTIA") Then
             File_Path = "PELNEDOR.Logo_Welnotia_nr_4.jpg"
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 4
             XlsFirstRow += 2
         ElseIf IsUser("SYTANIX") Then
             File_Path = "PELNEDOR.MARCHIO_SYTANIX.jpg"
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 12.5
             XlsFirstRow += 6
         ElseIf IsUser("MTA") Then
             File_Path = "PELNEDOR.MTA_logo.jpg"
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 10
             XlsFirstRow += 2
         ElseIf IsUser("ZENROBEX") Then
             File_Path = "PELNEDOR.Logo_Zenrobex.jpg"
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 4
             XlsFirstRow += 2
         ElseIf IsUser("RENSALIO") Then
             File_Path = "PELNEDOR.Logo Rensalio Yatay.jpg"
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 4
             XlsFirstRow += 3
         ElseIf IsUser("CARRIER") Then
             File_Path = "PELNEDOR.Carrier_Standard_CMYK.jpg"
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 6
             XlsFirstRow += 3
         ElseIf IsUser("CYBETEC") Then
             File_Path = "PELNEDOR.Logo_CYBETEC.jpg"
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 5
             XlsFirstRow += 2
         ElseIf IsUser("GARREREL") Then
             File_Path = "PELNEDOR.LOGO_CATALOGO.JPG"
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 4
             XlsFirstRow += 2
         ElseIf IsUser("SYROTOR") Then
             File_Path = "PELNEDOR.Syrotor.jpg"
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 4
             XlsFirstRow += 2
         ElseIf IsUser("MELREMEX") Then
             File_Path = "PELNEDOR.LOGO_MELREMEX.jpg"
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 4
             XlsFirstRow += 2
         ElseIf IsUser("GARRINIX") Then
             File_Path = "PELNEDOR.Logo_Obrevel.jpg"
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 3
@@ -450,7 +450,7 @@ Partial Friend Class CalcGrid
             File_Path = "PELNEDOR.ELTEDOR-logo FA Quadri noir.jpg"
             Scale_Factor = 8
             XlsFirstRow += 3
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
         ElseIf IsUser("JALRAREL") Then
@@ -459,14 +459,14 @@ Partial Friend Class CalcGrid
             Else
                 File_Path = "PELNEDOR.MarchioJALRAREL-1.jpg"
             End If
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 9.090909F
             XlsFirstRow += 4
         ElseIf IsUser("DRAVIRIA") Then
             File_Path = "PELNEDOR.logo DRAVIRIA.jpg"
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 9.090909F

@@ -78,7 +78,7 @@ Partial Friend Class CalcGrid
         Try
             Me.Cursor = Cursors.WaitCursor
 
-            OutType = 9 'Docx...
+            OutType = OUT_TYPE.DOCX
 
             'http://www.codeproject.com/Tips/285525/DOCX-without-Word
 
