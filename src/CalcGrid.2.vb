@@ -296,8 +296,8 @@ Partial Friend Class CalcGrid
             ElseIf (IS_CRSO() Or IS_CRS_ECM() Or IS_CRSL() Or IS_CRSL_ECM()) Then
                 a = Trim(SelectedEsecuzName)
                 PrintOneLin0()
-            ElseIf (FanType = 5 Or FanType = 13 Or FanType = 22) Then
-                If FanType <> 13 Then
+            ElseIf (FanType = srs.SK Or FanType = srs.SKECM Or FanType = 22) Then
+                If FanType <> srs.SKECM Then
                     a = Trim(SelectedEsecuzName)
                     PrintOneLin0()
                 End If
@@ -310,7 +310,7 @@ Partial Friend Class CalcGrid
                 PrintOneLin0()
             End If
 
-        ElseIf (IsUser("FAIR") And (FanType = 6 Or FanType = 11)) Then
+        ElseIf (IsUser("FAIR") And (FanType = srs.CVP Or FanType = srs.CVP_ECM)) Then
 
             a = Trim(SelectedFanTypeName)
             PrintOneLin0()
@@ -328,9 +328,9 @@ Partial Friend Class CalcGrid
         Else
 
             If (ORIEN_LANDSCAPE.Checked) Then
-                ' In landscape, fan type 6 and 11 put type and coil count on one line without the
-                ' execution name.
-                If (FanType = 6) Or (FanType = 11) Then
+                ' In landscape, fan types CVP and CVP_ECM put type and coil count on one line
+                ' without the execution name.
+                If (FanType = srs.CVP) Or (FanType = srs.CVP_ECM) Then
                     a = Trim(SelectedFanTypeName) & "   --   " & Trim(Selected_NumOfCoils_Name)
                 Else
                     a = Trim(SelectedFanTypeName)
@@ -342,7 +342,7 @@ Partial Friend Class CalcGrid
 
                 a = Trim(SelectedFanTypeName)
                 PrintOneLin0()
-                If Not (FanType = 6 Or FanType = 11) Then
+                If Not (FanType = srs.CVP Or FanType = srs.CVP_ECM) Then
                     a = Trim(SelectedEsecuzName)
                     PrintOneLin0()
                 End If
@@ -673,9 +673,9 @@ Partial Friend Class CalcGrid
             a = Speed_Range_Names_in_input(SpeedRangeIdx)
         End If
         PDF2_USE_TABS = True
-        ' For fan type 9 with ResaMax other than 0 and -2 and a single fixed speed, the voltage
-        ' name is appended.
-        If FanType = 9 AndAlso (inp(ActualPos).ResaMax <> 0 AndAlso inp(ActualPos).ResaMax <> -2) AndAlso
+        ' For fan type CRS_ECM with ResaMax other than 0 and -2 and a single fixed speed, the
+        ' voltage name is appended.
+        If FanType = srs.CRS_ECM AndAlso (inp(ActualPos).ResaMax <> 0 AndAlso inp(ActualPos).ResaMax <> -2) AndAlso
                 (SpeedRangeIdx <> Speed_Functions.InpPosSpeed_3Standard AndAlso SpeedRangeIdx <> Speed_Functions.InpPosSpeed_ALL AndAlso SpeedRangeIdx <> Speed_Functions.InpPosSpeed_m3h AndAlso SpeedRangeIdx <> Speed_Functions.InpPosSpeed_1_TO_10V AndAlso Not (SpeedRangeIdx >= Speed_Functions.InpPosSpeed_1_OF_10V And Speed_Functions.InpPosSpeed_1_OF_10V > 0)) Then
             mdIdx = FirstMd
             a = a & " (" & VelocNam_CRS_ECM_19(ActualSpeed_From_ActualSpeedIdx(FanType, SpeedRangeIdx)) & "olt)"

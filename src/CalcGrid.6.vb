@@ -582,7 +582,7 @@ Partial Friend Class CalcGrid
                 CalcGrid_Util.Col_Wid(CalcGrid_Util.CCols.Modello) = 2700
             ElseIf IS_CVP_ECM() Then
                 CalcGrid_Util.Col_Wid(CalcGrid_Util.CCols.Modello) = 2600
-            ElseIf FanType = 5 Or FanType = 13 Or IS_SKJECM() Then
+            ElseIf FanType = srs.SK Or FanType = srs.SKECM Or IS_SKJECM() Then
                 CalcGrid_Util.Col_Wid(CalcGrid_Util.CCols.Modello) = 3500
             End If
         ElseIf IsUser("CYBETEC") Then
@@ -596,17 +596,17 @@ Partial Friend Class CalcGrid
                 CalcGrid_Util.Col_Wid(CalcGrid_Util.CCols.Modello) = 1800
             End If
         ElseIf IsUser("RENSALIO OEM MTA") Then
-            If FanType = 11 Then
+            If FanType = srs.CVP_ECM Then
                 CalcGrid_Util.Col_Wid(CalcGrid_Util.CCols.Modello) = 1600
             End If
         ElseIf IsUser("SYTANIX") Then
-            If FanType = 10 Then
+            If FanType = srs.CFR Then
                 CalcGrid_Util.Col_Wid(CalcGrid_Util.CCols.Modello) = 1600
             End If
         ElseIf IsUser("FAIR") Then
-            If FanType = 10 Then
+            If FanType = srs.CFR Then
                 CalcGrid_Util.Col_Wid(CalcGrid_Util.CCols.Modello) = 1800
-            ElseIf FanType = 5 Or FanType = 13 Or IS_SKJECM() Then
+            ElseIf FanType = srs.SK Or FanType = srs.SKECM Or IS_SKJECM() Then
                 CalcGrid_Util.Col_Wid(CalcGrid_Util.CCols.Modello) = 2000
             ElseIf IS_CCN() Then
                 CalcGrid_Util.Col_Wid(CalcGrid_Util.CCols.Modello) = 2200
@@ -672,7 +672,7 @@ Partial Friend Class CalcGrid
         End If
 
         CalcGrid_Util.Col_Wid(CalcGrid_Util.CCols.Speed) = 650
-        If FanType = 9 Then
+        If FanType = srs.CRS_ECM Then
             CalcGrid_Util.Col_Wid(CalcGrid_Util.CCols.Speed) = 750
         End If
 
