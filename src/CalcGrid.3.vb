@@ -144,7 +144,7 @@ Partial Friend Class CalcGrid
     ''' </summary>
     Private Sub Me_KeyDown(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs)
         Dim keyCode As Short = eventArgs.KeyCode
-        If keyCode = 13 Then
+        If keyCode = Keys.Enter Then
             eventArgs.Handled = True
             ' Enter closes the form with code 4 only when all three checks pass. Otherwise it is
             ' swallowed and nothing happens.
@@ -154,13 +154,13 @@ Partial Friend Class CalcGrid
                 Close()
                 Exit Sub
             End If
-        ElseIf keyCode = 27 Then
+        ElseIf keyCode = Keys.Escape Then
             eventArgs.Handled = True
             ClosingBy = 10
             PUBLIC_DEFS.Parm.PressedKey = 10
             Close()
             Exit Sub
-        ElseIf keyCode = 40 Or (keyCode = 9 And Not eventArgs.Shift) Then
+        ElseIf keyCode = Keys.Down Or (keyCode = Keys.Tab And Not eventArgs.Shift) Then
             eventArgs.Handled = True
             Dim lastRow, stepRows As Integer
             If ByCouples Then
@@ -178,7 +178,7 @@ Partial Friend Class CalcGrid
             GRow = PUBLIC_DEFS.ymin
             ShowSel()
             Exit Sub
-        ElseIf keyCode = 38 Or (keyCode = 9 And eventArgs.Shift) Then
+        ElseIf keyCode = Keys.Up Or (keyCode = Keys.Tab And eventArgs.Shift) Then
             eventArgs.Handled = True
             Dim firstRow, lastRow, stepRows As Integer
             If ByCouples Then
@@ -198,7 +198,7 @@ Partial Friend Class CalcGrid
             GRow = lastRow
             ShowSel()
             Exit Sub
-        ElseIf keyCode = 32 AndAlso grd.CurrentCell.ColumnIndex = CalcGrid_Util.CCols.Selection Then
+        ElseIf keyCode = Keys.Space AndAlso grd.CurrentCell.ColumnIndex = CalcGrid_Util.CCols.Selection Then
             Dim rowIndex As Integer = grd.CurrentCell.RowIndex
             OnChkBoxClick(rowIndex)
         End If
