@@ -6,8 +6,6 @@ Imports System.Reflection
 Partial Friend Class CalcGrid
     Inherits System.Windows.Forms.Form
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
-#Disable Warning BC42105 ' Function doesn't return a value on all code paths
-#Disable Warning BC42105 ' Function doesn't return a value on all code paths
 
     Dim Format_f As Formatting
     Dim documentDocX As DocX
@@ -347,8 +345,6 @@ Partial Friend Class CalcGrid
         End Using
 
     End Function
-#Enable Warning BC42105 ' Function doesn't return a value on all code paths
-#Enable Warning BC42105 ' Function doesn't return a value on all code paths
 #Enable Warning BC42105 ' Function doesn't return a value on all code paths
 
     Private Sub DOCX_Print_TEXT(ByVal a As String)
