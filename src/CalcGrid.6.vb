@@ -71,7 +71,7 @@ Partial Friend Class CalcGrid
             End If
 
 
-            ProjArchiv = nomedir & nomegen & "_" & CStr(Counter) & ".XLSX"
+            ProjArchiv = nomedir & nomegen & "_" & Counter & ".XLSX"
             taken = FileInUse(ProjArchiv)
 
             If Not taken Then
@@ -534,7 +534,7 @@ Partial Friend Class CalcGrid
         End If
 
         ' Otherwise the first ymax rows take TopColor and all later rows take BotColor.
-        For i = 1 To CShort(grd.RowCount)
+        For i = 1 To grd.RowCount
             If i <= PUBLIC_DEFS.ymax Then
                 RowColor = TopColor
             Else
