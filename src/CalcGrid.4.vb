@@ -249,7 +249,6 @@ Partial Friend Class CalcGrid
 
 
     Private Sub PDF2_PrintOneLin(Is_Header As Boolean)
-        Dim FU As Short
         Dim Color_of_Txt As Drawing.Color
         Dim Cell_Color As Drawing.Color
         Dim FontSize As Single
@@ -411,7 +410,7 @@ Partial Friend Class CalcGrid
         a = ""
 
 
-        Dim Result, oPdfImg As PdfFileWriter.PdfImage
+        Dim oPdfImg As PdfFileWriter.PdfImage
         Dim pci As PdfFileWriter.PdfImageControl
 
         If IsUser("ZENVORO") Then
@@ -622,7 +621,6 @@ Partial Friend Class CalcGrid
         Dim FontSize As Single = 10
         Dim PDFX As Single = Table.TableArea.Left
         Dim Text_Y As Single = TableEndPos - ArialBold.LineSpacing(FontSize)
-        Dim Page_Count As Integer = Document.PageCount
 
         ' Any end of the table before PDF2_EXPORT closes it is a page break, so the footnote goes
         ' on the page being left. After the close, only the out-of-scope note is drawn under the

@@ -143,7 +143,6 @@ Partial Friend Class CalcGrid
                 DocShapes.AddPicture(Fl_Name, False, True, orgH_Position, orgV_Position, newW, newH)
             End If
         Catch ex As Exception
-            Dim ey As Exception = ex
         End Try
     End Sub
 

@@ -27,7 +27,7 @@ Partial Friend Class CalcGrid
     ''' once while CLICKSTOP is non-zero.
     ''' </summary>
     Private Sub DO_EXCEL_XLSX()
-        Dim taken As Boolean, nomefile As String
+        Dim taken As Boolean
         Dim Counter As Int16
 
         If CLICKSTOP <> 0 Then Exit Sub

@@ -47,7 +47,6 @@ Partial Friend Class CalcGrid
     Dim PDF2_USE_TABS As Boolean
     Dim Document As PdfFileWriter.PdfDocument
     Dim Contents As PdfFileWriter.PdfContents
-    Dim Application As Object
     ''' <summary>
     ''' Next row of data_table to write.
     ''' </summary>
@@ -136,14 +135,6 @@ Partial Friend Class CalcGrid
             documentDocX.MarginRight = 40
             documentDocX.MarginBottom = 50
             documentDocX.MarginLeft = 50
-
-            Dim pw = documentDocX.PageWidth
-            Dim lm = documentDocX.MarginLeft
-            Dim rm = documentDocX.MarginRight
-
-            Dim ph = documentDocX.PageHeight
-            Dim tm = documentDocX.MarginBottom
-            Dim bm = documentDocX.MarginTop
 
 
             Dim FontSize_For_CRC As Single = 10
