@@ -151,8 +151,7 @@ Partial Friend Class CalcGrid
 
         Catch eee As Exception
             FANCOIL_SELECTION_ERROR_CODE = 54
-            Dim msg As String = eee.Message + vbCr + eee.ToString
-            DoMsgBox(msg, 30000)
+            DoMsgBox(eee.Message + vbCr + eee.ToString, 30000)
         End Try
 
 
@@ -217,8 +216,6 @@ Partial Friend Class CalcGrid
     End Sub
 
     Private Sub CmdExport_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
-        Dim type As Short
-
         If (CLICKSTOP = 0) Then
 
             SetPseudoColWidths()
@@ -232,8 +229,7 @@ Partial Friend Class CalcGrid
             If Parm.PressedKey = 10 Then  'not selected
                 Parm.PressedKey = 4
             Else
-                type = 0 'txt
-                DoPrint(type)
+                DoPrint(OUT_TYPE.FILE)
                 FileClose(1)
             End If
 
@@ -443,8 +439,7 @@ Partial Friend Class CalcGrid
         Try
             For r = 0 To PUBLIC_DEFS.NumOfRows
                 If (OutType = OUT_TYPE.WORD) Then
-                    Dim Msg As String = r & " / " & PUBLIC_DEFS.NumOfRows
-                    Update_PROGRESS_OF_CALC(Msg)
+                    Update_PROGRESS_OF_CALC(r & " / " & PUBLIC_DEFS.NumOfRows)
                 End If
                 ' Keeps the form responsive during long outputs; OutType WORD also reports
                 ' progress per row.
@@ -580,8 +575,7 @@ Partial Friend Class CalcGrid
             End If
         Catch ex As Exception
             FANCOIL_SELECTION_ERROR_CODE = 54
-            Dim msg As String = ex.Message + vbCr + ex.ToString
-            DoMsgBox(msg, 30000)
+            DoMsgBox(ex.Message + vbCr + ex.ToString, 30000)
         End Try
         ' Runs even after a caught error, so XlsLastRow always marks the last written row.
         XlsLastRow = XlsRow

@@ -199,8 +199,7 @@ Partial Friend Class CalcGrid
             ShowSel()
             Exit Sub
         ElseIf keyCode = Keys.Space AndAlso grd.CurrentCell.ColumnIndex = CalcGrid_Util.CCols.Selection Then
-            Dim rowIndex As Integer = grd.CurrentCell.RowIndex
-            OnChkBoxClick(rowIndex)
+            OnChkBoxClick(grd.CurrentCell.RowIndex)
         End If
     End Sub
 
@@ -495,8 +494,7 @@ Partial Friend Class CalcGrid
     ''' </summary>
     Private Sub ReadDocument()
         SetPseudoColWidths()
-        Dim docName As String = "testPage.txt"
-        PrintDocument1.DocumentName = docName
+        PrintDocument1.DocumentName = "testPage.txt"
         documentContents = ""
         DoPrint(OUT_TYPE.PRINT_NEW)
         stringToPrint = documentContents
@@ -625,7 +623,6 @@ Partial Friend Class CalcGrid
     Private Sub grd_ColumnHeaderMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellMouseEventArgs)
         Dim selNum As Double
         Dim rowNum As Short
-        Dim msg As String
         Try
             nCol = e.ColumnIndex
             GiveFieldType(nCol)
@@ -677,15 +674,13 @@ Partial Friend Class CalcGrid
                 End If
             Catch exInner As Exception
                 PUBLIC_DEFS.FANCOIL_SELECTION_ERROR_CODE = 54
-                msg = exInner.ToString()
-                Utils.DoMsgBox(msg, 30000)
+                Utils.DoMsgBox(exInner.ToString(), 30000)
             End Try
             oldColumn = nCol
             grd_SortOrder = direction
         Catch ex As Exception
             PUBLIC_DEFS.FANCOIL_SELECTION_ERROR_CODE = 54
-            msg = ex.ToString()
-            Utils.DoMsgBox(msg, 30000)
+            Utils.DoMsgBox(ex.ToString(), 30000)
             CLICKSTOP = 0
         End Try
         CLICKSTOP = 0

@@ -567,10 +567,8 @@ Partial Friend Class CalcGrid
         If PDF2_USE_TABS And a.Contains(":") Then
             Dim LnBeforeDots As Integer = a.IndexOf(":")
             Dim Remainder As String = Trim(a.Substring(0, LnBeforeDots))
-            Dim ok As Boolean
             For NumOfTries = 1 To 10
-                ok = Remainder.Contains("  ")
-                If Not ok Then Exit For
+                If Not Remainder.Contains("  ") Then Exit For
                 Remainder = Remainder.Replace("  ", " ")
             Next
             Dim Values As String = Trim(a.Substring(LnBeforeDots + 1))

@@ -27,7 +27,6 @@ Partial Friend Class CalcGrid
     ''' once while CLICKSTOP is non-zero.
     ''' </summary>
     Private Sub DO_EXCEL_XLSX()
-        Dim taken As Boolean
         Dim Counter As Int16
 
         If CLICKSTOP <> 0 Then Exit Sub
@@ -72,9 +71,8 @@ Partial Friend Class CalcGrid
 
 
             ProjArchiv = nomedir & nomegen & "_" & Counter & ".XLSX"
-            taken = FileInUse(ProjArchiv)
 
-            If Not taken Then
+            If Not FileInUse(ProjArchiv) Then
                 XLSX_Document.SaveAs(ProjArchiv)
                 Exit For
             Else
