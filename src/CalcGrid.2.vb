@@ -10,7 +10,6 @@ Imports System.IO
 Imports System.Security.Permissions
 
 Partial Friend Class CalcGrid
-    Inherits System.Windows.Forms.Form
 
 #Region "Variables"
     Dim out_of_scope_of_Eurovent As Boolean

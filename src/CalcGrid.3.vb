@@ -16,7 +16,6 @@ Imports System.Windows.Forms
 
 
 Partial Friend Class CalcGrid
-	Inherits System.Windows.Forms.Form
 
 #Region "Windows Form Designer generated code "
 	Public WithEvents CmdExcel As System.Windows.Forms.Button

@@ -6,7 +6,6 @@ Imports PdfFileWriter
 Imports System.Reflection
 
 Partial Friend Class CalcGrid
-    Inherits System.Windows.Forms.Form
 
     Private Page As PdfPage
     Private ArialNormal As PdfFont

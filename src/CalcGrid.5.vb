@@ -8,7 +8,6 @@ Imports System.Drawing
 Imports PdfFileWriter
 
 Partial Friend Class CalcGrid
-    Inherits System.Windows.Forms.Form
 
     Private ThisDocument As Object
     Private WdSln As Object

@@ -6,7 +6,6 @@ Imports SpreadsheetLight.Drawing
 Imports DocumentFormat.OpenXml.Packaging
 
 Partial Friend Class CalcGrid
-    Inherits System.Windows.Forms.Form
 
 #Region "Declarations"
 

@@ -1,7 +1,6 @@
 Option Strict Off
 Option Explicit On
 Partial Friend Class CalcGrid
-	Inherits System.Windows.Forms.Form
 
 	''' <summary>
 	''' Converts the relative widths in Col_Wid into pixel widths that fill 90% of the grid's client

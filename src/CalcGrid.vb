@@ -4,7 +4,6 @@ Imports Novacode
 Imports System.Reflection
 
 Partial Friend Class CalcGrid
-    Inherits System.Windows.Forms.Form
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
 
     Dim Format_f As Formatting
