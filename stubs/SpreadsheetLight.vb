@@ -1,5 +1,5 @@
 ' This file replaces the SpreadsheetLight library for this program. It is own code, written from the
-' program's calls (vbvar.13.vb, CalcGrid.6.vb), and it holds only the members the program uses.
+' program's calls (vbvar.13.vb, CalcGrid.XlsxExport.vb), and it holds only the members the program uses.
 ' SLDocument keeps the cells in memory, and SaveAs writes a real .xlsx file through
 ' DocumentFormat.OpenXml (SpreadsheetDocument).
 Option Strict On
