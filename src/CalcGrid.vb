@@ -4,9 +4,6 @@ Imports Novacode
 Imports System.Reflection
 
 Partial Friend Class CalcGrid
-    Inherits System.Windows.Forms.Form
-#Disable Warning BC42105 ' Function doesn't return a value on all code paths
-#Disable Warning BC42105 ' Function doesn't return a value on all code paths
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
 
     Dim Format_f As Formatting
@@ -37,7 +34,7 @@ Partial Friend Class CalcGrid
     Dim gRows As Short
     Dim GRow As Short
     Dim pRow As Short
-    Dim XSL_Bold As Boolean
+    Dim XLS_Bold As Boolean
     Dim FanType As Short
     Dim ByCouples As Boolean
     Private Shared oldColumn As Integer
@@ -49,7 +46,6 @@ Partial Friend Class CalcGrid
     Dim PDF2_USE_TABS As Boolean
     Dim Document As PdfFileWriter.PdfDocument
     Dim Contents As PdfFileWriter.PdfContents
-    Dim Application As Object
     ''' <summary>
     ''' Next row of data_table to write.
     ''' </summary>
@@ -78,7 +74,7 @@ Partial Friend Class CalcGrid
         Try
             Me.Cursor = Cursors.WaitCursor
 
-            OutType = 9 'Docx...
+            OutType = OUT_TYPE.DOCX
 
             'http://www.codeproject.com/Tips/285525/DOCX-without-Word
 
@@ -86,7 +82,7 @@ Partial Friend Class CalcGrid
             SetPseudoColWidths()
 
 
-            Dim FileNam As String
+            Dim TempDir As String
             Dim FILE_ID As Short
 
 
@@ -96,7 +92,7 @@ Partial Friend Class CalcGrid
             ' is taken. If suffix 9 is also in use, the export stops with a message; Finally still
             ' restores the cursor.
             Do
-                FileNam = My.Computer.FileSystem.SpecialDirectories.Temp
+                TempDir = My.Computer.FileSystem.SpecialDirectories.Temp
                 Dim FilePref_EXT As String
                 If IsUser("CARRIER") Then
                     FilePref_EXT = "\" & ProgramVersionEUROVENT
@@ -109,7 +105,7 @@ Partial Friend Class CalcGrid
                 End If
                 ' Str puts a leading blank before positive numbers, so Trim is needed to get "_0"
                 ' rather than "_ 0".
-                ProjArchiv = FileNam & FilePref_EXT & "_" & Trim$(Str(FILE_ID)) & ".docx"
+                ProjArchiv = TempDir & FilePref_EXT & "_" & Trim$(Str(FILE_ID)) & ".docx"
                 If FileInUse(ProjArchiv) Then
                 Else
                     Exit Do
@@ -139,14 +135,6 @@ Partial Friend Class CalcGrid
             documentDocX.MarginBottom = 50
             documentDocX.MarginLeft = 50
 
-            Dim pw = documentDocX.PageWidth
-            Dim lm = documentDocX.MarginLeft
-            Dim rm = documentDocX.MarginRight
-
-            Dim ph = documentDocX.PageHeight
-            Dim tm = documentDocX.MarginBottom
-            Dim bm = documentDocX.MarginTop
-
 
             Dim FontSize_For_CRC As Single = 10
             Format_f = New Formatting
@@ -160,21 +148,21 @@ Partial Friend Class CalcGrid
 
 
             Dim Image_File As String = ""
-            Dim Image_Width As Single
+            Dim Scale_Factor As Single
 
-            Excel_DOCX_Logo_Parameters(Image_File, Image_Width)
+            Excel_DOCX_Logo_Parameters(Image_File, Scale_Factor)
 
             Dim Img_Wd As Integer = 0
             Dim Img_Ht As Integer = 0
 
             ' The single cell of this outer table holds both the header table and the data table,
             ' so both share one width fitted to the page.
-            Dim Table_5_Rows_1_column = documentDocX.InsertTable(1, 1)
-            FULL_DOC_CELL = Table_5_Rows_1_column.Rows(0).Cells(0)
+            Dim Table_1_Row_1_column = documentDocX.InsertTable(1, 1)
+            FULL_DOC_CELL = Table_1_Row_1_column.Rows(0).Cells(0)
 
-            Table_5_Rows_1_column.Design = Novacode.TableDesign.None
-            Table_5_Rows_1_column.Alignment = Novacode.Alignment.left
-            Table_5_Rows_1_column.AutoFit = Novacode.AutoFit.Window
+            Table_1_Row_1_column.Design = Novacode.TableDesign.None
+            Table_1_Row_1_column.Alignment = Novacode.Alignment.left
+            Table_1_Row_1_column.AutoFit = Novacode.AutoFit.Window
 
             ' The left cell (70%) takes the header text and the right cell (30%) takes the logo.
             Dim Table_1_Row_2_column = FULL_DOC_CELL.InsertTable(1, 2)
@@ -194,7 +182,7 @@ Partial Friend Class CalcGrid
                 Dim Paragraph_2 = Table_1_Row_2_column.Rows(0).Cells(1).Paragraphs.First
                 Table_1_Row_2_column.Rows(0).Cells(1).VerticalAlignment = VerticalAlignment.Top
 
-                Dim P As Picture = Novacode_Picture(Image_File, Image_Width, Img_Wd, Img_Ht)
+                Dim P As Picture = Novacode_Picture(Image_File, Scale_Factor, Img_Wd, Img_Ht)
                 If P Is Nothing Then
                 Else
                     Paragraph_2.AppendPicture(P)
@@ -316,12 +304,12 @@ Partial Friend Class CalcGrid
                 Dest_Height = bmp.Height
             Else
                 If Dest_Width = 0 Then
-                    'Calcolo le dimensioni dell'immagine in funzione della larghezza dell'Img_Wdtabella e Image_Width
+                    'Calcolo le dimensioni dell'immagine in funzione della larghezza della tabella e Scale_Factor
                     Dest_Width = bmp.Width / Scale_Factor
                 End If
 
                 If Dest_Height = 0 Then
-                    'Calcolo le dimensioni dell'immagine in funzione dell'altezzadella tabella e Image_Width
+                    'Calcolo le dimensioni dell'immagine in funzione dell'altezza della tabella e Scale_Factor
                     Dest_Height = bmp.Height / Scale_Factor
                 End If
 
@@ -347,8 +335,6 @@ Partial Friend Class CalcGrid
         End Using
 
     End Function
-#Enable Warning BC42105 ' Function doesn't return a value on all code paths
-#Enable Warning BC42105 ' Function doesn't return a value on all code paths
 #Enable Warning BC42105 ' Function doesn't return a value on all code paths
 
     Private Sub DOCX_Print_TEXT(ByVal a As String)
@@ -560,13 +546,13 @@ Partial Friend Class CalcGrid
         bitm.Save(image_path, System.Drawing.Imaging.ImageFormat.Jpeg)
         bitm.Dispose() : stream.Dispose()
         ' Factor 4 shows the logo at a quarter of its pixel size.
-        Dim Image_Width As Single = 4
+        Dim Scale_Factor As Single = 4
 
         Dim Img_Wd As Integer = 0
         Dim Img_Ht As Integer = 0
 
 
-        Dim P As Picture = Novacode_Picture(image_path, Image_Width, Img_Wd, Img_Ht)
+        Dim P As Picture = Novacode_Picture(image_path, Scale_Factor, Img_Wd, Img_Ht)
         Paragraph.AppendPicture(P)
 
         Paragraph.Alignment = Alignment.left
@@ -667,7 +653,7 @@ Partial Friend Class CalcGrid
             ORIEN_PORTRAIT.Checked = True
         End If
 
-        XSL_Bold = False
+        XLS_Bold = False
 
         SetFormIcon(Me)
         Me.KeyPreview = True

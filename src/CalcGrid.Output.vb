@@ -10,7 +10,6 @@ Imports System.IO
 Imports System.Security.Permissions
 
 Partial Friend Class CalcGrid
-    Inherits System.Windows.Forms.Form
 
 #Region "Variables"
     Dim out_of_scope_of_Eurovent As Boolean
@@ -39,7 +38,7 @@ Partial Friend Class CalcGrid
 
     Private Sub FillData()
 
-        Dim idx1(PUBLIC_DEFS.LastTxts) As Object
+        Dim RowValues(PUBLIC_DEFS.LastTxts) As Object
         Dim tdr As DataGridViewRow
         Dim IDX0, k As Short
         Dim idx As Integer
@@ -106,23 +105,23 @@ Partial Friend Class CalcGrid
                         ' Every row not yet marked becomes selected when the grid is filled.
                         If (selecteds(idx) = 0) Then
                             selecteds(idx) = 1
-                            idx1(0) = LblChecked.Image
+                            RowValues(CCols.Selection) = LblChecked.Image
                         End If
                     Else
-                        idx1(0) = " "
+                        RowValues(CCols.Selection) = " "
                     End If
 
                     For k = 1 To LastTxts
-                        idx1(k) = Txts(k, idxRow)
+                        RowValues(k) = Txts(k, idxRow)
                     Next k
 
                     If (AddNewRows) Then
                         tdr = New DataGridViewRow()
                         CreatingRows.Add(tdr)
-                        tdr.CreateCells(grd, idx1)
+                        tdr.CreateCells(grd, RowValues)
 
                     Else
-                        grd.Rows(idx).SetValues(idx1)
+                        grd.Rows(idx).SetValues(RowValues)
                     End If
 
                 End If  'IF idx = 0 Then  'Titles
@@ -145,14 +144,13 @@ Partial Friend Class CalcGrid
             Next IDX0
 
             ' ENABLE EXPORT W/ EUROVENT ? INFO IN STATUS STRIP
-            If (OutType <> 6) Then
+            If (OutType <> OUT_TYPE.PDF2) Then
                 If out_of_scope_of_Eurovent Then ToolStripStatusLabel1.Text = out_of_scope_text
             End If
 
         Catch eee As Exception
             FANCOIL_SELECTION_ERROR_CODE = 54
-            Dim msg As String = eee.Message + vbCr + eee.ToString
-            DoMsgBox(msg, 30000)
+            DoMsgBox(eee.Message + vbCr + eee.ToString, 30000)
         End Try
 
 
@@ -205,8 +203,8 @@ Partial Friend Class CalcGrid
                 Exit Sub
             End If
             ProjArchiv = .FileName
-            ' For OutType 6 only the file name is needed, so OpenArchDat is not called.
-            If (OutType = 6) Then Exit Sub
+            ' For OutType PDF2 only the file name is needed, so OpenArchDat is not called.
+            If (OutType = OUT_TYPE.PDF2) Then Exit Sub
             OpenArchDat()
             ' A file that cannot be opened is reported and counts as not chosen.
             If Err.Number <> 0 Then
@@ -217,8 +215,6 @@ Partial Friend Class CalcGrid
     End Sub
 
     Private Sub CmdExport_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
-        Dim type As Short
-
         If (CLICKSTOP = 0) Then
 
             SetPseudoColWidths()
@@ -226,14 +222,13 @@ Partial Friend Class CalcGrid
 
             File_Is_for_Save_TEXTS = True
             File_Is_for_Save_PDF = 0
-            OutType = 0
+            OutType = OUT_TYPE.FILE
             Call SelectExportFile("(*.txt)|*.txt")
             ' FileClose runs only when a file was chosen.
             If Parm.PressedKey = 10 Then  'not selected
                 Parm.PressedKey = 4
             Else
-                type = 0 'txt
-                DoPrint(type)
+                DoPrint(OUT_TYPE.FILE)
                 FileClose(1)
             End If
 
@@ -296,8 +291,8 @@ Partial Friend Class CalcGrid
             ElseIf (IS_CRSO() Or IS_CRS_ECM() Or IS_CRSL() Or IS_CRSL_ECM()) Then
                 a = Trim(SelectedEsecuzName)
                 PrintOneLin0()
-            ElseIf (FanType = 5 Or FanType = 13 Or FanType = 22) Then
-                If FanType <> 13 Then
+            ElseIf (FanType = srs.SK Or FanType = srs.SKECM Or FanType = 22) Then
+                If FanType <> srs.SKECM Then
                     a = Trim(SelectedEsecuzName)
                     PrintOneLin0()
                 End If
@@ -310,7 +305,7 @@ Partial Friend Class CalcGrid
                 PrintOneLin0()
             End If
 
-        ElseIf (IsUser("FAIR") And (FanType = 6 Or FanType = 11)) Then
+        ElseIf (IsUser("FAIR") And (FanType = srs.CVP Or FanType = srs.CVP_ECM)) Then
 
             a = Trim(SelectedFanTypeName)
             PrintOneLin0()
@@ -328,9 +323,9 @@ Partial Friend Class CalcGrid
         Else
 
             If (ORIEN_LANDSCAPE.Checked) Then
-                ' In landscape, fan type 6 and 11 put type and coil count on one line without the
-                ' execution name.
-                If (FanType = 6) Or (FanType = 11) Then
+                ' In landscape, fan types CVP and CVP_ECM put type and coil count on one line
+                ' without the execution name.
+                If (FanType = srs.CVP) Or (FanType = srs.CVP_ECM) Then
                     a = Trim(SelectedFanTypeName) & "   --   " & Trim(Selected_NumOfCoils_Name)
                 Else
                     a = Trim(SelectedFanTypeName)
@@ -342,7 +337,7 @@ Partial Friend Class CalcGrid
 
                 a = Trim(SelectedFanTypeName)
                 PrintOneLin0()
-                If Not (FanType = 6 Or FanType = 11) Then
+                If Not (FanType = srs.CVP Or FanType = srs.CVP_ECM) Then
                     a = Trim(SelectedEsecuzName)
                     PrintOneLin0()
                 End If
@@ -442,12 +437,11 @@ Partial Friend Class CalcGrid
 
         Try
             For r = 0 To PUBLIC_DEFS.NumOfRows
-                If (OutType = 5) Then
-                    Dim Msg As String = r & " / " & PUBLIC_DEFS.NumOfRows
-                    Update_PROGRESS_OF_CALC(Msg)
+                If (OutType = OUT_TYPE.WORD) Then
+                    Update_PROGRESS_OF_CALC(r & " / " & PUBLIC_DEFS.NumOfRows)
                 End If
-                ' Keeps the form responsive during long outputs; OutType 5 also reports progress
-                ' per row.
+                ' Keeps the form responsive during long outputs; OutType WORD also reports
+                ' progress per row.
                 System.Windows.Forms.Application.DoEvents()
 
                 If AllowSelectionOfRows Then
@@ -460,23 +454,23 @@ Partial Friend Class CalcGrid
                     End If
                 End If
 
-                For j = 1 To LastTxtsPrint : Tex0tAtCol(j) = Txts(j, (r)) : Next j
+                For j = 1 To LastTxtsPrint : Text0AtCol(j) = Txts(j, (r)) : Next j
                 'condizioni funzionamento SOLO su RIGA 1
                 If r = 0 Then
                     For i = 1 To LastTxtsPrint
                         'partial
-                        j = InStr(Tex0tAtCol(i), " ")
+                        j = InStr(Text0AtCol(i), " ")
                         If j > 0 Then
-                            a = Strings.Left(Tex0tAtCol(i), j - 1)
+                            a = Strings.Left(Text0AtCol(i), j - 1)
                             If i = 1 Then
                                 TextAtCol(i) = LSet(a, Len(TextAtCol(i)))
                             Else
                                 TextAtCol(i) = RSet(a, Len(TextAtCol(i)))
                             End If
-                            Tex0tAtCol(i) = Mid(Tex0tAtCol(i), j + 1)
+                            Text0AtCol(i) = Mid(Text0AtCol(i), j + 1)
                         Else
                             TextAtCol(i) = AlignText0AtCol(i)
-                            Tex0tAtCol(i) = ""
+                            Text0AtCol(i) = ""
                         End If
                     Next i
                     ''fun. txt
@@ -484,11 +478,11 @@ Partial Friend Class CalcGrid
 
 
                     j = Len(TextAtCol(CCols.Modello))
-                    ' For OutType 0 and 3 the name is written into blanks of the column width. Mid
-                    ' assignment never lengthens a string, so a longer name is cut: width 8 and a
-                    ' 12-character name keep the first 8 characters. Other outputs take the whole
-                    ' name.
-                    If OutType = 0 Or OutType = 3 Then
+                    ' For OutType FILE and PRINT_NEW the name is written into blanks of the column
+                    ' width. Mid assignment never lengthens a string, so a longer name is cut: width
+                    ' 8 and a 12-character name keep the first 8 characters. Other outputs take the
+                    ' whole name.
+                    If OutType = OUT_TYPE.FILE Or OutType = OUT_TYPE.PRINT_NEW Then
                         TextAtCol(CCols.Modello) = Space(j)
                         Mid(TextAtCol(CCols.Modello), 1) = a
                     Else
@@ -512,35 +506,35 @@ Partial Friend Class CalcGrid
                 ElseIf r = y2minFound Then
                     ' The open PDF table is closed and a new one started, so the second block gets
                     ' its own table and header.
-                    If (OutType = 6) Then
+                    If (OutType = OUT_TYPE.PDF2) Then
                         Table_Closed = True
                         PDF2_Table.Close()
                         PDF2_START_TABLE()
                     End If
                     idx = 0
-                    For j = 1 To LastTxtsPrint : Tex0tAtCol(j) = Txts(j, idx) : Next j
+                    For j = 1 To LastTxtsPrint : Text0AtCol(j) = Txts(j, idx) : Next j
                     For i = 1 To LastTxtsPrint
                         'partial
-                        j = InStr(Tex0tAtCol(i), " ")
+                        j = InStr(Text0AtCol(i), " ")
                         If j > 0 Then
-                            a = Strings.Left(Tex0tAtCol(i), j - 1)
+                            a = Strings.Left(Text0AtCol(i), j - 1)
                             If i = 1 Then
                                 TextAtCol(i) = LSet(a, Len(TextAtCol(i)))
                             Else
                                 TextAtCol(i) = RSet(a, Len(TextAtCol(i)))
                             End If
 
-                            Tex0tAtCol(i) = Mid(Tex0tAtCol(i), j + 1)
+                            Text0AtCol(i) = Mid(Text0AtCol(i), j + 1)
                         Else
                             TextAtCol(i) = AlignText0AtCol(i)
-                            Tex0tAtCol(i) = ""
+                            Text0AtCol(i) = ""
                         End If
                     Next i
                     ''fun. txt
                     a = FunzNam(fncts(2))
 
                     j = Len(TextAtCol(CCols.Modello))
-                    If OutType = 0 Or OutType = 3 Then
+                    If OutType = OUT_TYPE.FILE Or OutType = OUT_TYPE.PRINT_NEW Then
                         TextAtCol(CCols.Modello) = Space(j)
                         Mid(TextAtCol(CCols.Modello), 1) = a
                     Else
@@ -559,7 +553,7 @@ Partial Friend Class CalcGrid
                     PrintOneLin(0, True)
                     ' This branch takes the place of the normal row output, so data row r is
                     ' printed here, after the repeated header.
-                    For j = 1 To LastTxtsPrint : Tex0tAtCol(j) = Txts(j, r) : Next j
+                    For j = 1 To LastTxtsPrint : Text0AtCol(j) = Txts(j, r) : Next j
                     For i = 1 To LastTxtsPrint
                         TextAtCol(i) = AlignText0AtCol(i)
                     Next i
@@ -573,23 +567,22 @@ Partial Friend Class CalcGrid
 
             Next r
 
-            ' The out-of-scope note follows the table in every output except OutType 6.
-            If (OutType <> 6) AndAlso out_of_scope_of_Eurovent Then
+            ' The out-of-scope note follows the table in every output except OutType PDF2.
+            If (OutType <> OUT_TYPE.PDF2) AndAlso out_of_scope_of_Eurovent Then
                 a = out_of_scope_text
                 PrintOneLin0()
             End If
         Catch ex As Exception
             FANCOIL_SELECTION_ERROR_CODE = 54
-            Dim msg As String = ex.Message + vbCr + ex.ToString
-            DoMsgBox(msg, 30000)
+            DoMsgBox(ex.Message + vbCr + ex.ToString, 30000)
         End Try
         ' Runs even after a caught error, so XlsLastRow always marks the last written row.
         XlsLastRow = XlsRow
     End Sub
 
-    Private Sub DoPrint(ByRef idx0 As Short)
-        Dim tmp_string_0 As String
-        OutType = idx0
+    Private Sub DoPrint(ByRef OutputType As Short)
+        Dim Indent As String
+        OutType = OutputType
 
         'FILE DI STAMPA: TXD_FILE
         '-------------------------------
@@ -608,35 +601,35 @@ Partial Friend Class CalcGrid
 
             FrameParm(97)
             ' Each contact line is indented by five spaces under the frame line.
-            tmp_string_0 = "     "
-            a = tmp_string_0 & FramLin()
+            Indent = "     "
+            a = Indent & FramLin()
             PrintOneLin0()
 
-            a = tmp_string_0
+            a = Indent
             PrintOneLin0()
 
-            a = tmp_string_0 & My_Settings.Nome
+            a = Indent & My_Settings.Nome
             PrintOneLin0()
 
-            a = tmp_string_0 & My_Settings.Cognome
+            a = Indent & My_Settings.Cognome
             PrintOneLin0()
 
-            a = tmp_string_0 & My_Settings.Societa
+            a = Indent & My_Settings.Societa
             PrintOneLin0()
 
-            a = tmp_string_0 & My_Settings.Indirizzo
+            a = Indent & My_Settings.Indirizzo
             PrintOneLin0()
 
-            a = tmp_string_0 & My_Settings.CAP & " " & My_Settings.Citta & " (" & My_Settings.Provincia & ")"
+            a = Indent & My_Settings.CAP & " " & My_Settings.Citta & " (" & My_Settings.Provincia & ")"
             PrintOneLin0()
 
-            a = tmp_string_0 & My_Settings.Stato
+            a = Indent & My_Settings.Stato
             PrintOneLin0()
 
-            a = tmp_string_0 & "Tel. " & My_Settings.Telefono & " - Fax " & My_Settings.Fax
+            a = Indent & "Tel. " & My_Settings.Telefono & " - Fax " & My_Settings.Fax
             PrintOneLin0()
 
-            a = tmp_string_0 & "e-mail: " & My_Settings.Email
+            a = Indent & "e-mail: " & My_Settings.Email
             PrintOneLin0()
         End If
 
@@ -647,7 +640,7 @@ Partial Friend Class CalcGrid
 
     Private Sub PrtOpDat()
         'stampa selezione variabili in campo
-        Dim xIdx1 As Short
+        Dim SpeedRangeIdx As Short
 
         ' Fun chooses which variable set the following values come from, so it must be set before
         ' PrtOpDat is called.
@@ -664,39 +657,39 @@ Partial Friend Class CalcGrid
         PrintOneLin0()
 
         ' Only the speed line is written bold.
-        XSL_Bold = True
-        xIdx1 = inp(ActualPos).speed
+        XLS_Bold = True
+        SpeedRangeIdx = inp(ActualPos).speed
         ' With speed given by voltage from performance, the speed line is built but not printed.
         If (Selected_Speed_Range = InpPosSpeed_VOLTS_From_Performance) Then
             a = " -- "
         Else
-            a = Speed_Range_Names_in_input(xIdx1)
+            a = Speed_Range_Names_in_input(SpeedRangeIdx)
         End If
         PDF2_USE_TABS = True
-        ' For fan type 9 with ResaMax other than 0 and -2 and a single fixed speed, the voltage
-        ' name is appended.
-        If FanType = 9 AndAlso (inp(ActualPos).ResaMax <> 0 AndAlso inp(ActualPos).ResaMax <> -2) AndAlso
-                (xIdx1 <> Speed_Functions.InpPosSpeed_3Standard AndAlso xIdx1 <> Speed_Functions.InpPosSpeed_ALL AndAlso xIdx1 <> Speed_Functions.InpPosSpeed_m3h AndAlso xIdx1 <> Speed_Functions.InpPosSpeed_1_TO_10V AndAlso Not (xIdx1 >= Speed_Functions.InpPosSpeed_1_OF_10V And Speed_Functions.InpPosSpeed_1_OF_10V > 0)) Then
+        ' For fan type CRS_ECM with ResaMax other than 0 and -2 and a single fixed speed, the
+        ' voltage name is appended.
+        If FanType = srs.CRS_ECM AndAlso (inp(ActualPos).ResaMax <> 0 AndAlso inp(ActualPos).ResaMax <> -2) AndAlso
+                (SpeedRangeIdx <> Speed_Functions.InpPosSpeed_3Standard AndAlso SpeedRangeIdx <> Speed_Functions.InpPosSpeed_ALL AndAlso SpeedRangeIdx <> Speed_Functions.InpPosSpeed_m3h AndAlso SpeedRangeIdx <> Speed_Functions.InpPosSpeed_1_TO_10V AndAlso Not (SpeedRangeIdx >= Speed_Functions.InpPosSpeed_1_OF_10V And Speed_Functions.InpPosSpeed_1_OF_10V > 0)) Then
             mdIdx = FirstMd
-            a = a & " (" & VelocNam_CRS_ECM_19(ActualSpeed_From_ActualSpeedIdx(FanType, xIdx1)) & "olt)"
+            a = a & " (" & VelocNam_CRS_ECM_19(ActualSpeed_From_ActualSpeedIdx(FanType, SpeedRangeIdx)) & "olt)"
         End If
         a = FramLin() & ": " & a
         If (Selected_Speed_Range <> InpPosSpeed_VOLTS_From_Performance) Then
             PrintOneLin0()
         End If
-        XSL_Bold = False
+        XLS_Bold = False
 
         a = FramLin()
         If ExtPressIdx > 0 Then
-            Dim u As Single
+            Dim ExtPressValue As Single
             ' When pressure is typed in, ExtPressIdx holds the value itself rather than an index
             ' into the table.
             If (EXT_PRESS_BY_TEXT_BOX()) Then
-                u = ExtPressIdx
+                ExtPressValue = ExtPressIdx
             Else
-                u = FC(FanType).ExtPress(ExtPressIdx)
+                ExtPressValue = FC(FanType).ExtPress(ExtPressIdx)
             End If
-            a = USING_(a, u)
+            a = USING_(a, ExtPressValue)
             PrintOneLin0()
         End If
 

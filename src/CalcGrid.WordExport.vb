@@ -8,7 +8,6 @@ Imports System.Drawing
 Imports PdfFileWriter
 
 Partial Friend Class CalcGrid
-    Inherits System.Windows.Forms.Form
 
     Private ThisDocument As Object
     Private WdSln As Object
@@ -36,8 +35,8 @@ Partial Friend Class CalcGrid
             Foot_Note.AddText(ArialBold, TxtHeig, DrawStyle.Normal, "CONTOSO participates in the ECP program for Fan Coil Units (Ducted and non Ducted). The certified performances, conditions and the certification of the software must be verified at: ")
 
             Dim HTTP As String = "http://www.eurovent-Certification.com"
-            Dim ArialBold_Italic As PdfFont = PdfFont.CreatePdfFont(Document, "Arial", FontStyle.Italic, True)
-            Foot_Note.AddText(ArialBold_Italic, TxtHeig, DrawStyle.Normal, Drawing.Color.Blue, HTTP, HTTP)
+            Dim ArialItalic As PdfFont = PdfFont.CreatePdfFont(Document, "Arial", FontStyle.Italic, True)
+            Foot_Note.AddText(ArialItalic, TxtHeig, DrawStyle.Normal, Drawing.Color.Blue, HTTP, HTTP)
             a = vbCrLf & EUROVENT_CERTIFIED & "  --  Software " & ProgramVersionEUROVENT
             Foot_Note.AddText(ArialBold, TxtHeig, DrawStyle.Normal, a)
             'this is necessary to allineate the picture to the right of text-box
@@ -54,7 +53,7 @@ Partial Friend Class CalcGrid
             oImage = New Bitmap(S)
             If oImage IsNot Nothing Then
                 'Calculate the ratio between height and width of the image
-                Dim ImgWid As Single = oImage.Height / oImage.Width
+                Dim ImageAspectRatio As Single = oImage.Height / oImage.Width
                 'Get the image object
                 Dim oImageCtrl As PdfImageControl = New PdfImageControl
                 oImageCtrl.ImageQuality = 75
@@ -62,7 +61,7 @@ Partial Friend Class CalcGrid
                 ' The logo takes the other 20%. On an 8.5 in page it is 1.5 in wide, from 0.5 to
                 ' 2.0 in, which leaves the 0.1 in gap before the note at 2.1 in.
                 Dim Img_Width As Single = (PDF2_PageWidth - 1) * Perc_Wid * 0.01
-                Dim Img_Height As Single = Img_Width * ImgWid
+                Dim Img_Height As Single = Img_Width * ImageAspectRatio
                 Dim Img_x As Single = 0.5
                 ' Img_y is the bottom of the image, so its top edge sits 0.05 in below the top of
                 ' the note at PDF_Y + 0.5.
@@ -123,7 +122,7 @@ Partial Friend Class CalcGrid
             ' newH = 117 * 631 / 2089, about 35.3 pt.
             Dim newH As Single = newW * ImgHig / ImgWid
             Dim TopMargin As Single = ThisDocument.PageSetup.TopMargin
-            Dim sSections As Object = ThisDocument.Shapes
+            Dim DocShapes As Object = ThisDocument.Shapes
             Dim Fl_Name As String
             ' Only a path containing ":\" is taken as absolute. Anything else is resolved against
             ' the current directory.
@@ -140,10 +139,9 @@ Partial Friend Class CalcGrid
             If File.Exists(Fl_Name) Then
                 ' The picture is embedded rather than linked, so the file on disk is not needed
                 ' later.
-                sSections.AddPicture(Fl_Name, False, True, orgH_Position, orgV_Position, newW, newH)
+                DocShapes.AddPicture(Fl_Name, False, True, orgH_Position, orgV_Position, newW, newH)
             End If
         Catch ex As Exception
-            Dim ey As Exception = ex
         End Try
     End Sub
 
@@ -158,9 +156,9 @@ Partial Friend Class CalcGrid
             Return
         End If
         'This section is the same for everyone 
-        Dim mySection As Object
-        mySection = ThisDocument.Sections(1).Footers(1)
-        With mySection.Range
+        Dim myFooter As Object
+        myFooter = ThisDocument.Sections(1).Footers(1)
+        With myFooter.Range
             .Font.Bold = -1
             .Font.Size = 12
             .Font.color = vbBlack
@@ -174,7 +172,7 @@ Partial Friend Class CalcGrid
             .ParagraphFormat.Alignment = 1
         End With
         ' 2 aligns the page number to the right. It is added after the text, which would replace it.
-        mySection.PageNumbers.Add(2)
+        myFooter.PageNumbers.Add(2)
     End Sub
 
     Private Sub WORD_PrintOneLin(ByVal Print_Accessory As Short)

@@ -16,7 +16,6 @@ Imports System.Windows.Forms
 
 
 Partial Friend Class CalcGrid
-	Inherits System.Windows.Forms.Form
 
 #Region "Windows Form Designer generated code "
 	Public WithEvents CmdExcel As System.Windows.Forms.Button
@@ -45,19 +44,19 @@ Partial Friend Class CalcGrid
 
     ''' <summary>
     ''' The first three branches write through their own writers. The others join the column texts
-    ''' 1..LastTxtsPrint into the field a. Type 0 writes that line to file number 1, type 3 appends
+    ''' 1..LastTxtsPrint into the field a. FILE writes that line to file number 1, PRINT_NEW appends
     ''' it to documentContents, and any other type builds it but outputs nothing.
     ''' </summary>
     Private Sub PrintOneLin(Optional ByVal Print_Accessory As Short = 0, Optional ByVal Is_Header As Boolean = False)
-        If OutType = 6 Then
+        If OutType = OUT_TYPE.PDF2 Then
             PDF2_PrintOneLin(Is_Header)
             Exit Sub
         End If
-        If OutType = 5 Then
+        If OutType = OUT_TYPE.WORD Then
             WORD_PrintOneLin(Print_Accessory)
             Exit Sub
         End If
-        If OutType = 9 Then
+        If OutType = OUT_TYPE.DOCX Then
             DOCX_PrintOneLin(Is_Header)
             Exit Sub
         End If
@@ -65,45 +64,45 @@ Partial Friend Class CalcGrid
         For i = 1 To LastTxtsPrint
             a = a & CalcGrid_Util.TextAtCol(i)
         Next
-        If OutType = 0 Then
+        If OutType = OUT_TYPE.FILE Then
             PrintLine(1, a)
             Exit Sub
         End If
-        If OutType = 3 Then
+        If OutType = OUT_TYPE.PRINT_NEW Then
             documentContents = documentContents & a & vbCrLf
         End If
     End Sub
 
     ''' <summary>
-    ''' This prints the field a as the caller left it. Type 8 ignores a and writes its own fixed
-    ''' Excel line.
+    ''' This prints the field a as the caller left it. EXCEL_xlsx ignores a and writes its own
+    ''' fixed Excel line.
     ''' </summary>
     Private Sub PrintOneLin0()
-        If OutType = 8 Then
+        If OutType = OUT_TYPE.EXCEL_xlsx Then
             XLSX_PrintLine0(2, 16)
             Exit Sub
         End If
-        If OutType = 0 Then
+        If OutType = OUT_TYPE.FILE Then
             PrintLine(1, a)
             Exit Sub
         End If
-        If OutType = 3 Then
+        If OutType = OUT_TYPE.PRINT_NEW Then
             documentContents = documentContents & a & vbCrLf
             Exit Sub
         End If
-        If OutType = 6 Then
+        If OutType = OUT_TYPE.PDF2 Then
             PDF2_Print_TEXT(a)
             Exit Sub
         End If
-        If OutType = 5 Then
+        If OutType = OUT_TYPE.WORD Then
             WORD_Print_TEXT(a)
             Exit Sub
         End If
-        If OutType = 9 Then
+        If OutType = OUT_TYPE.DOCX Then
             DOCX_Print_TEXT(a)
             Exit Sub
         End If
-        If OutType = 7 Then
+        If OutType = OUT_TYPE.LABEL Then
             Dim k As Short
             ' Each Replace halves runs of spaces, so 5 spaces become 3, then 2, then 1. Ten passes
             ' shrink any run of up to 1024 spaces to a single space.
@@ -131,9 +130,9 @@ Partial Friend Class CalcGrid
     Private Function AlignText0AtCol(ByVal Col As Integer) As Object
         Dim aligned As Object
         If Col = CalcGrid_Util.CCols.Modello Then
-            aligned = LSet(" " & CalcGrid_Util.Tex0tAtCol(Col), Len(CalcGrid_Util.TextAtCol(Col)))
+            aligned = LSet(" " & CalcGrid_Util.Text0AtCol(Col), Len(CalcGrid_Util.TextAtCol(Col)))
         Else
-            aligned = RSet(CalcGrid_Util.Tex0tAtCol(Col), Len(CalcGrid_Util.TextAtCol(Col)))
+            aligned = RSet(CalcGrid_Util.Text0AtCol(Col), Len(CalcGrid_Util.TextAtCol(Col)))
         End If
         Return aligned
     End Function
@@ -144,7 +143,7 @@ Partial Friend Class CalcGrid
     ''' </summary>
     Private Sub Me_KeyDown(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs)
         Dim keyCode As Short = eventArgs.KeyCode
-        If keyCode = 13 Then
+        If keyCode = Keys.Enter Then
             eventArgs.Handled = True
             ' Enter closes the form with code 4 only when all three checks pass. Otherwise it is
             ' swallowed and nothing happens.
@@ -154,13 +153,13 @@ Partial Friend Class CalcGrid
                 Close()
                 Exit Sub
             End If
-        ElseIf keyCode = 27 Then
+        ElseIf keyCode = Keys.Escape Then
             eventArgs.Handled = True
             ClosingBy = 10
             PUBLIC_DEFS.Parm.PressedKey = 10
             Close()
             Exit Sub
-        ElseIf keyCode = 40 Or (keyCode = 9 And Not eventArgs.Shift) Then
+        ElseIf keyCode = Keys.Down Or (keyCode = Keys.Tab And Not eventArgs.Shift) Then
             eventArgs.Handled = True
             Dim lastRow, stepRows As Integer
             If ByCouples Then
@@ -178,7 +177,7 @@ Partial Friend Class CalcGrid
             GRow = PUBLIC_DEFS.ymin
             ShowSel()
             Exit Sub
-        ElseIf keyCode = 38 Or (keyCode = 9 And eventArgs.Shift) Then
+        ElseIf keyCode = Keys.Up Or (keyCode = Keys.Tab And eventArgs.Shift) Then
             eventArgs.Handled = True
             Dim firstRow, lastRow, stepRows As Integer
             If ByCouples Then
@@ -198,13 +197,12 @@ Partial Friend Class CalcGrid
             GRow = lastRow
             ShowSel()
             Exit Sub
-        ElseIf keyCode = 32 AndAlso grd.CurrentCell.ColumnIndex = CalcGrid_Util.CCols.Selection Then
-            Dim rowIndex As Integer = grd.CurrentCell.RowIndex
-            OnChkBoxClick(rowIndex)
+        ElseIf keyCode = Keys.Space AndAlso grd.CurrentCell.ColumnIndex = CalcGrid_Util.CCols.Selection Then
+            OnChkBoxClick(grd.CurrentCell.RowIndex)
         End If
     End Sub
 
-    Private Sub Calcolo2_KeyPress(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs)
+    Private Sub CalcGrid_KeyPress(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs)
         Dim KeyAscii As Short = Strings.Asc(eventArgs.KeyChar)
         ' Tab is cleared here as well as in KeyDown, so no tab character reaches the grid.
         If KeyAscii = 9 Then
@@ -490,26 +488,25 @@ Partial Friend Class CalcGrid
     End Sub
 
     ''' <summary>
-    ''' Output type 3 collects every line in documentContents, which becomes the text the page
-    ''' printer uses.
+    ''' Output type PRINT_NEW collects every line in documentContents, which becomes the text the
+    ''' page printer uses.
     ''' </summary>
     Private Sub ReadDocument()
         SetPseudoColWidths()
-        Dim docName As String = "testPage.txt"
-        PrintDocument1.DocumentName = docName
+        PrintDocument1.DocumentName = "testPage.txt"
         documentContents = ""
-        DoPrint(3)
+        DoPrint(OUT_TYPE.PRINT_NEW)
         stringToPrint = documentContents
     End Sub
 
     Private Sub Cmd_PDF_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        OutType = 6
+        OutType = OUT_TYPE.PDF2
         PDFVIEW = Utils.PDF_VIEW.SAVE
         PDF_Cmd_OnClick()
     End Sub
 
     Private Sub CMD_PDF_VIEW_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        OutType = 6
+        OutType = OUT_TYPE.PDF2
         PDFVIEW = Utils.PDF_VIEW.SAVE_AND_VIEW
         PDF_Cmd_OnClick()
     End Sub
@@ -625,7 +622,6 @@ Partial Friend Class CalcGrid
     Private Sub grd_ColumnHeaderMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellMouseEventArgs)
         Dim selNum As Double
         Dim rowNum As Short
-        Dim msg As String
         Try
             nCol = e.ColumnIndex
             GiveFieldType(nCol)
@@ -677,15 +673,13 @@ Partial Friend Class CalcGrid
                 End If
             Catch exInner As Exception
                 PUBLIC_DEFS.FANCOIL_SELECTION_ERROR_CODE = 54
-                msg = exInner.ToString()
-                Utils.DoMsgBox(msg, 30000)
+                Utils.DoMsgBox(exInner.ToString(), 30000)
             End Try
             oldColumn = nCol
             grd_SortOrder = direction
         Catch ex As Exception
             PUBLIC_DEFS.FANCOIL_SELECTION_ERROR_CODE = 54
-            msg = ex.ToString()
-            Utils.DoMsgBox(msg, 30000)
+            Utils.DoMsgBox(ex.ToString(), 30000)
             CLICKSTOP = 0
         End Try
         CLICKSTOP = 0

@@ -6,7 +6,6 @@ Imports SpreadsheetLight.Drawing
 Imports DocumentFormat.OpenXml.Packaging
 
 Partial Friend Class CalcGrid
-    Inherits System.Windows.Forms.Form
 
 #Region "Declarations"
 
@@ -27,14 +26,13 @@ Partial Friend Class CalcGrid
     ''' once while CLICKSTOP is non-zero.
     ''' </summary>
     Private Sub DO_EXCEL_XLSX()
-        Dim taken As Boolean, nomefile As String
         Dim Counter As Int16
 
         If CLICKSTOP <> 0 Then Exit Sub
 
-        ' OutType 8 matters downstream: any value other than 9 makes Excel_DOCX_Logo_Parameters
-        ' extract the logo resource to disk before it is loaded.
-        OutType = 8
+        ' OutType EXCEL_xlsx matters downstream: any value other than DOCX makes
+        ' Excel_DOCX_Logo_Parameters extract the logo resource to disk before it is loaded.
+        OutType = OUT_TYPE.EXCEL_xlsx
 
         SetPseudoColWidths()
 
@@ -71,10 +69,9 @@ Partial Friend Class CalcGrid
             End If
 
 
-            ProjArchiv = nomedir & nomegen & "_" & CStr(Counter) & ".XLSX"
-            taken = FileInUse(ProjArchiv)
+            ProjArchiv = nomedir & nomegen & "_" & Counter & ".XLSX"
 
-            If Not taken Then
+            If Not FileInUse(ProjArchiv) Then
                 XLSX_Document.SaveAs(ProjArchiv)
                 Exit For
             Else
@@ -131,13 +128,13 @@ Partial Friend Class CalcGrid
         Dim FIRST_TOP_ROW As Integer
         Dim FINAL_BOT_ROW As Integer
         Dim COL_NOME As Integer
-        Dim MAXLEN_PREZZO As Integer
+        Dim LAST_TEXT_COL As Integer
 
         FIRST_TOP_ROW = XlsRow + 1
         FINAL_BOT_ROW = XlsRow + PUBLIC_DEFS.NumOfRows + 1
 
         COL_NOME = 1
-        MAXLEN_PREZZO = 0
+        LAST_TEXT_COL = 0
 
         For il = 0 To PUBLIC_DEFS.NumOfRows
             XlsRow = XlsRow + 1
@@ -160,10 +157,10 @@ Partial Friend Class CalcGrid
                             XLSX_Document.SetCellValueNumeric(XlsRow, kl, a)
                         Else
                             XLSX_Document.SetCellValue(XlsRow, kl, a)
-                            ' MAXLEN_PREZZO ends as the rightmost sheet column holding text. Every
+                            ' LAST_TEXT_COL ends as the rightmost sheet column holding text. Every
                             ' style range below stops at that column.
-                            If kl > MAXLEN_PREZZO Then
-                                MAXLEN_PREZZO = kl
+                            If kl > LAST_TEXT_COL Then
+                                LAST_TEXT_COL = kl
                             End If
                         End If
                     End If
@@ -209,19 +206,19 @@ Partial Friend Class CalcGrid
             BotStyle = STYLE_RES
         End If
 
-        XLSX_Document.SetCellStyle(FIRST_TOP_ROW, COL_NOME + 1, FIRST_TOP_ROW, MAXLEN_PREZZO, STYLE_HEADER)
-        XLSX_Document.SetCellStyle(FIRST_TOP_ROW, COL_NOME, FIRST_TOP_ROW, MAXLEN_PREZZO, STYLE_HEADER)
+        XLSX_Document.SetCellStyle(FIRST_TOP_ROW, COL_NOME + 1, FIRST_TOP_ROW, LAST_TEXT_COL, STYLE_HEADER)
+        XLSX_Document.SetCellStyle(FIRST_TOP_ROW, COL_NOME, FIRST_TOP_ROW, LAST_TEXT_COL, STYLE_HEADER)
 
         ' Data styling starts at COL_NOME + 1, so the first column of the data rows gets no border
         ' or colour.
-        XLSX_Document.SetCellStyle(FIRST_TOP_ROW + 1, COL_NOME + 1, FIRST_TOP_ROW + PUBLIC_DEFS.ymax, MAXLEN_PREZZO, TopStyle)
+        XLSX_Document.SetCellStyle(FIRST_TOP_ROW + 1, COL_NOME + 1, FIRST_TOP_ROW + PUBLIC_DEFS.ymax, LAST_TEXT_COL, TopStyle)
 
         If BotStyle IsNot Nothing Then
             ' The bottom band runs from the row after the top band down to FINAL_BOT_ROW.
-            XLSX_Document.SetCellStyle(FIRST_TOP_ROW + 1 + PUBLIC_DEFS.ymax, COL_NOME + 1, FINAL_BOT_ROW, MAXLEN_PREZZO, BotStyle)
+            XLSX_Document.SetCellStyle(FIRST_TOP_ROW + 1 + PUBLIC_DEFS.ymax, COL_NOME + 1, FINAL_BOT_ROW, LAST_TEXT_COL, BotStyle)
         End If
 
-        XLSX_Document.AutoFitColumn(COL_NOME, MAXLEN_PREZZO)
+        XLSX_Document.AutoFitColumn(COL_NOME, LAST_TEXT_COL)
         XLSX_Document.AutoFitRow(FIRST_TOP_ROW, FINAL_BOT_ROW)
     End Sub
 
@@ -281,7 +278,7 @@ Partial Friend Class CalcGrid
 
     ''' <summary>
     ''' Always advances one row, so an empty "a" leaves a blank line. Non-empty text goes into cells
-    ''' Col to col_end, merged, in Lucida Console, bold when XSL_Bold is set.
+    ''' Col to col_end, merged, in Lucida Console, bold when XLS_Bold is set.
     ''' </summary>
     Private Sub XLSX_PrintLine0(Optional ByVal Col As Integer = 2, Optional ByVal col_end As Integer = 16)
         XlsRow = XlsRow + 1
@@ -296,7 +293,7 @@ Partial Friend Class CalcGrid
                 OPT_DATS_STYLE_BOLD.SetFont("Lucida Console", 12)
                 OPT_DATS_STYLE_BOLD.Font.Bold = True
             End If
-            If XSL_Bold Then
+            If XLS_Bold Then
                 XLSX_Document.SetCellStyle(XlsRow, Col, OPT_DATS_STYLE_BOLD)
                 Exit Sub
             End If
@@ -348,100 +345,100 @@ Partial Friend Class CalcGrid
         XlsFirstRow = 4
         If IsUser("ZENVORO") Then
             File_Path = "PELNEDOR.logo_medio.jpg"
-            ' When OutType is 9, File_Path is left as the resource name and nothing is written to
+            ' When OutType is DOCX, File_Path is left as the resource name and nothing is written to
             ' disk.
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 5
             XlsFirstRow += 4
         ElseIf IsUser("QUAVEVEL") Then
             File_Path = "PELNEDOR.logo.bmp"
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 4
             XlsFirstRow += 2
         ElseIf IsUser("MILAZO") Then
             File_Path = "PELNEDOR.HO_Logo_4c_rot.jpg"
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 2
             XlsFirstRow += 2
         ElseIf IsUser("WELNOTIA") Then
             File_Path = "PELNEDOR.Logo_Welnotia_nr_4.jpg"
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 4
             XlsFirstRow += 2
         ElseIf IsUser("SYTANIX") Then
             File_Path = "PELNEDOR.MARCHIO_SYTANIX.jpg"
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 12.5
             XlsFirstRow += 6
         ElseIf IsUser("MTA") Then
             File_Path = "PELNEDOR.MTA_logo.jpg"
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 10
             XlsFirstRow += 2
         ElseIf IsUser("ZENROBEX") Then
             File_Path = "PELNEDOR.Logo_Zenrobex.jpg"
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 4
             XlsFirstRow += 2
         ElseIf IsUser("RENSALIO") Then
             File_Path = "PELNEDOR.Logo Rensalio Yatay.jpg"
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 4
             XlsFirstRow += 3
         ElseIf IsUser("CARRIER") Then
             File_Path = "PELNEDOR.Carrier_Standard_CMYK.jpg"
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 6
             XlsFirstRow += 3
         ElseIf IsUser("CYBETEC") Then
             File_Path = "PELNEDOR.Logo_CYBETEC.jpg"
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 5
             XlsFirstRow += 2
         ElseIf IsUser("GARREREL") Then
             File_Path = "PELNEDOR.LOGO_CATALOGO.JPG"
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 4
             XlsFirstRow += 2
         ElseIf IsUser("SYROTOR") Then
             File_Path = "PELNEDOR.Syrotor.jpg"
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 4
             XlsFirstRow += 2
         ElseIf IsUser("MELREMEX") Then
             File_Path = "PELNEDOR.LOGO_MELREMEX.jpg"
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 4
             XlsFirstRow += 2
         ElseIf IsUser("GARRINIX") Then
             File_Path = "PELNEDOR.Logo_Obrevel.jpg"
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 3
@@ -450,7 +447,7 @@ Partial Friend Class CalcGrid
             File_Path = "PELNEDOR.ELTEDOR-logo FA Quadri noir.jpg"
             Scale_Factor = 8
             XlsFirstRow += 3
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
         ElseIf IsUser("JALRAREL") Then
@@ -459,14 +456,14 @@ Partial Friend Class CalcGrid
             Else
                 File_Path = "PELNEDOR.MarchioJALRAREL-1.jpg"
             End If
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 9.090909F
             XlsFirstRow += 4
         ElseIf IsUser("DRAVIRIA") Then
             File_Path = "PELNEDOR.logo DRAVIRIA.jpg"
-            If OutType <> 9 Then
+            If OutType <> OUT_TYPE.DOCX Then
                 Save_Bitmap(File_Path)
             End If
             Scale_Factor = 9.090909F
@@ -534,7 +531,7 @@ Partial Friend Class CalcGrid
         End If
 
         ' Otherwise the first ymax rows take TopColor and all later rows take BotColor.
-        For i = 1 To CShort(grd.RowCount)
+        For i = 1 To grd.RowCount
             If i <= PUBLIC_DEFS.ymax Then
                 RowColor = TopColor
             Else
@@ -582,7 +579,7 @@ Partial Friend Class CalcGrid
                 CalcGrid_Util.Col_Wid(CalcGrid_Util.CCols.Modello) = 2700
             ElseIf IS_CVP_ECM() Then
                 CalcGrid_Util.Col_Wid(CalcGrid_Util.CCols.Modello) = 2600
-            ElseIf FanType = 5 Or FanType = 13 Or IS_SKJECM() Then
+            ElseIf FanType = srs.SK Or FanType = srs.SKECM Or IS_SKJECM() Then
                 CalcGrid_Util.Col_Wid(CalcGrid_Util.CCols.Modello) = 3500
             End If
         ElseIf IsUser("CYBETEC") Then
@@ -596,17 +593,17 @@ Partial Friend Class CalcGrid
                 CalcGrid_Util.Col_Wid(CalcGrid_Util.CCols.Modello) = 1800
             End If
         ElseIf IsUser("RENSALIO OEM MTA") Then
-            If FanType = 11 Then
+            If FanType = srs.CVP_ECM Then
                 CalcGrid_Util.Col_Wid(CalcGrid_Util.CCols.Modello) = 1600
             End If
         ElseIf IsUser("SYTANIX") Then
-            If FanType = 10 Then
+            If FanType = srs.CFR Then
                 CalcGrid_Util.Col_Wid(CalcGrid_Util.CCols.Modello) = 1600
             End If
         ElseIf IsUser("FAIR") Then
-            If FanType = 10 Then
+            If FanType = srs.CFR Then
                 CalcGrid_Util.Col_Wid(CalcGrid_Util.CCols.Modello) = 1800
-            ElseIf FanType = 5 Or FanType = 13 Or IS_SKJECM() Then
+            ElseIf FanType = srs.SK Or FanType = srs.SKECM Or IS_SKJECM() Then
                 CalcGrid_Util.Col_Wid(CalcGrid_Util.CCols.Modello) = 2000
             ElseIf IS_CCN() Then
                 CalcGrid_Util.Col_Wid(CalcGrid_Util.CCols.Modello) = 2200
@@ -672,7 +669,7 @@ Partial Friend Class CalcGrid
         End If
 
         CalcGrid_Util.Col_Wid(CalcGrid_Util.CCols.Speed) = 650
-        If FanType = 9 Then
+        If FanType = srs.CRS_ECM Then
             CalcGrid_Util.Col_Wid(CalcGrid_Util.CCols.Speed) = 750
         End If
 

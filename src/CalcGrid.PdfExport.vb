@@ -6,7 +6,6 @@ Imports PdfFileWriter
 Imports System.Reflection
 
 Partial Friend Class CalcGrid
-    Inherits System.Windows.Forms.Form
 
     Private Page As PdfPage
     Private ArialNormal As PdfFont
@@ -35,11 +34,11 @@ Partial Friend Class CalcGrid
         ' The unit number is read from the current row before FillData rebuilds the grid. In
         ' couples mode each unit takes two rows: unit 3 is row 5 (3*2-1) with couples and row 3
         ' without. GRow is 1-based.
-        Dim aux As Double = Val(grd.Rows(GRow - 1).Cells(CCols.num).Value)
+        Dim UnitNum As Double = Val(grd.Rows(GRow - 1).Cells(CCols.num).Value)
         If ByCouples Then
-            GRow = CShort(aux * 2 - 1)
+            GRow = CShort(UnitNum * 2 - 1)
         Else
-            GRow = CShort(aux)
+            GRow = CShort(UnitNum)
         End If
         pRow = GRow
         SetInitialOrder()
@@ -88,7 +87,7 @@ Partial Friend Class CalcGrid
     End Sub
 
 
-    Private Sub Cmd_Melremex_View_3Speeds_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) 'STANDARD SPEED ONLY VERSION
+    Private Sub Cmd_Trane_View_3Speeds_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) 'STANDARD SPEED ONLY VERSION
         ' Every global and input value changed for the detail calculation is saved here and put
         ' back in Finally. The grid's own selection therefore survives, even when ExeCalc or the
         ' detail form throws.
@@ -172,9 +171,9 @@ Partial Friend Class CalcGrid
 
     Private Sub PRINT_FOOT_NOTE()
 
-        ' The footnote is written only for OutType 0. The link line is added only when a
+        ' The footnote is written only for OutType FILE. The link line is added only when a
         ' certification message exists and this is not the ATLAS version.
-        If OutType = 0 Then
+        If OutType = OUT_TYPE.FILE Then
             a = ""
             PrintOneLin0()
 
@@ -204,9 +203,9 @@ Partial Friend Class CalcGrid
         If DPW_CHART Then Exit Sub
 
         Dim diagram As New CalcGrid_Chart()
-        ' PRINT_OPT_DATS runs with OutType 7 after LABEL_OF_DIAGRAMS has been pointed at the
+        ' PRINT_OPT_DATS runs with OutType LABEL after LABEL_OF_DIAGRAMS has been pointed at the
         ' chart's notes label and cleared.
-        OutType = 7
+        OutType = OUT_TYPE.LABEL
         LABEL_OF_DIAGRAMS = diagram.lbl_NOTES
 
         LABEL_OF_DIAGRAMS.Text = ""
@@ -222,7 +221,7 @@ Partial Friend Class CalcGrid
     End Sub
 
     Private Sub PDF2_Set_Column_Widths()
-        Dim Avalaible_Width As Single = PDF2_PageWidth - 1.0
+        Dim Available_Width As Single = PDF2_PageWidth - 1.0
         Dim W As Single
         Dim Total_Reshaped_Widths As Single
         Dim Wid As Integer
@@ -235,7 +234,7 @@ Partial Friend Class CalcGrid
             ' Widths are shared out in proportion to Col_Wid across the page width minus the two
             ' 0.5 inch side margins. For example, with 7 in available and Col_Wid 10, 20, 0, 10,
             ' the widths are 1.75, 3.5, skipped and 1.75 in.
-            W = Avalaible_Width * Col_Wid(i) / Total_Reshaped_Widths
+            W = Available_Width * Col_Wid(i) / Total_Reshaped_Widths
             PDF_ColumnWidth(i) = W
             ' Zero-width columns are left out, so PDF2_ColumnWidth is indexed by printed column,
             ' not by i.
@@ -249,7 +248,6 @@ Partial Friend Class CalcGrid
 
 
     Private Sub PDF2_PrintOneLin(Is_Header As Boolean)
-        Dim FU As Short
         Dim Color_of_Txt As Drawing.Color
         Dim Cell_Color As Drawing.Color
         Dim FontSize As Single
@@ -308,7 +306,7 @@ Partial Friend Class CalcGrid
 
     Private Sub PDF2_EXPORT()
 
-        OutType = 6
+        OutType = OUT_TYPE.PDF2
         Dim P As Drawing.Printing.PrintDocument
         P = New Drawing.Printing.PrintDocument()
 
@@ -411,7 +409,7 @@ Partial Friend Class CalcGrid
         a = ""
 
 
-        Dim Result, oPage As PdfFileWriter.PdfImage
+        Dim oPdfImg As PdfFileWriter.PdfImage
         Dim pci As PdfFileWriter.PdfImageControl
 
         If IsUser("ZENVORO") Then
@@ -483,7 +481,7 @@ Partial Friend Class CalcGrid
         pci = New PdfFileWriter.PdfImageControl
         pci.ImageQuality = 75
 
-        oPage = New PdfFileWriter.PdfImage(Document, uiImage, pci)
+        oPdfImg = New PdfFileWriter.PdfImage(Document, uiImage, pci)
 
         Dim im_w As Single
         Dim im_H As Single
@@ -493,7 +491,7 @@ Partial Friend Class CalcGrid
 
         im_X = PDF2_PageWidth - im_w - 0.5
         im_Y = PDF2_PageHeight - im_H - 0.5
-        Contents.DrawImage(oPage, im_X, im_Y, im_w, im_H)
+        Contents.DrawImage(oPdfImg, im_X, im_Y, im_w, im_H)
         uiImage.Dispose()
     End Sub
 
@@ -568,10 +566,8 @@ Partial Friend Class CalcGrid
         If PDF2_USE_TABS And a.Contains(":") Then
             Dim LnBeforeDots As Integer = a.IndexOf(":")
             Dim Remainder As String = Trim(a.Substring(0, LnBeforeDots))
-            Dim ok As Boolean
             For NumOfTries = 1 To 10
-                ok = Remainder.Contains("  ")
-                If Not ok Then Exit For
+                If Not Remainder.Contains("  ") Then Exit For
                 Remainder = Remainder.Replace("  ", " ")
             Next
             Dim Values As String = Trim(a.Substring(LnBeforeDots + 1))
@@ -622,7 +618,6 @@ Partial Friend Class CalcGrid
         Dim FontSize As Single = 10
         Dim PDFX As Single = Table.TableArea.Left
         Dim Text_Y As Single = TableEndPos - ArialBold.LineSpacing(FontSize)
-        Dim Page_Count As Integer = Document.PageCount
 
         ' Any end of the table before PDF2_EXPORT closes it is a page break, so the footnote goes
         ' on the page being left. After the close, only the out-of-scope note is drawn under the
