@@ -74,8 +74,8 @@ Partial Friend Class CalcGrid
     End Sub
 
     ''' <summary>
-    ''' This prints the field a as the caller left it. EXCEL_xlsx ignores a and writes its own
-    ''' fixed Excel line.
+    ''' This prints the field a as the caller left it. EXCEL_xlsx writes it across the sheet
+    ''' columns 2 to 16.
     ''' </summary>
     Private Sub PrintOneLin0()
         If OutType = OUT_TYPE.EXCEL_xlsx Then
